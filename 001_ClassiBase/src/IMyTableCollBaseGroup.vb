@@ -1,0 +1,16 @@
+Imports System.Data.Common
+Imports ClassiBase.GlobalFunctions
+
+''' <summary>
+''' Table collection contract for grouped objects; it adds only this enum.
+''' </summary>
+Public Interface IMyTableCollBaseGroup(Of T1 As {IMyCollObj(Of T2)}, T2 As IComparable) : Inherits IMyTableCollBase(Of T1, T2)
+    ''' <summary>
+    ''' The members keep the fixed values 0 and 1.
+    ''' </summary>
+    Enum TIPO_PARAMETRO
+        TP_INTEGER = 0
+        TP_STRING = 1
+    End Enum
+
+End Interface

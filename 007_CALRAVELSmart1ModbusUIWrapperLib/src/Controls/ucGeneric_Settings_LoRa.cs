@@ -1,0 +1,272 @@
+using System;
+using CALRAVEL.Smart1.Modbus.UI.WrapperLib;
+using System.Windows.Forms;
+
+namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
+{
+    public partial class ucGeneric_Settings_LoRa : UserControl
+    {
+        private fLoRaWAN fURTBB_formInvoke;
+        private Type xType;
+
+        /// <summary>
+        /// The combos are DropDownList, so their Text is either one of the listed items or empty.
+        /// The per-field Set buttons are hidden, so changes go out through Set Parameters.
+        /// </summary>
+        public ucGeneric_Settings_LoRa(fLoRaWAN formInvoke)
+        {
+            try
+            {
+                fURTBB_formInvoke = formInvoke;
+
+                InitializeComponent();
+
+                //COMBOBOX BUADRATE
+                cbBuadrate.DropDownStyle = ComboBoxStyle.DropDownList;
+
+                cbBuadrate.Items.Add("2400");
+                cbBuadrate.Items.Add("4800");
+                cbBuadrate.Items.Add("9600");
+                cbBuadrate.Items.Add("19200");
+                cbBuadrate.Items.Add("38400");
+                cbBuadrate.Items.Add("57600");
+                cbBuadrate.Items.Add("115200");
+
+                //COMBOBOX DATABIT
+                cbDataBIT.DropDownStyle = ComboBoxStyle.DropDownList;
+
+                cbDataBIT.Items.Add("7");
+                cbDataBIT.Items.Add("8");
+                cbDataBIT.Items.Add("9");
+
+                //COMBOBOX PARITY
+                cbParity.DropDownStyle = ComboBoxStyle.DropDownList;
+
+                cbParity.Items.Add("NONE");
+                cbParity.Items.Add("ODD");
+                cbParity.Items.Add("EVEN");
+
+                //COMBOBOX STOPBIT
+                cbStopBit.DropDownStyle = ComboBoxStyle.DropDownList;
+
+                cbStopBit.Items.Add("1");
+                cbStopBit.Items.Add("1.5");
+                cbStopBit.Items.Add("2");
+
+                // Disable single View button Write
+                bSetDevID.Visible = false;
+                bSetBudrate.Visible = false;
+                bSetDataBIT.Visible = false;
+                bSetParity.Visible = false;
+                bStopBit.Visible = false;
+                bTerminalResistor.Visible = false;
+            }
+            catch
+            {
+            }
+        }
+
+        private void bSetDevID_Click(object sender, EventArgs e)
+        {
+            // nuUpSetDevID is limited to 1–255 in the designer, which matches the range shown by
+            // the tooltip.
+            fURTBB_formInvoke.DeviceID = Convert.ToInt32(nuUpSetDevID.Value);
+            fURTBB_formInvoke.WriteVARS("VAR_RS485_SLAVE_ADDR");
+        }
+
+        private void bSetBudrate_Click(object sender, EventArgs e)
+        {
+            fURTBB_formInvoke.BaudRate = cbBuadrate.Text;
+            fURTBB_formInvoke.WriteVARS("VAR_RS485_BAUDRATE");
+        }
+
+        private void bSetDataBIT_Click(object sender, EventArgs e)
+        {
+            fURTBB_formInvoke.DataBits = Convert.ToInt32(cbDataBIT.Text);
+            fURTBB_formInvoke.WriteVARS("VAR_RS485_DATABITS");
+        }
+
+        private void bSetParity_Click(object sender, EventArgs e)
+        {
+            fURTBB_formInvoke.Parity = Get_PARITY_VALUE(cbParity.Text);
+            fURTBB_formInvoke.WriteVARS("VAR_RS485_PARITY");
+        }
+
+        private void bStopBit_Click(object sender, EventArgs e)
+        {
+            // Uses the same stop-bit mapping as the full write. If nothing is selected, StopBit
+            // keeps its old value but is still written.
+            switch (cbStopBit.SelectedItem)
+            {
+                case "1":
+                    fURTBB_formInvoke.StopBit = "0";
+                    break;
+                case "1.5":
+                    fURTBB_formInvoke.StopBit = "1";
+                    break;
+                case "2":
+                    fURTBB_formInvoke.StopBit = "2";
+                    break;
+            }
+            fURTBB_formInvoke.WriteVARS("VAR_RS485_STOPBIT");
+        }
+
+        private void bTerminalResistor_Click(object sender, EventArgs e)
+        {
+
+        }
+
+        private void lToolTip1_MouseHover(object sender, EventArgs e)
+        {
+            toolTipX.Show("Min Value: 1 ÷ Max Value: 255", lToolTip1);
+        }
+
+        /// <summary>
+        /// Maps the combo text to the string assigned to Parity before VAR_RS485_PARITY is written.
+        /// Anything other than NONE, ODD or EVEN yields null.
+        /// </summary>
+        string Get_PARITY_VALUE(string comboValue)
+        {
+            switch (comboValue)
+            {
+                case "NONE":
+                    return "NO PARITY";
+
+                case "ODD":
+                    return "DISPARI";
+
+                case "EVEN":
+                    return "PARI";
+
+                default:
+                    return null;
+            }
+        }
+
+        private void bSetParams_Click(object sender, EventArgs e)
+        {
+            if (fURTBB_formInvoke.DeviceID == Convert.ToInt32(nuUpSetDevID.Text)
+                    && fURTBB_formInvoke.BaudRate == cbBuadrate.SelectedItem.ToString()
+                    && fURTBB_formInvoke.DataBits == Convert.ToInt32(cbDataBIT.Text)
+                    && fURTBB_formInvoke.Parity == cbParity.Text
+                    && fURTBB_formInvoke.StopBit.ToString() == cbStopBit.Text
+                    && fURTBB_formInvoke.TerminalResistor == Convert.ToInt32(chbTerminalResistor.Checked))
+            {
+                fURTBB_formInvoke.ValoriNonCambiati(false);
+            }
+            else if(fURTBB_formInvoke.DeviceID == Convert.ToInt32(nuUpSetDevID.Text)
+                    && fURTBB_formInvoke.BaudRate == cbBuadrate.SelectedItem.ToString()
+                    && fURTBB_formInvoke.DataBits == Convert.ToInt32(cbDataBIT.Text)
+                    && fURTBB_formInvoke.Parity == cbParity.Text
+                    && fURTBB_formInvoke.StopBit.ToString() == cbStopBit.Text
+                    && !(fURTBB_formInvoke.TerminalResistor == Convert.ToInt32(chbTerminalResistor.Checked)))
+            {
+                return;
+            }
+            else
+            {
+                fURTBB_formInvoke.DeviceID = Convert.ToInt32(nuUpSetDevID.Text);
+                fURTBB_formInvoke.BaudRate = cbBuadrate.SelectedItem.ToString();
+                fURTBB_formInvoke.DataBits = Convert.ToInt32(cbDataBIT.Text);
+                fURTBB_formInvoke.Parity = cbParity.Text;
+
+                switch (cbStopBit.Text)
+                {
+                    case "1":
+                        fURTBB_formInvoke.StopBit = "0";
+                        break;
+
+                    case "1.5":
+                        fURTBB_formInvoke.StopBit = "1";
+                        break;
+
+                    case "2":
+                        fURTBB_formInvoke.StopBit = "2";
+                        break;
+                }
+                fURTBB_formInvoke.TerminalResistor= Convert.ToInt32(chbTerminalResistor.Checked);
+                fURTBB_formInvoke.WriteSettings();
+            }
+        }
+
+        private void bSyncro_Click(object sender, EventArgs e)
+        {
+            // The clock write goes ahead unless the user answers No to the warning.
+            if (MessageBox.Show("Proseguendo con questa modifica, gli eventuali dati presenti in memoria verranno cancellati."
+                            ,"", MessageBoxButtons.YesNo, MessageBoxIcon.Asterisk) == DialogResult.No)
+            {
+                return;
+            }
+            fURTBB_formInvoke.Write_TimeSyncro();
+        }
+
+        private void cbAdvSetting_Click(object sender, EventArgs e)
+        {
+            fURTBB_formInvoke.ViewAdvancedSettings();
+        }
+
+        private void bSetParams_Click_1(object sender, EventArgs e)
+        {
+            // Convert.ToInt32 on Checked gives 1 or 0, so an unchecked box matches a stored
+            // TerminalResistor of 0. SelectedItem is null when no baud rate is picked, and
+            // Convert.ToInt32 throws on empty data-bit text, so both combos need a selection
+            // before this handler runs.
+            if (fURTBB_formInvoke.DeviceID == Convert.ToInt32(nuUpSetDevID.Text)
+                    && fURTBB_formInvoke.BaudRate == cbBuadrate.SelectedItem.ToString()
+                    && fURTBB_formInvoke.DataBits == Convert.ToInt32(cbDataBIT.Text)
+                    && fURTBB_formInvoke.Parity == cbParity.Text
+                    && fURTBB_formInvoke.StopBit.ToString() == cbStopBit.Text
+                    && fURTBB_formInvoke.TerminalResistor == Convert.ToInt32(chbTerminalResistor.Checked))
+            {
+                // Every field equals its stored value, so nothing is written and the form is only
+                // notified.
+                fURTBB_formInvoke.ValoriNonCambiati(false);
+            }
+            else if(fURTBB_formInvoke.DeviceID == Convert.ToInt32(nuUpSetDevID.Text)
+                    && fURTBB_formInvoke.BaudRate == cbBuadrate.SelectedItem.ToString()
+                    && fURTBB_formInvoke.DataBits == Convert.ToInt32(cbDataBIT.Text)
+                    && fURTBB_formInvoke.Parity == cbParity.Text
+                    && fURTBB_formInvoke.StopBit.ToString() == cbStopBit.Text
+                    && !(fURTBB_formInvoke.TerminalResistor == Convert.ToInt32(chbTerminalResistor.Checked)))
+            {
+                // Only the termination flag differs here, so only VAR_RS485_TERM_EN is written.
+                // ActionNow is set to SettingsWritingTermRes before WriteVARS starts the write.
+                fURTBB_formInvoke.ActionNow = fLoRaWAN.Action.SettingsWritingTermRes;
+                fURTBB_formInvoke.TerminalResistor= chbTerminalResistor.Checked ? 1 : 0;
+                fURTBB_formInvoke.WriteVARS("VAR_RS485_TERM_EN");
+            }
+            else
+            {
+                fURTBB_formInvoke.bTimeOutErrShown = false;
+                // At least one serial field other than termination changed, so all values are
+                // copied and sent together. ActionNow and bTimeOutErrShown are set before
+                // WriteSettings is called.
+                fURTBB_formInvoke.ActionNow = fLoRaWAN.Action.SettingsWriting;
+
+                fURTBB_formInvoke.DeviceID = Convert.ToInt32(nuUpSetDevID.Text);
+                fURTBB_formInvoke.BaudRate = cbBuadrate.SelectedItem.ToString();
+                fURTBB_formInvoke.DataBits = Convert.ToInt32(cbDataBIT.Text);
+                fURTBB_formInvoke.Parity = cbParity.Text;
+
+                // The stop-bit value sent to the device is not the displayed text. "1" is stored
+                // as "0", "1.5" as "1" and "2" as "2". Any other text leaves StopBit as it was.
+                switch (cbStopBit.Text)
+                {
+                    case "1":
+                        fURTBB_formInvoke.StopBit = "0";
+                        break;
+
+                    case "1.5":
+                        fURTBB_formInvoke.StopBit = "1";
+                        break;
+
+                    case "2":
+                        fURTBB_formInvoke.StopBit = "2";
+                        break;
+                }
+                fURTBB_formInvoke.TerminalResistor= Convert.ToInt32(chbTerminalResistor.Checked);
+                fURTBB_formInvoke.WriteSettings();
+            }
+        }
+    }
+}

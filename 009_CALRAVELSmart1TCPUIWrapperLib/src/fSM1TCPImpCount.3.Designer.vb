@@ -1,0 +1,72 @@
+Partial Class fSM1TCPImpCount
+    Inherits CALRAVEL.Nodes.Devices.DeviceWindowPlus
+
+
+    Friend WithEvents ctlPPDatalogger As CALRAVEL.Controls.ctlProtectedPanel
+    Friend WithEvents gbRTC As System.Windows.Forms.GroupBox
+    Private WithEvents Label3 As System.Windows.Forms.Label
+    Private WithEvents Label2 As System.Windows.Forms.Label
+    Private WithEvents lblTimePC As System.Windows.Forms.Label
+    Friend WithEvents btnSync As Button
+    Private WithEvents lblTimeDevice As System.Windows.Forms.Label
+
+    Friend WithEvents GroupBox2 As GroupBox
+    Friend WithEvents Label15 As Label
+    Friend WithEvents HOUR As NumericUpDown
+    Friend WithEvents BtnSetTc As Button
+    Friend WithEvents Label5 As Label
+    Friend WithEvents Label4 As Label
+    Friend WithEvents SEC As NumericUpDown
+    Friend WithEvents MIN As NumericUpDown
+    Friend WithEvents bWriteSetup As Button
+    Friend WithEvents bReadSetup As Button
+    Friend WithEvents GroupBox1 As GroupBox
+    Friend WithEvents cbClCount4 As CheckBox
+    Friend WithEvents cbClCount3 As CheckBox
+    Friend WithEvents cbClCount2 As CheckBox
+    Friend WithEvents cbClCount1 As CheckBox
+    Friend WithEvents ClearCountBtn As Button
+    Friend WithEvents tpPrinter As TabPage
+    Friend WithEvents ctlPPPrinter As CALRAVEL.Controls.ctlProtectedPanel
+    Friend WithEvents TableLayoutPanel5 As TableLayoutPanel
+    Friend WithEvents cbEnTotal4 As CheckBox
+    Friend WithEvents cbEnTotal2 As CheckBox
+    Friend WithEvents Label10 As Label
+    Friend WithEvents Label22 As Label
+    Friend WithEvents Label23 As Label
+    Friend WithEvents cbEnTotal1 As CheckBox
+    Friend WithEvents Label24 As Label
+    Friend WithEvents Label25 As Label
+    Friend WithEvents Label26 As Label
+    Friend WithEvents Label27 As Label
+    Friend WithEvents Label28 As Label
+    Friend WithEvents Label29 As Label
+    Friend WithEvents cbEnTotal3 As CheckBox
+    Friend WithEvents cbEnable1 As CheckBox
+    Friend WithEvents cbEnable2 As CheckBox
+    Friend WithEvents cbEnable3 As CheckBox
+    Friend WithEvents cbEnable4 As CheckBox
+    Friend WithEvents cbEnMean1 As CheckBox
+    Friend WithEvents cbEnMean2 As CheckBox
+    Friend WithEvents cbEnMean3 As CheckBox
+    Friend WithEvents cbEnMean4 As CheckBox
+    Friend WithEvents cbEnMeanRT1 As CheckBox
+    Friend WithEvents cbEnTotalRes1 As CheckBox
+    Friend WithEvents cbEnMeanRT2 As CheckBox
+    Friend WithEvents cbEnTotalRes2 As CheckBox
+    Friend WithEvents cbEnMeanRT3 As CheckBox
+    Friend WithEvents cbEnTotalRes3 As CheckBox
+    Friend WithEvents cbEnMeanRT4 As CheckBox
+    Friend WithEvents cbEnTotalRes4 As CheckBox
+    Friend WithEvents Label30 As Label
+    Friend WithEvents tbUM1 As TextBox
+    Friend WithEvents tbUM2 As TextBox
+    Friend WithEvents tbUM3 As TextBox
+    Friend WithEvents tbUM4 As TextBox
+    Friend WithEvents bSetPrinter As Button
+    Friend WithEvents bReadPrinter As Button
+    Friend WithEvents Label31 As Label
+    Friend WithEvents tbText1 As TextBox
+    Friend WithEvents Label32 As Label
+    Friend WithEvents tbText2 As TextBox
+End Class

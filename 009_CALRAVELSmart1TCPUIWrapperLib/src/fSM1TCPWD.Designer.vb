@@ -1,0 +1,318 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class fSM1TCPWD
+    Inherits CALRAVEL.Nodes.Devices.DeviceWindow
+
+    'Form esegue l'override del metodo Dispose per pulire l'elenco dei componenti.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Richiesto da Progettazione Windows Form
+    Private components As System.ComponentModel.IContainer
+
+    'NOTA: la procedura che segue è richiesta da Progettazione Windows Form
+    'Può essere modificata in Progettazione Windows Form.  
+    'Non modificarla mediante l'editor del codice.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.TabControl1 = New System.Windows.Forms.TabControl()
+        Me.TabPage1 = New System.Windows.Forms.TabPage()
+        Me.Panel1 = New System.Windows.Forms.Panel()
+        Me.GroupBox1 = New System.Windows.Forms.GroupBox()
+        Me.BtnTest = New System.Windows.Forms.Button()
+        Me.GroupBox2 = New System.Windows.Forms.GroupBox()
+        Me.BtnSetTc = New System.Windows.Forms.Button()
+        Me.Label5 = New System.Windows.Forms.Label()
+        Me.Label4 = New System.Windows.Forms.Label()
+        Me.Label1 = New System.Windows.Forms.Label()
+        Me.SEC = New System.Windows.Forms.NumericUpDown()
+        Me.HOUR = New System.Windows.Forms.NumericUpDown()
+        Me.MIN = New System.Windows.Forms.NumericUpDown()
+        Me.Label3 = New System.Windows.Forms.Label()
+        Me.Label2 = New System.Windows.Forms.Label()
+        Me.lblTimePC = New System.Windows.Forms.Label()
+        Me.btnSync = New System.Windows.Forms.Button()
+        Me.lblTimeDevice = New System.Windows.Forms.Label()
+        Me.TabPage2 = New System.Windows.Forms.TabPage()
+        Me.ctlPPManufacturer = New CALRAVEL.Controls.ctlProtectedPanel()
+        Me.uctManufacturer1 = New CALRAVEL.Controls.uctManufacturer()
+        CType(Me.pctHeader, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.TabControl1.SuspendLayout()
+        Me.TabPage1.SuspendLayout()
+        Me.Panel1.SuspendLayout()
+        Me.GroupBox1.SuspendLayout()
+        Me.GroupBox2.SuspendLayout()
+        CType(Me.SEC, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.HOUR, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.MIN, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.TabPage2.SuspendLayout()
+        Me.ctlPPManufacturer.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'TabControl1
+        '
+        Me.TabControl1.Controls.Add(Me.TabPage1)
+        Me.TabControl1.Controls.Add(Me.TabPage2)
+        Me.TabControl1.Location = New System.Drawing.Point(164, 50)
+        Me.TabControl1.Name = "TabControl1"
+        Me.TabControl1.SelectedIndex = 0
+        Me.TabControl1.Size = New System.Drawing.Size(405, 267)
+        Me.TabControl1.TabIndex = 6
+        '
+        'TabPage1
+        '
+        Me.TabPage1.Controls.Add(Me.Panel1)
+        Me.TabPage1.Location = New System.Drawing.Point(4, 22)
+        Me.TabPage1.Name = "TabPage1"
+        Me.TabPage1.Padding = New System.Windows.Forms.Padding(3)
+        Me.TabPage1.Size = New System.Drawing.Size(397, 241)
+        Me.TabPage1.TabIndex = 0
+        Me.TabPage1.Text = "Clock"
+        Me.TabPage1.UseVisualStyleBackColor = True
+        '
+        'Panel1
+        '
+        Me.Panel1.BackColor = System.Drawing.Color.WhiteSmoke
+        Me.Panel1.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
+        Me.Panel1.Controls.Add(Me.GroupBox1)
+        Me.Panel1.Location = New System.Drawing.Point(0, 6)
+        Me.Panel1.Name = "Panel1"
+        Me.Panel1.Size = New System.Drawing.Size(394, 227)
+        Me.Panel1.TabIndex = 36
+        '
+        'GroupBox1
+        '
+        Me.GroupBox1.Controls.Add(Me.BtnTest)
+        Me.GroupBox1.Controls.Add(Me.GroupBox2)
+        Me.GroupBox1.Controls.Add(Me.Label3)
+        Me.GroupBox1.Controls.Add(Me.Label2)
+        Me.GroupBox1.Controls.Add(Me.lblTimePC)
+        Me.GroupBox1.Controls.Add(Me.btnSync)
+        Me.GroupBox1.Controls.Add(Me.lblTimeDevice)
+        Me.GroupBox1.Location = New System.Drawing.Point(5, 2)
+        Me.GroupBox1.Name = "GroupBox1"
+        Me.GroupBox1.Size = New System.Drawing.Size(382, 225)
+        Me.GroupBox1.TabIndex = 39
+        Me.GroupBox1.TabStop = False
+        Me.GroupBox1.Text = "Timer"
+        '
+        'BtnTest
+        '
+        Me.BtnTest.Location = New System.Drawing.Point(68, 180)
+        Me.BtnTest.Name = "BtnTest"
+        Me.BtnTest.Size = New System.Drawing.Size(226, 21)
+        Me.BtnTest.TabIndex = 40
+        Me.BtnTest.Text = "Test Alarm"
+        Me.BtnTest.UseVisualStyleBackColor = True
+        '
+        'GroupBox2
+        '
+        Me.GroupBox2.Controls.Add(Me.BtnSetTc)
+        Me.GroupBox2.Controls.Add(Me.Label5)
+        Me.GroupBox2.Controls.Add(Me.Label4)
+        Me.GroupBox2.Controls.Add(Me.Label1)
+        Me.GroupBox2.Controls.Add(Me.SEC)
+        Me.GroupBox2.Controls.Add(Me.HOUR)
+        Me.GroupBox2.Controls.Add(Me.MIN)
+        Me.GroupBox2.Location = New System.Drawing.Point(9, 87)
+        Me.GroupBox2.Name = "GroupBox2"
+        Me.GroupBox2.Size = New System.Drawing.Size(355, 66)
+        Me.GroupBox2.TabIndex = 39
+        Me.GroupBox2.TabStop = False
+        Me.GroupBox2.Text = "Trigger Time"
+        '
+        'BtnSetTc
+        '
+        Me.BtnSetTc.Location = New System.Drawing.Point(261, 36)
+        Me.BtnSetTc.Name = "BtnSetTc"
+        Me.BtnSetTc.Size = New System.Drawing.Size(75, 23)
+        Me.BtnSetTc.TabIndex = 42
+        Me.BtnSetTc.Text = "Set"
+        Me.BtnSetTc.UseVisualStyleBackColor = True
+        '
+        'Label5
+        '
+        Me.Label5.AutoSize = True
+        Me.Label5.Location = New System.Drawing.Point(183, 23)
+        Me.Label5.Name = "Label5"
+        Me.Label5.Size = New System.Drawing.Size(28, 13)
+        Me.Label5.TabIndex = 41
+        Me.Label5.Text = "Sec"
+        '
+        'Label4
+        '
+        Me.Label4.AutoSize = True
+        Me.Label4.Location = New System.Drawing.Point(98, 23)
+        Me.Label4.Name = "Label4"
+        Me.Label4.Size = New System.Drawing.Size(26, 13)
+        Me.Label4.TabIndex = 40
+        Me.Label4.Text = "Min"
+        '
+        'Label1
+        '
+        Me.Label1.AutoSize = True
+        Me.Label1.Location = New System.Drawing.Point(15, 23)
+        Me.Label1.Name = "Label1"
+        Me.Label1.Size = New System.Drawing.Size(40, 13)
+        Me.Label1.TabIndex = 39
+        Me.Label1.Text = "Hours"
+        '
+        'SEC
+        '
+        Me.SEC.Location = New System.Drawing.Point(186, 39)
+        Me.SEC.Name = "SEC"
+        Me.SEC.Size = New System.Drawing.Size(47, 21)
+        Me.SEC.TabIndex = 38
+        '
+        'HOUR
+        '
+        Me.HOUR.Location = New System.Drawing.Point(18, 39)
+        Me.HOUR.Name = "HOUR"
+        Me.HOUR.Size = New System.Drawing.Size(48, 21)
+        Me.HOUR.TabIndex = 36
+        '
+        'MIN
+        '
+        Me.MIN.Location = New System.Drawing.Point(101, 39)
+        Me.MIN.Name = "MIN"
+        Me.MIN.Size = New System.Drawing.Size(49, 21)
+        Me.MIN.TabIndex = 37
+        '
+        'Label3
+        '
+        Me.Label3.AutoSize = True
+        Me.Label3.Location = New System.Drawing.Point(24, 56)
+        Me.Label3.Name = "Label3"
+        Me.Label3.Size = New System.Drawing.Size(80, 13)
+        Me.Label3.TabIndex = 8
+        Me.Label3.Text = "Device time:"
+        '
+        'Label2
+        '
+        Me.Label2.AutoSize = True
+        Me.Label2.Location = New System.Drawing.Point(6, 26)
+        Me.Label2.Name = "Label2"
+        Me.Label2.Size = New System.Drawing.Size(98, 13)
+        Me.Label2.TabIndex = 8
+        Me.Label2.Text = "Computer time:"
+        '
+        'lblTimePC
+        '
+        Me.lblTimePC.AutoSize = True
+        Me.lblTimePC.Location = New System.Drawing.Point(107, 26)
+        Me.lblTimePC.Name = "lblTimePC"
+        Me.lblTimePC.Size = New System.Drawing.Size(93, 13)
+        Me.lblTimePC.TabIndex = 8
+        Me.lblTimePC.Text = "Computer time"
+        '
+        'btnSync
+        '
+        Me.btnSync.BackColor = System.Drawing.SystemColors.Control
+        Me.btnSync.Location = New System.Drawing.Point(240, 36)
+        Me.btnSync.Name = "btnSync"
+        Me.btnSync.Size = New System.Drawing.Size(124, 24)
+        Me.btnSync.TabIndex = 35
+        Me.btnSync.Text = "Set Device Time"
+        Me.btnSync.UseVisualStyleBackColor = False
+        '
+        'lblTimeDevice
+        '
+        Me.lblTimeDevice.AutoSize = True
+        Me.lblTimeDevice.Location = New System.Drawing.Point(107, 56)
+        Me.lblTimeDevice.Name = "lblTimeDevice"
+        Me.lblTimeDevice.Size = New System.Drawing.Size(75, 13)
+        Me.lblTimeDevice.TabIndex = 8
+        Me.lblTimeDevice.Text = "Device time"
+        '
+        'TabPage2
+        '
+        Me.TabPage2.BackColor = System.Drawing.Color.WhiteSmoke
+        Me.TabPage2.Controls.Add(Me.ctlPPManufacturer)
+        Me.TabPage2.Location = New System.Drawing.Point(4, 22)
+        Me.TabPage2.Name = "TabPage2"
+        Me.TabPage2.Padding = New System.Windows.Forms.Padding(3)
+        Me.TabPage2.Size = New System.Drawing.Size(397, 241)
+        Me.TabPage2.TabIndex = 1
+        Me.TabPage2.Text = "Manufacturer"
+        Me.TabPage2.UseVisualStyleBackColor = True
+        '
+        'ctlPPManufacturer
+        '
+        Me.ctlPPManufacturer.BackColor = System.Drawing.Color.WhiteSmoke
+        Me.ctlPPManufacturer.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
+        Me.ctlPPManufacturer.Controls.Add(Me.uctManufacturer1)
+        Me.ctlPPManufacturer.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.ctlPPManufacturer.Location = New System.Drawing.Point(3, 3)
+        Me.ctlPPManufacturer.Name = "ctlPPManufacturer"
+        Me.ctlPPManufacturer.PPPassword = "<PANEL_PASSWORD>"
+        Me.ctlPPManufacturer.Size = New System.Drawing.Size(391, 235)
+        Me.ctlPPManufacturer.TabIndex = 1
+        '
+        'uctManufacturer1
+        '
+        Me.uctManufacturer1.BackColor = System.Drawing.Color.WhiteSmoke
+        Me.uctManufacturer1.Location = New System.Drawing.Point(67, 51)
+        Me.uctManufacturer1.MFFirmwareVersion = ""
+        Me.uctManufacturer1.MFSerialNumber = ""
+        Me.uctManufacturer1.Name = "uctManufacturer1"
+        Me.uctManufacturer1.Size = New System.Drawing.Size(250, 109)
+        Me.uctManufacturer1.TabIndex = 4
+        '
+        'fSM1TCPWD
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(7.0!, 13.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.ClientSize = New System.Drawing.Size(573, 317)
+        Me.Controls.Add(Me.TabControl1)
+        Me.Name = "fSM1TCPWD"
+        Me.Text = "fSM1WWD"
+        Me.Controls.SetChildIndex(Me.pctHeader, 0)
+        Me.Controls.SetChildIndex(Me.lblHeader, 0)
+        Me.Controls.SetChildIndex(Me.TabControl1, 0)
+        CType(Me.pctHeader, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.TabControl1.ResumeLayout(False)
+        Me.TabPage1.ResumeLayout(False)
+        Me.Panel1.ResumeLayout(False)
+        Me.GroupBox1.ResumeLayout(False)
+        Me.GroupBox1.PerformLayout()
+        Me.GroupBox2.ResumeLayout(False)
+        Me.GroupBox2.PerformLayout()
+        CType(Me.SEC, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.HOUR, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.MIN, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.TabPage2.ResumeLayout(False)
+        Me.ctlPPManufacturer.ResumeLayout(False)
+        Me.ctlPPManufacturer.PerformLayout()
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+
+    End Sub
+    Friend WithEvents TabControl1 As System.Windows.Forms.TabControl
+    Friend WithEvents TabPage1 As System.Windows.Forms.TabPage
+    Friend WithEvents Panel1 As System.Windows.Forms.Panel
+    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
+    Private WithEvents Label3 As System.Windows.Forms.Label
+    Private WithEvents Label2 As System.Windows.Forms.Label
+    Private WithEvents lblTimePC As System.Windows.Forms.Label
+    Friend WithEvents btnSync As System.Windows.Forms.Button
+    Private WithEvents lblTimeDevice As System.Windows.Forms.Label
+    Friend WithEvents TabPage2 As System.Windows.Forms.TabPage
+    Friend WithEvents ctlPPManufacturer As CALRAVEL.Controls.ctlProtectedPanel
+    Friend WithEvents uctManufacturer1 As CALRAVEL.Controls.uctManufacturer
+    Friend WithEvents HOUR As System.Windows.Forms.NumericUpDown
+    Friend WithEvents GroupBox2 As System.Windows.Forms.GroupBox
+    Friend WithEvents SEC As System.Windows.Forms.NumericUpDown
+    Friend WithEvents MIN As System.Windows.Forms.NumericUpDown
+    Friend WithEvents BtnTest As System.Windows.Forms.Button
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents BtnSetTc As System.Windows.Forms.Button
+End Class

@@ -1,0 +1,13 @@
+Namespace Nodes.Devices
+''' <summary>
+''' Tipo di periferica
+''' </summary>
+Public Enum DEVICE_TYPE As Short
+    ''' <summary>
+    ''' DEVICE_TYPE_UNKNOWN is 0, so an unset field reads as unknown.
+    ''' </summary>
+    DEVICE_TYPE_UNKNOWN
+    DEVICE_TYPE_ANALOG
+    DEVICE_TYPE_DIGITAL
+End Enum
+End Namespace

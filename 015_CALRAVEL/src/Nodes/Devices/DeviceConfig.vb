@@ -1,0 +1,20 @@
+Namespace Nodes.Devices
+''' <summary>
+''' Config of devices
+''' </summary>
+Public Class DeviceConfig
+    ''' <summary>
+    ''' Defaults to Integer.MinValue until assigned, so zero stays distinct from an unassigned
+    ''' interval.
+    ''' </summary>
+    Public Property samplingInterval As Integer = Integer.MinValue
+    Public Property downloadInterval As Integer = Integer.MinValue
+    Public Property inputs As New List(Of Input)
+End Class
+
+Public Class Input
+    Public Property ID As String
+    Public Property samplingInterval As Integer = Integer.MinValue
+    Public Property alerts As New List(Of Alert)
+End Class
+End Namespace

@@ -1,0 +1,36 @@
+Namespace Vars
+''' <summary>
+''' Tipo di Monitor della variabile
+''' </summary>
+''' <remarks></remarks>
+Public Enum VAR_MON As Short
+    ''' <summary>Non monitorato</summary>
+    VM_NONE
+    ''' <summary>Monitoraggio di variazione di valore</summary>
+    VM_CHANGED
+    ''' <summary>Monitaraggio Intervallato</summary>
+    VM_INT
+End Enum
+
+''' <summary>
+''' Comportamento del valore della variabile, un analogico può leggere scrivere oppure compiere il datalogger.
+''' </summary>
+''' <remarks></remarks>
+<Flags()>
+Public Enum VAR_VALUE_BEHAVIOUR As UInteger
+    ''' <summary>Valore analogico (can be read and maybe written)</summary>
+    VVB_ANALOG = 1
+    ''' <summary>Valore Digitale (can be read and maybe written)</summary>
+    VVB_DIGITAL = 2
+    ''' <summary>Variable contains an object</summary>
+    VVB_OBJECT = 4
+
+    ''' <summary>La variabile Può essere letta</summary>
+    VVB_READ = 8
+    ''' <summary>La variabile Può essere scritta</summary>
+    VVB_WRITE = 16
+    ''' <summary>La variabile Può essere usata pe il datalogger</summary>
+    VVB_DATALOGGER = 32
+End Enum
+
+End Namespace

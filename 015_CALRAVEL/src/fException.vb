@@ -1,0 +1,6 @@
+''' <summary>
+''' Code-behind of the error message window; its controls are created in the designer partial.
+''' </summary>
+Friend Class fException
+
+End Class
