@@ -32,8 +32,14 @@ Namespace Metabase
         End Sub
     End Class
 
+    <AttributeUsage(AttributeTargets.Field)>
+    Public NotInheritable Class DriverMetaVarBehaviourAttribute
+        Inherits Attribute
+    End Class
+
     <AttributeUsage(AttributeTargets.Enum)>
     Public NotInheritable Class DriverVarsAttribute
+
         Inherits Attribute
         Sub New()
         End Sub

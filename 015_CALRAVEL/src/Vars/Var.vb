@@ -292,7 +292,7 @@ Namespace Vars
         Friend WriteOnly Property DataloggerDownloadInterval As Double
             Set(value As Double)
                 _tmrPolling.Interval = PollingSecsInterval() * 1000
-                _parent.VarChanged(Me, VAR_CHANGED_REASON.VC_INTERVAL)
+                _parent.VarChanged.Invoke(Me, VAR_CHANGED_REASON.VC_INTERVAL)
             End Set
         End Property
 
@@ -545,7 +545,7 @@ Namespace Vars
                 End If
                 ' The device is notified before the added vars change, so each added var sends its
                 ' own notification afterwards.
-                _parent.VarChanged(Me, VAR_CHANGED_REASON.VC_MONITOR)
+                _parent.VarChanged.Invoke(Me, VAR_CHANGED_REASON.VC_MONITOR)
                 ' _varMon is assigned before this loop, so if added vars lead back here the
                 ' equality check ends the recursion.
                 If _hasAddedVariables Then
@@ -579,7 +579,7 @@ Namespace Vars
                 End Try
                 ' Raised after the write lock is released, so a handler reading Interval does not
                 ' re-enter _oLock.
-                _parent.VarChanged(Me, VAR_CHANGED_REASON.VC_INTERVAL)
+                _parent.VarChanged.Invoke(Me, VAR_CHANGED_REASON.VC_INTERVAL)
 
             End Set
         End Property
@@ -698,6 +698,12 @@ Namespace Vars
         End Sub
 
         Public Property InpConfig As Input = New Input()
+        ''' <summary>
+        ''' Scheduling of this var on its device: the group it is read with, and its own read task.
+        ''' </summary>
+        Public Property DevConfig As New VarDevConfig
+        Public Property DevTask As Tasks.Task
+
 
 
         Protected _VarConfigChanged As Boolean = False

@@ -119,7 +119,7 @@ Public MustInherit Class Device
     End Function
 
     Protected MustOverride Sub VarIsChanged(ByVal var As Vars.Var, ByVal reason As VAR_CHANGED_REASON)
-    Protected Friend MustOverride Function ReadTasksAreLinked(ByVal task1 As Task, task2 As Task) As Boolean
+    Protected Friend MustOverride Function ReadTasksAreLinked(ByVal task1 As Tasks.Task, task2 As Tasks.Task) As Boolean
 
     Protected MustOverride Sub NetRequest(args As TaskCommandEventArgs)
     Public MustOverride Function GetLogVar(Name As String) As Object
@@ -600,7 +600,7 @@ Public MustInherit Class Device
     ''' Adds one task per schedule entry to tasks. A grouped var contributes only its group anchor's
     ''' task, and the other members ride on it as linked tasks.
     ''' </summary>
-    Protected Friend Sub SetVarsMonSchedule(var As Vars.Var, tasks As List(Of Task))
+    Protected Friend Sub SetVarsMonSchedule(var As Vars.Var, tasks As List(Of Tasks.Task))
         'acquisizione, e storicizzazione che vengono messe qui perche fatte sullo stesso device come monitor
         'l'aggiornamento dei trend invece viene fatto da application  ma' per tutti i device e considerando letture singole
         'se le letture comuni tra due variabili sono nella differenza tra le loro scadenze le considero un gruppo
@@ -634,7 +634,7 @@ Public MustInherit Class Device
     End Function
 
 
-    Protected Function TaskAdd(task As Task, priority As TASK_PRIORITY) As TaskAsyncResult
+    Protected Function TaskAdd(task As Tasks.Task, priority As TASK_PRIORITY) As TaskAsyncResult
         ' Tasks are queued through the parent's parent, not on this device.
         Return _parent.Parent.TaskAdd(task, priority)
     End Function

@@ -17,4 +17,11 @@ Public Class Input
     Public Property samplingInterval As Integer = Integer.MinValue
     Public Property alerts As New List(Of Alert)
 End Class
+
+Public Class Alert
+    Public Property type As String
+    Public Property value As Single
+    Public Property delay As Integer
+    Public Property timeSlot As Integer
+End Class
 End Namespace

@@ -14,7 +14,7 @@ Public Interface iVarToDriver
     ''' </summary>
     Sub SetVarValueExWithDelay(value As Object, Secs As Integer, ResetInitTime As Boolean)
     Sub SetVarValueEx(cex As Exceptions.CALRAVELException)
-    Sub EnqueueDataLoggerBlock(block As Datalogger.DLBlock)
+    Sub EnqueueDataLoggerBlock(block As StruttureDati.Datalogger.DLBlock)
 
     Sub SetVarValueBehaviour(ope As VAR_VALUE_BEHAVIOUR)
     Sub SetVarGenericParameters(gp As VarGenericParameters)
