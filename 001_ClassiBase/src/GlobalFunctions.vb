@@ -8,6 +8,7 @@ Public Module GlobalFunctions
     Public Enum DBType
         DB_SQL_SERVER
         DB_POSTGRE_SQL
+        SQL_Server = DB_SQL_SERVER
     End Enum
 
     ' Tipi di modifica della base dati

@@ -4,4 +4,8 @@ Public Interface IMyTableColl(Of T1 As {IMyCollObj(Of T2)}, T2 As IComparable)
     ''' </summary>
     Function Inserisci(ByVal p1 As T1) As Integer
 
+    Property ConnectionString As String
+
+    ReadOnly Property Tipi As SortedList(Of T2, T1)
+
 End Interface

@@ -2,6 +2,10 @@ Imports System.Data.Common
 Imports System.Threading.Tasks
 Imports ClassiBase.GlobalFunctions
 Public Interface IMyTableCollBase(Of T1 As {IMyCollObj(Of T2)}, T2 As IComparable) : Inherits IMyTableColl(Of T1, T2)
+    ReadOnly Property ExMessage As String
+
+    ReadOnly Property MyEx As Exception
+
     Function CaricaDati() As Boolean
 
     Function SalvaDati() As Boolean

@@ -13,4 +13,12 @@ Public Interface IMyTableCollBaseGroup(Of T1 As {IMyCollObj(Of T2)}, T2 As IComp
         TP_STRING = 1
     End Enum
 
+    Property CampoGruppo As String
+
+    Property StoredProcedureGruppi As String
+
+    Property Parametro As String
+
+    Property TipoParametro As TIPO_PARAMETRO
+
 End Interface

@@ -6,6 +6,14 @@ Imports System.Threading.Tasks.Task
 ''' </summary>
 Public Interface IMyTableCollPlusConcurr(Of T1 As {IMyCollObj(Of T2)}, T2 As IComparable, T3 As {IMyCollObjDBChange(Of T2)}) : Inherits IMyTableCollConcurr(Of T1, T2, T3), IMyTableCollBase(Of T1, T2)
 
+    Property SelectQuery As String
+    Property DeleteSP As String
+    Property InsertSP As String
+    Property UpdateSP As String
+    Sub RenameColumn(p1 As T1)
+    Overloads Function SalvaDati(ByRef sqlCnn As DbConnection, ByRef sqlTran As DbTransaction, ApriCnn As Boolean, ChiudiCnn As Boolean) As Boolean
+    Overloads Function SalvaDatiAsync(ApriCnn As Boolean, ChiudiCnn As Boolean) As Task(Of Boolean)
+
     Sub EliminaGruppi(p As T1, sqlTran As DbTransaction, cnn As DbConnection)
 
     ''' <summary>

@@ -270,6 +270,8 @@ Public MustInherit Class cMyCollObjGroup(Of T As IComparable)
 
     Public MustOverride Function Clone() As Object Implements ICloneable.Clone
 
+    Public MustOverride ReadOnly Property Key As T Implements IMyCollObj(Of T).Key
+
     ' CloneGruppi
     ' Ritorna la lista dei Gruppi in forma di nuova collection.
     ' Funzione utilizzata internamente per la clonazione
@@ -308,7 +310,7 @@ Public Class cMyTableColl(Of T1 As IMyCollObj(Of T2), T2 As IComparable)
     Implements IMyTableColl(Of T1, T2)
     ' Tipi dati da ConnectionData
     Protected mConnStr As String
-    Public Property ConnectionString As String
+    Public Property ConnectionString As String Implements IMyTableColl(Of T1, T2).ConnectionString
         Get
             Return mConnStr
         End Get
@@ -334,7 +336,7 @@ Public Class cMyTableColl(Of T1 As IMyCollObj(Of T2), T2 As IComparable)
 
     ' Tipi
     ' SortedList contenente i tipi. È visibile in sola lettura
-    Public ReadOnly Property Tipi As SortedList(Of T2, T1)
+    Public ReadOnly Property Tipi As SortedList(Of T2, T1) Implements IMyTableColl(Of T1, T2).Tipi
         Get
             Return mTipi
         End Get
@@ -491,4 +493,24 @@ Public MustInherit Class cMyTableCollGroup(Of T1 As {IMyCollObjGroup(Of T2), New
 
     End Sub
 
+
+    ''' <summary>
+    ''' The query that lists the object's groups, one row each, in column CampoGruppo.
+    ''' </summary>
+    Protected MustOverride Function QueryGruppi(p As T1) As String
+
+    ''' <summary>
+    ''' The query that deletes the object's group rows.
+    ''' </summary>
+    Protected MustOverride Function DeleteQueryGruppi(p As T1) As String
+
+    ''' <summary>
+    ''' The value of Parametro for the object, when TipoParametro is TP_INTEGER.
+    ''' </summary>
+    Protected MustOverride Function ValoreParametroInt(p As T1) As Integer
+
+    ''' <summary>
+    ''' The value of Parametro for the object, when TipoParametro is TP_STRING.
+    ''' </summary>
+    Protected MustOverride Function ValoreParametroStr(p As T1) As String
 End Class

@@ -220,4 +220,13 @@ Public Class cCustomLabel
 
 
     Public Property Concurrency As Date Implements IMyCollObjPlusConcurr(Of Integer).Concurrency
+
+    ''' <summary>
+    ''' Labels belong to no group; the list stays empty.
+    ''' </summary>
+    Public Property Gruppi As New SortedList Implements IMyCollObjPlusConcurr(Of Integer).Gruppi
+
+    Public Function CloneGruppi() As SortedList Implements IMyCollObjPlusConcurr(Of Integer).CloneGruppi
+        Return New SortedList(Gruppi)
+    End Function
 End Class

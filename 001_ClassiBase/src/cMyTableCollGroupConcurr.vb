@@ -129,4 +129,24 @@ Public MustInherit Class cMyTableCollGroupConcurr(Of T1 As {IMyCollObjGroupConcu
     Protected Overrides Sub RiempiCampi(ByVal p As T1, ByVal myRow As DataRow)
 
     End Sub
+
+    ''' <summary>
+    ''' The query that lists the object's groups, one row each, in column CampoGruppo.
+    ''' </summary>
+    Protected MustOverride Function QueryGruppi(p As T1) As String
+
+    ''' <summary>
+    ''' The query that deletes the object's group rows.
+    ''' </summary>
+    Protected MustOverride Function DeleteQueryGruppi(p As T1) As String
+
+    ''' <summary>
+    ''' The value of Parametro for the object, when TipoParametro is TP_INTEGER.
+    ''' </summary>
+    Protected MustOverride Function ValoreParametroInt(p As T1) As Integer
+
+    ''' <summary>
+    ''' The value of Parametro for the object, when TipoParametro is TP_STRING.
+    ''' </summary>
+    Protected MustOverride Function ValoreParametroStr(p As T1) As String
 End Class

@@ -260,7 +260,7 @@ Public MustInherit Class cMyTableCollPlus(Of T1 As {IMyCollObj(Of T2), New}, T2 
     ''' </summary>
     ''' <param name="p">oggetto custom da riempire</param>
     ''' <param name="myReader">reader posizionato sul record corrente</param>
-    Public Overridable Overloads Sub RiempiCampiReader(p As T1, myReader As IDataReader)
+    Public Overridable Overloads Sub RiempiCampiReader(p As T1, myReader As IDataReader) Implements IMyTableCollBase(Of T1, T2).RiempiCampiReader
 
     End Sub
 
@@ -397,5 +397,15 @@ Public MustInherit Class cMyTableCollPlus(Of T1 As {IMyCollObj(Of T2), New}, T2 
     End Function
 
 #End Region
+
+    ''' <summary>
+    ''' Fills the object from one row of SelectQuery.
+    ''' </summary>
+    Protected MustOverride Sub RiempiCampi(p As T1, myRow As DataRow)
+
+    ''' <summary>
+    ''' Adds to the save command the parameters of the object's procedure.
+    ''' </summary>
+    Protected MustOverride Sub CompilaParametri(p As T1, Comm As DbCommand)
 
 End Class

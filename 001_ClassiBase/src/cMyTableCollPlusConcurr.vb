@@ -891,4 +891,19 @@ Public MustInherit Class cMyTableCollPlusConcurr(Of T1 As {New, IMyCollObjPlusCo
 
     End Function
 
+    ''' <summary>
+    ''' Fills the object from one row of SelectQuery.
+    ''' </summary>
+    Protected MustOverride Sub RiempiCampi(p As T1, myRow As DataRow)
+
+    ''' <summary>
+    ''' Adds to the save command the parameters of the object's procedure.
+    ''' </summary>
+    Protected MustOverride Sub CompilaParametri(p As T1, Comm As DbCommand)
+
+    ''' <summary>
+    ''' Adds to the DeleteSP command the parameters that name the deleted object.
+    ''' </summary>
+    Protected MustOverride Sub CompilaParametriDelete(p As T1, Comm As DbCommand)
+
 End Class
