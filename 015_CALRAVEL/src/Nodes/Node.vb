@@ -509,15 +509,15 @@ Public MustInherit Class Node
   Private Sub PullLinkedTasks(ByVal task As Tasks.Task)
     Try
       SyncLock _taskQueue
-        For i As Integer = 0 To _taskQueue.Count - 1
+        For i As Integer = _taskQueue.Count - 1 To 0 Step -1
           Dim t As Tasks.Task = _taskQueue.Item(i).Task
           If Not t.Executed Then
             If t.Command.ID.ToString() <> task.Command.ID.ToString() AndAlso t.Command.Device Is task.Command.Device Then
               Console.WriteLine(task.ToString())
               Console.WriteLine(t.ToString())
               If t.Command.Device.ReadTasksAreLinked(task, t) Then
-                i += 1
                 t.ReadLinkedResult(task)
+
                 _taskQueue.Remove(t)
               End If
             End If

@@ -427,15 +427,18 @@ Public MustInherit Class Device
             End Try
         End Get
         Set(ByVal value As Boolean)
-            ' Only a change to True takes the lock. It marks every polled value as old and stores
-            ' the flag.
-            If _connected <> value And value Then
+            ' A change takes the lock and stores the flag; a change to True also marks every
+            ' polled value as old.
+            If _connected <> value Then
                 _oLock.EnterWriteLock()
                 Try
-                    For Each v As Var In Vars
-                        v.PolledValueIsOld = True
-                    Next
+                    If value Then
+                        For Each v As Var In Vars
+                            v.PolledValueIsOld = True
+                        Next
+                    End If
                     _connected = value
+
                 Finally
                     _oLock.ExitWriteLock()
                 End Try

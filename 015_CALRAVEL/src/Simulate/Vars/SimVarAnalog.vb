@@ -44,14 +44,13 @@ Namespace Simulate.Vars
                 tempStatus = Int((100 * Rnd()) + 1) - 2
                 If tempStatus > 0 Then tempStatus = 0
 
-                If (ValueBehaviour And CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.VVB_DATALOGGER) <> CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.VVB_DATALOGGER AndAlso Datalogger.Enabled Then
+                If (ValueBehaviour And CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.VVB_DATALOGGER) = CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.VVB_DATALOGGER AndAlso Datalogger.Enabled Then
                     Dim b As New StruttureDati.Datalogger.DLBlock(Now, tempFloat)
                     b.Enqueue(New StruttureDati.Datalogger.DLEntry(Now, tempFloat))
 
                     _varToDriver.EnqueueDataLoggerBlock(b)
 
                     If Now >= _lastDown.AddSeconds(Datalogger.DownloadInterval) Then
-                        Stop
 
                         If tempStatus < 0 Then
                             _varToDriver.SetVarValueEx(New Exceptions.CALRAVELException(Exceptions.CALRAVEL_ERR.ERR_DRIVER_CONNECTION))

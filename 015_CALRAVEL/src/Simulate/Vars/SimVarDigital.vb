@@ -63,8 +63,13 @@ Namespace Simulate.Vars
                         _lastDown = _lastDown.AddSeconds(Datalogger.DownloadInterval)
                     End If
                 Else
-                    Stop
+                    If tempStatus < 0 Then
+                        _varToDriver.SetVarValueEx(New Exceptions.CALRAVELException(Exceptions.CALRAVEL_ERR.ERR_DRIVER_CONNECTION))
+                    Else
+                        _varToDriver.SetVarValueEx(tempFloat)
+                    End If
                 End If
+
 
                 ' When more than two intervals behind, _lastDate resynchronizes to Now. Otherwise
                 ' it advances by one interval to avoid drift.
