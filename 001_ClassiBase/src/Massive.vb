@@ -174,12 +174,45 @@ Public Class cListaLabel
     Implements IListaLabel
 
     Protected Overrides Sub CompilaParametriDelete(p As cCustomLabel, Comm As DbCommand)
+        DbFactory.AddParameter(Comm, "@ID", SqlDbType.Int).Value = p.ID
     End Sub
 
+    ''' <summary>
+    ''' The same parameters serve InsertSP and UpdateSP: both hand back @Concurrency, and the update
+    ''' also @RESULT.
+    ''' </summary>
     Protected Overrides Sub CompilaParametri(p As cCustomLabel, Comm As DbCommand)
+        DbFactory.AddParameter(Comm, "@ID", SqlDbType.Int).Value = p.ID
+        DbFactory.AddParameter(Comm, "@Nome", SqlDbType.VarChar, 50).Value = p.Nome
+        DbFactory.AddParameter(Comm, "@PrimoOperatore", SqlDbType.SmallInt).Value = CShort(p.PrimoOperatore)
+        DbFactory.AddParameter(Comm, "@PrimoLimite", SqlDbType.Real).Value = p.PrimoLimite
+        DbFactory.AddParameter(Comm, "@SecondoOperatore", SqlDbType.SmallInt).Value = CShort(p.SecondoOperatore)
+        DbFactory.AddParameter(Comm, "@SecondoLimite", SqlDbType.Real).Value = p.SecondoLimite
+        Dim conc As DbParameter = DbFactory.AddParameter(Comm, "@Concurrency", SqlDbType.DateTime)
+        conc.Direction = ParameterDirection.InputOutput
+        conc.Value = If(p.Concurrency = Date.MinValue, DBNull.Value, CObj(p.Concurrency))
+        DbFactory.AddParameter(Comm, "@RESULT", SqlDbType.Int).Direction = ParameterDirection.Output
     End Sub
 
     Protected Overrides Sub RiempiCampi(p As cCustomLabel, myRow As DataRow)
+        p.ID = CInt(myRow("ID"))
+        p.Nome = myRow("Nome").ToString
+        p.PrimoOperatore = CType(CInt(myRow("PrimoOperatore")), cCustomLabel.OPERATORE_LABEL)
+        p.PrimoLimite = CSng(myRow("PrimoLimite"))
+        p.SecondoOperatore = CType(CInt(myRow("SecondoOperatore")), cCustomLabel.OPERATORE_LABEL)
+        p.SecondoLimite = CSng(myRow("SecondoLimite"))
+        p.Concurrency = CDate(myRow("Concurrency"))
+        ' A label read from the table is stored under its name.
+        p.OLD_NomeLabel = p.Nome
+    End Sub
+
+    ''' <summary>
+    ''' After a commit every label of the list is stored, under its current name.
+    ''' </summary>
+    Public Overrides Sub AfterCommit()
+        For Each lab In mTipi.Values
+            lab.OLD_NomeLabel = lab.Nome
+        Next
     End Sub
 
     ''' <summary>

@@ -83,12 +83,8 @@ Public Class ucEtichette
 
         If dgwEtichette.SelectedRows.Count > 0 Then
             etichetta = mListaEtichette.Tipi(IdRiga).Clone()
-            ' The second argument to Remove is True only when the label has an OLD_NomeLabel.
-            If String.IsNullOrEmpty(etichetta.OLD_NomeLabel) Then
-                mListaEtichette.Remove(etichetta.Key, False)
-            Else
-                mListaEtichette.Remove(etichetta.Key, True)
-            End If
+            ' With True, Remove also drops the queued insert of a label not saved yet.
+            mListaEtichette.Remove(etichetta.Key, True)
         End If
         RefreshGrid()
     End Sub
@@ -238,7 +234,9 @@ Public Class ucEtichette
                             End If
                         End While
                         ' The current labels are cleared only once the whole file has been read.
-                        mListaEtichette.Tipi.Clear()
+                        For Each oldKey As Integer In mListaEtichette.Tipi.Keys.ToList
+                            mListaEtichette.Remove(oldKey, True)
+                        Next
                         For Each label As cCustomLabel In newLista.Tipi.Values
                             mListaEtichette.Inserisci(label, True)
                         Next
