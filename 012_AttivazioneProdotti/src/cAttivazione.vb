@@ -1063,9 +1063,9 @@ Public Class cAttivazione
 								b.OpenTimeout = New TimeSpan(0, 1, 0)
 								b.ReceiveTimeout = New TimeSpan(0, 10, 0)
 								b.SendTimeout = New TimeSpan(0, 1, 0)
-								' Transport security requires an https address.
-								b.Security.Mode = BasicHttpSecurityMode.Transport
-								Dim ad As EndpointAddress = New EndpointAddress("https://www.supporto-attivazione.example/Servizio Attivazione Prodotti/Service.asmx")
+								Dim ad As EndpointAddress = New EndpointAddress(My.MySettings.Default.AttivazioneProdotti_it_ceamsupport_www_Service)
+								' Transport security requires an https address; an http one (the stand-in on this machine) goes without.
+								b.Security.Mode = If(ad.Uri.Scheme = Uri.UriSchemeHttps, BasicHttpSecurityMode.Transport, BasicHttpSecurityMode.None)
 								Dim cli As RalravikSupport.ServiceSoapClient = New RalravikSupport.ServiceSoapClient(b, ad)
 								' Comunica dati (SK, PW, ver, lic, cliente)
 								Try
@@ -1227,8 +1227,8 @@ Public Class cAttivazione
 		b.OpenTimeout = New TimeSpan(0, 1, 0)
 		b.ReceiveTimeout = New TimeSpan(0, 10, 0)
 		b.SendTimeout = New TimeSpan(0, 1, 0)
-		b.Security.Mode = BasicHttpSecurityMode.Transport
-		Dim ad As EndpointAddress = New EndpointAddress("https://www.supporto-attivazione.example/Servizio Attivazione Prodotti/Service.asmx")
+		Dim ad As EndpointAddress = New EndpointAddress(My.MySettings.Default.AttivazioneProdotti_it_ceamsupport_www_Service)
+		b.Security.Mode = If(ad.Uri.Scheme = Uri.UriSchemeHttps, BasicHttpSecurityMode.Transport, BasicHttpSecurityMode.None)
 		Dim cli As RalravikSupport.ServiceSoapClient = New RalravikSupport.ServiceSoapClient(b, ad)
 		' Comunica dati (SK, PW, ver, lic, cliente)
 		Try
