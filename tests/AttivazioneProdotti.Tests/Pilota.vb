@@ -38,7 +38,9 @@ Friend Class Pilota
             Exit Sub
         End If
         If f Is Nothing OrElse mPassi.Count = 0 OrElse f.GetType().Name <> mPassi.Peek().Item1 Then Exit Sub
-        mPassi.Dequeue().Item2.Invoke(f)
+        ' Posted, so that a dialog the step opens runs after this tick has returned.
+        Dim azione As Action(Of Form) = mPassi.Dequeue().Item2
+        f.BeginInvoke(azione, f)
     End Sub
 
     Public Shared Sub Scrivi(f As Form, nome As String, testo As String)
