@@ -8,7 +8,6 @@ using System.Threading;
 using CALRAVEL.Vars;
 using CALRAVEL.Nodes;
 using CALRAVEL.Nodes.Drivers;
-using ZabutLegacy.Collections;
 using ZabutLegacy.Calcara;
 using ZabutLegacy.Castiddana;
 
@@ -167,6 +166,7 @@ namespace CALRAVEL.NetScanLibrary
 					_scanTask.DoWork += new d_TaskDoWork(this.ScanTaskDoWork);
 					_scanTask.Progress += new d_TaskProgress(this.ScanTaskProgress);
 					_scanTask.Complete += new d_TaskComplete(this.ScanTaskComplete);
+					_scanning = true;
 					_scanTask.RunAsync();
 				}
 				else

@@ -37,10 +37,14 @@ namespace ZabutLegacy.Calcara
         public ArrayList RtnArgs { get { return _rtnArgs; } }
         public virtual Exception Exception { get; set; }
         public virtual bool Success { get; set; }
-        public bool Cancelled { get; private set; }
+        private readonly ManualResetEvent _cancel = new ManualResetEvent(false);
+        /// <summary>Set once the command is cancelled; long work polls it with WaitOne(0).</summary>
+        public ManualResetEvent Cancel { get { return _cancel; } }
+        public bool Cancelled { get { return _cancel.WaitOne(0); } }
 
         public virtual void Execute() { }
-        public virtual void Cancel() { Cancelled = true; }
+        /// <summary>Reports how far the work got; an embedded task forwards it to its Progress event.</summary>
+        public virtual void Progress(TaskProgressEventArgs e) { }
 
         protected virtual void Dispose(bool disposing) { }
         public void Dispose() { Dispose(true); GC.SuppressFinalize(this); }
@@ -70,7 +74,7 @@ namespace ZabutLegacy.Calcara
         public void Cancel()
         {
             _cancelled = true;
-            if (Command != null) { Command.Cancel(); Command.Success = false; }
+            if (Command != null) { Command.Cancel.Set(); Command.Success = false; }
             _done.Set();
         }
 
@@ -99,6 +103,7 @@ namespace ZabutLegacy.Calcara
         public TaskCommand Command { get { return _task.Command; } }
         public bool WaitForComplete(int msecs) { _task.Done.WaitOne(msecs); return IsCompleted; }
         public bool WaitForComplete() { return WaitForComplete(Timeout.Infinite); }
+        public static bool WaitForComplete(TaskAsyncResult ar) { return ar != null && ar.WaitForComplete(); }
 
         public object AsyncState { get { return _task; } }
         public WaitHandle AsyncWaitHandle { get { return _task.Done; } }

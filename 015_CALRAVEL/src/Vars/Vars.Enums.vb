@@ -10,6 +10,7 @@ Public Enum VAR_MON As Short
     VM_CHANGED
     ''' <summary>Monitaraggio Intervallato</summary>
     VM_INT
+    NOT_POLLED = VM_NONE
 End Enum
 
 ''' <summary>

@@ -12,5 +12,8 @@ Public Enum PORT_TYPE As Short
     PT_485
     PT_TCP
     PT_232_VIRTUAL_PAIR
+    ASYMETRIC_SERIAL_PORT = PT_232
+    RS485_PORT = PT_485
+    TCPIP_PORT = PT_TCP
 End Enum
 End Namespace
