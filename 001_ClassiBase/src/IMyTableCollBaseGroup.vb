@@ -2,7 +2,7 @@ Imports System.Data.Common
 Imports ClassiBase.GlobalFunctions
 
 ''' <summary>
-''' Table collection contract for grouped objects; it adds only this enum.
+''' Table collection contract for grouped objects; it adds the group settings and this enum.
 ''' </summary>
 Public Interface IMyTableCollBaseGroup(Of T1 As {IMyCollObj(Of T2)}, T2 As IComparable) : Inherits IMyTableCollBase(Of T1, T2)
     ''' <summary>

@@ -233,7 +233,7 @@ Public Class ucEtichette
                                 newLista.Inserisci(etichetta)
                             End If
                         End While
-                        ' The current labels are cleared only once the whole file has been read.
+                        ' The current labels are removed, their deletes queued, only once the whole file has been read.
                         For Each oldKey As Integer In mListaEtichette.Tipi.Keys.ToList
                             mListaEtichette.Remove(oldKey, True)
                         Next
