@@ -23,7 +23,7 @@ Partial Class ucManufacturer
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        uctManufacturer1 = New CALRAVEL.uctManufacturer()
+        uctManufacturer1 = New CALRAVEL.Controls.uctManufacturer()
         SuspendLayout()
         ' 
         ' uctManufacturer1
@@ -47,7 +47,7 @@ Partial Class ucManufacturer
         ResumeLayout(False)
     End Sub
 
-    Public WithEvents uctManufacturer1 As CALRAVEL.uctManufacturer
+    Public WithEvents uctManufacturer1 As CALRAVEL.Controls.uctManufacturer
 
 End Class
 End Namespace

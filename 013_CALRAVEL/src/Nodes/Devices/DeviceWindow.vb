@@ -61,7 +61,7 @@ Public Class DeviceWindow
     ''' </summary>
     Private Event DisposedEx() Implements iDeviceWindow.Disposed
 
-	Public Overloads Sub Close()
+	Public Overloads Sub Close() Implements iDeviceWindow.Close
 
 		' Callers holding a Form reference reach Form.Close instead, and the reason then comes
 		' from the event.
@@ -107,7 +107,7 @@ Public Class DeviceWindow
     Protected _IsManufacturerLogon As Boolean = False
     Protected _IsMaintenanceLogon As Boolean = False
 
-    Property IsManufacturerLogon As Boolean Implements ILogonHandler.IsManufacturerLogon
+    Property IsManufacturerLogon As Boolean Implements ILogonHandler.IsManufacturerLogon, iDeviceWindow.IsManufacturerLogon
         Get
             Return _IsManufacturerLogon
         End Get
@@ -118,7 +118,7 @@ Public Class DeviceWindow
             OnManufacturerLogon(value)
         End Set
     End Property
-    Property IsMaintenanceLogon As Boolean Implements ILogonHandler.IsMaintenanceLogon
+    Property IsMaintenanceLogon As Boolean Implements ILogonHandler.IsMaintenanceLogon, iDeviceWindow.IsMaintenanceLogon
         Get
             Return _IsMaintenanceLogon
         End Get
@@ -145,7 +145,7 @@ Public Class DeviceWindow
     ''' <summary>
     ''' Always reports False; assigned values are discarded.
     ''' </summary>
-    Public Property IsUserLogon As Boolean Implements ILogonHandler.IsUserLogon
+    Public Property IsUserLogon As Boolean Implements ILogonHandler.IsUserLogon, iDeviceWindow.IsUserLogon
         Get
             Return False
         End Get
