@@ -174,12 +174,45 @@ Public Class cListaLabel
     Implements IListaLabel
 
     Protected Overrides Sub CompilaParametriDelete(p As cCustomLabel, Comm As DbCommand)
+        DbFactory.AddParameter(Comm, "@ID", SqlDbType.Int).Value = p.ID
     End Sub
 
+    ''' <summary>
+    ''' The same parameters serve InsertSP and UpdateSP: both hand back @Concurrency, and the update
+    ''' also @RESULT.
+    ''' </summary>
     Protected Overrides Sub CompilaParametri(p As cCustomLabel, Comm As DbCommand)
+        DbFactory.AddParameter(Comm, "@ID", SqlDbType.Int).Value = p.ID
+        DbFactory.AddParameter(Comm, "@Nome", SqlDbType.VarChar, 50).Value = p.Nome
+        DbFactory.AddParameter(Comm, "@PrimoOperatore", SqlDbType.SmallInt).Value = CShort(p.PrimoOperatore)
+        DbFactory.AddParameter(Comm, "@PrimoLimite", SqlDbType.Real).Value = p.PrimoLimite
+        DbFactory.AddParameter(Comm, "@SecondoOperatore", SqlDbType.SmallInt).Value = CShort(p.SecondoOperatore)
+        DbFactory.AddParameter(Comm, "@SecondoLimite", SqlDbType.Real).Value = p.SecondoLimite
+        Dim conc As DbParameter = DbFactory.AddParameter(Comm, "@Concurrency", SqlDbType.DateTime)
+        conc.Direction = ParameterDirection.InputOutput
+        conc.Value = If(p.Concurrency = Date.MinValue, DBNull.Value, CObj(p.Concurrency))
+        DbFactory.AddParameter(Comm, "@RESULT", SqlDbType.Int).Direction = ParameterDirection.Output
     End Sub
 
     Protected Overrides Sub RiempiCampi(p As cCustomLabel, myRow As DataRow)
+        p.ID = CInt(myRow("ID"))
+        p.Nome = myRow("Nome").ToString
+        p.PrimoOperatore = CType(CInt(myRow("PrimoOperatore")), cCustomLabel.OPERATORE_LABEL)
+        p.PrimoLimite = CSng(myRow("PrimoLimite"))
+        p.SecondoOperatore = CType(CInt(myRow("SecondoOperatore")), cCustomLabel.OPERATORE_LABEL)
+        p.SecondoLimite = CSng(myRow("SecondoLimite"))
+        p.Concurrency = CDate(myRow("Concurrency"))
+        ' A label read from the table is stored under its name.
+        p.OLD_NomeLabel = p.Nome
+    End Sub
+
+    ''' <summary>
+    ''' After a commit every label of the list is stored, under its current name.
+    ''' </summary>
+    Public Overrides Sub AfterCommit()
+        For Each lab In mTipi.Values
+            lab.OLD_NomeLabel = lab.Nome
+        Next
     End Sub
 
     ''' <summary>
@@ -270,6 +303,8 @@ Public MustInherit Class cMyCollObjGroup(Of T As IComparable)
 
     Public MustOverride Function Clone() As Object Implements ICloneable.Clone
 
+    Public MustOverride ReadOnly Property Key As T Implements IMyCollObj(Of T).Key
+
     ' CloneGruppi
     ' Ritorna la lista dei Gruppi in forma di nuova collection.
     ' Funzione utilizzata internamente per la clonazione
@@ -308,7 +343,7 @@ Public Class cMyTableColl(Of T1 As IMyCollObj(Of T2), T2 As IComparable)
     Implements IMyTableColl(Of T1, T2)
     ' Tipi dati da ConnectionData
     Protected mConnStr As String
-    Public Property ConnectionString As String
+    Public Property ConnectionString As String Implements IMyTableColl(Of T1, T2).ConnectionString
         Get
             Return mConnStr
         End Get
@@ -334,7 +369,7 @@ Public Class cMyTableColl(Of T1 As IMyCollObj(Of T2), T2 As IComparable)
 
     ' Tipi
     ' SortedList contenente i tipi. È visibile in sola lettura
-    Public ReadOnly Property Tipi As SortedList(Of T2, T1)
+    Public ReadOnly Property Tipi As SortedList(Of T2, T1) Implements IMyTableColl(Of T1, T2).Tipi
         Get
             Return mTipi
         End Get
@@ -491,4 +526,24 @@ Public MustInherit Class cMyTableCollGroup(Of T1 As {IMyCollObjGroup(Of T2), New
 
     End Sub
 
+
+    ''' <summary>
+    ''' The query that lists the object's groups, one row each, in column CampoGruppo.
+    ''' </summary>
+    Protected MustOverride Function QueryGruppi(p As T1) As String
+
+    ''' <summary>
+    ''' The query that deletes the object's group rows.
+    ''' </summary>
+    Protected MustOverride Function DeleteQueryGruppi(p As T1) As String
+
+    ''' <summary>
+    ''' The value of Parametro for the object, when TipoParametro is TP_INTEGER.
+    ''' </summary>
+    Protected MustOverride Function ValoreParametroInt(p As T1) As Integer
+
+    ''' <summary>
+    ''' The value of Parametro for the object, when TipoParametro is TP_STRING.
+    ''' </summary>
+    Protected MustOverride Function ValoreParametroStr(p As T1) As String
 End Class
