@@ -1,7 +1,7 @@
 using System.Threading.Tasks;
 
-using PeldedorLegacy.Adranon;
-using PeldedorLegacy.Batia;
+using ZabutLegacy.Adranon;
+using ZabutLegacy.Batia;
 
 
 /// <summary>

@@ -16,7 +16,7 @@ namespace ZabutLegacy.Adranon
             using (var ms = new MemoryStream()) { new BinaryFormatter().Serialize(ms, obj); return ms.ToArray(); }
         }
 
-        public static object BytesToObject(byte[] bytes)
+        public static object BytesToObject(this byte[] bytes)
         {
             if (bytes == null) return null;
             using (var ms = new MemoryStream(bytes)) return new BinaryFormatter().Deserialize(ms);

@@ -10,6 +10,8 @@ Public Enum VAR_MON As Short
     VM_CHANGED
     ''' <summary>Monitaraggio Intervallato</summary>
     VM_INT
+    ' 008 Smart1 Modbus
+    VM_POLL = VM_INT
 End Enum
 
 ''' <summary>
@@ -31,6 +33,11 @@ Public Enum VAR_VALUE_BEHAVIOUR As UInteger
     VVB_WRITE = 16
     ''' <summary>La variabile Può essere usata pe il datalogger</summary>
     VVB_DATALOGGER = 32
+    ' 008 Smart1 Modbus: holding registers are read and written, events and ON_WRITE vars only written
+    VVB_HOLD = VVB_READ Or VVB_WRITE
+    VVB_EVENT = VVB_WRITE
+    VAR_VALUE_ON_WRITE = VVB_WRITE
+    VAR_VALUE_SYNC_BEFORE_POLL = VVB_READ Or VVB_WRITE
 End Enum
 
 End Namespace

@@ -9,5 +9,9 @@ Public Enum DEVICE_TYPE As Short
     DEVICE_TYPE_UNKNOWN
     DEVICE_TYPE_ANALOG
     DEVICE_TYPE_DIGITAL
+    ' 008 Smart1 Modbus
+    DT_WIZARD
+    DT_DEVICE
+    Sensor
 End Enum
 End Namespace

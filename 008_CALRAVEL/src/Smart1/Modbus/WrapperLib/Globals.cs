@@ -1,5 +1,4 @@
 using System.Net.Sockets;
-using CALRAVEL.TCP;
 using CALRAVEL.Exceptions;
 using CALRAVEL.Nodes.Drivers;
 

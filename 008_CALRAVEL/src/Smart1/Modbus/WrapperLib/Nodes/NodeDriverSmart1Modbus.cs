@@ -1,13 +1,11 @@
 using System;
-using PeldedorLegacy.BASECOMM;                     //COMMServer, COMMException
-using PeldedorLegacy.Calcara;                      //TASK_PRIORITY
+using ZabutLegacy.Calcara;                      //TASK_PRIORITY
 using System.Collections;                       //ArrayList
 using System.Diagnostics;                       //Stopwatch
 
 namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes
 {
     using CALRAVEL.Exceptions;                        //CALRAVELException
-    using CALRAVEL.TCP;
     using CALRAVEL.Nodes;                             //Node
     using CALRAVEL.Nodes.Devices;                     //Device
     using CALRAVEL.Nodes.Drivers;                     //Driver

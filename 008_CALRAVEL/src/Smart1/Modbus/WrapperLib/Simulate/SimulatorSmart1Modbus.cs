@@ -1,4 +1,4 @@
-using PeldedorLegacy.Calcara;
+using ZabutLegacy.Calcara;
 
 namespace CALRAVEL.Smart1.Modbus.WrapperLib.Simulate
 { 

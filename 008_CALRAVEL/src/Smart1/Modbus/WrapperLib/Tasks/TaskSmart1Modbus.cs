@@ -1,11 +1,9 @@
-using PeldedorLegacy.BASECOMM;                     //COMMServer, COMMException
 using System.Collections;                       //ArrayList
 using System.Diagnostics;                       //Stopwatch
 
 namespace CALRAVEL.Smart1.Modbus.WrapperLib.Tasks
 {
 
-    using CALRAVEL.ComService;                        //URTBBSimple
     using CALRAVEL.Exceptions;                        //CALRAVELException
     using CALRAVEL.Tasks;                             //TaskCommand, TaskException, TaskNode
     using CALRAVEL.Nodes.Drivers;                     //Driver

@@ -1,14 +1,11 @@
-using PeldedorLegacy.BASECOMM;                             //COMMServer, COMMException
 using System.Diagnostics;                               //Stopwatch
 
 namespace CALRAVEL.Smart1.Modbus.WrapperLib.Tasks
 {
-    using CALRAVEL.ComService;                                //URTBBSimple
     using CALRAVEL.Exceptions;                                //CALRAVELException
     using CALRAVEL.Smart1.Modbus.WrapperLib;
     using CALRAVEL.Nodes.Drivers;                             //Driver
     using CALRAVEL.Nodes.Devices;                             //Device
-    using CALRAVEL.TCP;
     using CALRAVEL.Vars;                                      //Variable
     using CALRAVEL.Tasks;
     using System.Collections;

@@ -1,15 +1,14 @@
 using System.Linq;
 
-using PeldedorLegacy.Adranon;
-using PeldedorLegacy.Batia;
+using ZabutLegacy.Adranon;
+using ZabutLegacy.Batia;
 
-using CALRAVEL.MB;
 using CALRAVEL.Vars;
 using CALRAVEL.Nodes.Devices;
 using CALRAVEL.Exceptions;
 
 
-namespace CALRAVEL.Obbezo.Modbus.WrapperLib.Nodes.Devices
+namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
 {
     /// <summary>
     /// Driving 'CaltaRia Farm' URT+BB addon and allowing it to be driven by PRITAVIK and any other WireRunner.
@@ -66,7 +65,7 @@ namespace CALRAVEL.Obbezo.Modbus.WrapperLib.Nodes.Devices
             {
                 // Loads the shared "fURTBB" window by name. A new instance is created on every
                 // read.
-                iDeviceWindow w = this.LoadWindow("CALRAVEL.Obbezo.Modbus.UI.WrapperLib.dll", "fURTBB");
+                iDeviceWindow w = this.LoadWindow("CALRAVEL.Smart1.Modbus.UI.WrapperLib.dll", "fURTBB");
                 // The device acts as both the service and the callback for the window.
                 w.Init("", (IDeviceService)this, (IDeviceCallBack)this);
                 return w;

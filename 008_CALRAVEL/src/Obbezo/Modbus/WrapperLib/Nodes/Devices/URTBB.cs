@@ -1,16 +1,15 @@
 using System;
 using System.Linq;
 
-using PeldedorLegacy.Adranon;
-using PeldedorLegacy.Batia;
+using ZabutLegacy.Adranon;
+using ZabutLegacy.Batia;
 
-using CALRAVEL.MB;
 using CALRAVEL.Nodes;
 using CALRAVEL.Nodes.Devices;
 using CALRAVEL.Exceptions;
 using CALRAVEL.Vars;
 
-namespace CALRAVEL.Obbezo.Modbus.WrapperLib.Nodes.Devices
+namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
 {
     /// <summary>
     /// 'URT+BB' Wrapper for Base,  extends Devices, and implements all CALTARIA.FARM specific stuff. 
@@ -637,7 +636,7 @@ namespace CALRAVEL.Obbezo.Modbus.WrapperLib.Nodes.Devices
             {
                 // The window class is looked up by name in the given assembly. The LoRaWAN model
                 // uses "fLoRaWAN", while Dev_PT100 uses "fURTBB".
-                iDeviceWindow w = this.LoadWindow("CALRAVEL.Obbezo.Modbus.UI.WrapperLib.dll", "fLoRaWAN");
+                iDeviceWindow w = this.LoadWindow("CALRAVEL.Smart1.Modbus.UI.WrapperLib.dll", "fLoRaWAN");
                 // Each property read loads and initialises a new window, passing this device as
                 // both the service and the callback.
                 w.Init("", (IDeviceService)this, (IDeviceCallBack)this);

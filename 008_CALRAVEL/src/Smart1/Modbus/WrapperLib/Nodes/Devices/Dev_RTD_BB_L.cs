@@ -1,10 +1,8 @@
 using CALRAVEL.Exceptions;
 using CALRAVEL.Modbus;
-using CALRAVEL.MB;
 using CALRAVEL.Nodes;
 using CALRAVEL.Nodes.Devices;
 using CALRAVEL.Nodes.Drivers;
-using CALRAVEL.RS485;
 using CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers;
 using CALRAVEL.Smart1.Modbus.WrapperLib.Tasks;
 using CALRAVEL.Tasks;

@@ -12,7 +12,7 @@ using System.Collections;
 using CALRAVEL.Smart1.Modbus.WrapperLib.Tasks;
 using System.Collections.Generic;
 using ZabutLegacy.Calcara;
-using URTBB;
+using static CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB;
 using TaskCommand = CALRAVEL.Tasks.TaskCommand;
 using Task = CALRAVEL.Tasks.Task;
 

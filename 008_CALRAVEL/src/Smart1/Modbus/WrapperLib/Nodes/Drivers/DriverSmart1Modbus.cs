@@ -13,22 +13,16 @@ using ZabutLegacy.Calcara;
 using ZabutLegacy.Castiddana;
 using CALRAVEL;
 using CALRAVEL.Nodes;
-using CALRAVEL.Nodes.Packages;
 using CALRAVEL.Nodes.Drivers;
 using CALRAVEL.Nodes.Devices;
-using CALRAVEL.Nodes.Variables;
 using CALRAVEL.Globals;
-using CALRAVEL.Licensing;
 using CALRAVEL.Tasks;
 using CALRAVEL.Exceptions;
-using CALRAVEL.Trace;
 using CALRAVEL.Modbus.Device;
-using CALRAVEL.MB;
 using CALRAVEL.Modbus;
-using CALRAVEL.Modbus.FS;
 using System.IO.Ports;
 
-using CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB
+using static CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB
     ;
 
 using TaskCommand = CALRAVEL.Tasks.TaskCommand;
