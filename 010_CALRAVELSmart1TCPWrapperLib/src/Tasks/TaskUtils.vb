@@ -19,6 +19,8 @@ Public Class TaskUtils
                 result = New TaskCommandSM1TCPSimple(driver, device, [var], True)
             Case TASK_ACTION.TASK_READ_SINGLE_VAR, TASK_ACTION.TASK_WRITE_VAR
                 result = New TaskCommandSM1TCPSimple(driver, device, [var], False)
+                ' A write's value travels in Args(0), where the device's NetRequest reads it.
+                If args IsNot Nothing Then result.Args.AddRange(args)
             Case TASK_ACTION.TASK_EXECUTE
                 result = New TaskCommandSM1TCPSimple(driver, device, [var], False)
                 ' For TASK_EXECUTE, args must not be Nothing. NetRequest expects Args(0) to be a

@@ -11,6 +11,12 @@ Public Enum VAR_MON As Short
     ''' <summary>Monitaraggio Intervallato</summary>
     VM_INT
     NOT_POLLED = VM_NONE
+    ''' <summary>Smart1 TCP (010, 009): continuously monitored, polled by the node</summary>
+    VAR_CONT_MON = VM_CHANGED
+    VAR_MON = VM_CHANGED
+    DEVICE_ONLY = VM_CHANGED
+    VAR_MON_ON = VM_CHANGED
+    VAR_MON_NOIDLE = VM_CHANGED
 End Enum
 
 ''' <summary>
@@ -32,6 +38,26 @@ Public Enum VAR_VALUE_BEHAVIOUR As UInteger
     VVB_WRITE = 16
     ''' <summary>La variabile Può essere usata pe il datalogger</summary>
     VVB_DATALOGGER = 32
+    ''' <summary>Smart1 TCP (010): each device's names for the read, write and datalogger bits</summary>
+    KEEP_CHRONOLOGY = VVB_READ Or VVB_DATALOGGER
+    IMMUTABLE = VVB_READ
+    IMMUTABLE_WHEN_SET = VVB_READ Or VVB_WRITE
+    READ_INVALIDATES_WRITE = VVB_READ Or VVB_WRITE
+    VBA_DATALOGGER = VVB_READ Or VVB_DATALOGGER
+    VBA_IMMEDIATE_SETVALUE = VVB_READ Or VVB_WRITE
+    VBA_CHECK_AFTER_WRITE = VVB_READ Or VVB_WRITE
+    VBA_MANUAL_SETVALUE = VVB_READ Or VVB_WRITE
+    VBA_WRITE_IF_CONNECTED = VVB_READ Or VVB_WRITE
+    VALBEHAV_READ_BACK_BY_NET_REQUEST = VVB_READ
+    VALBEHAV_WRITABLE_BY_USER = VVB_WRITE
+    VALBEHAV_DATALOGGER_ITEM = VVB_DATALOGGER
+    PolledOnly = VVB_READ Or VVB_WRITE
+    BackgroundOnly = VVB_READ
+    DataLogger = VVB_DATALOGGER
+    ON_READ_OR_DATALOGGER = VVB_READ Or VVB_WRITE Or VVB_DATALOGGER
+    VAR_ALLOW_READ_WRITE = VVB_READ Or VVB_WRITE
+    AllowDifferentValueAfterNetRequest = VVB_READ
+    AllowRequestBeforeResponse = VVB_WRITE
 End Enum
 
 End Namespace

@@ -1,4 +1,3 @@
-Imports ZabutLegacy.Calcara
 Imports ZabutLegacy.Adranon
 Imports CALRAVEL.Globals
 Imports CALRAVEL.Exceptions

@@ -145,9 +145,9 @@ Public Class DeviceSM1TCPMETEO
         ' The device identity is set before InitBase runs. Name is set afterwards and ends with
         ' the address.
         _deviceType = DEVICE_TYPE.DEVICE_FIELD
-        _deviceModel = CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.DEVICE_MODEL_SM1TCP.DM_METEO.ToString
-        _enumDeviceModel = CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.DEVICE_MODEL_SM1TCP.DM_METEO
-        _deviceOrigin = CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.DEVICE_ORIGIN_SM1TCP.DO_FIELD.ToString
+        _deviceModel = DEVICE_MODEL_SM1TCP.DM_METEO.ToString
+        _enumDeviceModel = DEVICE_MODEL_SM1TCP.DM_METEO
+        _deviceOrigin = DEVICE_ORIGIN_SM1TCP.DO_FIELD.ToString
 
         MyBase.InitBase(TheParent, TheVarAddress)
         MyBase.Name = "Smart1 TCP Centralina meteo" & TheVarAddress.FullFriendlyAddress
@@ -207,24 +207,24 @@ Public Class DeviceSM1TCPMETEO
         Dim Ret As ZabutLegacy.Calcara.TaskAsyncResult
         ' Channel 3 is queued as a datalogger read, and every other listed var as a live read.
         ' AVVIO is not listed, so reading it throws.
-        Select Case CType(var.Address.EnumID, CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP)
-            Case CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_SERIAL_NUMBER, _
-                 CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_FIRMWARE_VERSION, _
-                 CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_TIME, _
-                 CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_TRIGGERTIME, _
-                 CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_REALTIME_PARAMS, _
-                 CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL1, _
-                 CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL2, _
-                 CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL4, _
-                 CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL5, _
-                 CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL6, _
-                 CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL7
+        Select Case CType(var.Address.EnumID, VARS_SM1TCP)
+            Case VARS_SM1TCP.VAR_SERIAL_NUMBER, _
+                 VARS_SM1TCP.VAR_FIRMWARE_VERSION, _
+                 VARS_SM1TCP.VAR_DL_TIME, _
+                 VARS_SM1TCP.VAR_DL_TRIGGERTIME, _
+                 VARS_SM1TCP.VAR_REALTIME_PARAMS, _
+                 VARS_SM1TCP.VAR_DL_CHANNEL1, _
+                 VARS_SM1TCP.VAR_DL_CHANNEL2, _
+                 VARS_SM1TCP.VAR_DL_CHANNEL4, _
+                 VARS_SM1TCP.VAR_DL_CHANNEL5, _
+                 VARS_SM1TCP.VAR_DL_CHANNEL6, _
+                 VARS_SM1TCP.VAR_DL_CHANNEL7
                 TSNR = New CALRAVEL.Smart1.TCP.WrapperLib.Tasks.TaskSM1TCP(TASK_ACTION.READ, _
                                            Me._parent.Parent.Driver, _
                                            Me, _
                                            var, args)
                 Ret = Me.TaskAdd(TSNR, ZabutLegacy.Calcara.TASK_PRIORITY.NORMAL)
-            Case CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL3
+            Case VARS_SM1TCP.VAR_DL_CHANNEL3
                 TSNR = New CALRAVEL.Smart1.TCP.WrapperLib.Tasks.TaskSM1TCP(TASK_ACTION.READ_DATALOGGER, _
                                            Me._parent.Parent.Driver, _
                                            Me, _
@@ -282,35 +282,35 @@ Public Class DeviceSM1TCPMETEO
         Select Case cmd.Action
             Case CALRAVEL.Tasks.TASK_ACTION.READ, CALRAVEL.Tasks.TASK_ACTION.READ_CACHE
                 Select Case CType(cmd.Var.Address.EnumID, VARS_SM1TCP)
-                    Case CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_MODEL
+                    Case VARS_SM1TCP.VAR_MODEL
                         Dim model As String = String.Empty
                         ReadModel(cmd, model)
                         Me.SetVarValueByNetRequestEx(cmd.Var, model)
-                    Case CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_FIRMWARE_VERSION
+                    Case VARS_SM1TCP.VAR_FIRMWARE_VERSION
                         Dim Firmware As String = String.Empty
                         ReadFirmware(cmd, Firmware)
                         Me.SetVarValueByNetRequestEx(cmd.Var, Firmware)
-                    Case CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_SERIAL_NUMBER
+                    Case VARS_SM1TCP.VAR_SERIAL_NUMBER
                         Dim SN As String = String.Empty
                         ReadSerialNumber(cmd, SN)
                         Me.SetVarValueByNetRequestEx(cmd.Var, SN)
-                    Case CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_TIME
+                    Case VARS_SM1TCP.VAR_DL_TIME
                         Dim dt As DateTime
                         ReadDLTime(cmd, dt)
                         Me.SetVarValueByNetRequestEx(cmd.Var, dt)
-                    Case CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_TRIGGERTIME
+                    Case VARS_SM1TCP.VAR_DL_TRIGGERTIME
                         Dim dl As Double
                         ReadDLTriggerTime(cmd, dl)
                         Me.SetVarValueByNetRequestEx(cmd.Var, dl)
 
-                    Case CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_REALTIME_PARAMS, _
-                             CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL1, _
-                             CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL2, _
-                             CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL3, _
-                             CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL4, _
-                             CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL5, _
-                             CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL6, _
-                             CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL7
+                    Case VARS_SM1TCP.VAR_REALTIME_PARAMS, _
+                             VARS_SM1TCP.VAR_DL_CHANNEL1, _
+                             VARS_SM1TCP.VAR_DL_CHANNEL2, _
+                             VARS_SM1TCP.VAR_DL_CHANNEL3, _
+                             VARS_SM1TCP.VAR_DL_CHANNEL4, _
+                             VARS_SM1TCP.VAR_DL_CHANNEL5, _
+                             VARS_SM1TCP.VAR_DL_CHANNEL6, _
+                             VARS_SM1TCP.VAR_DL_CHANNEL7
 
                         ' One realtime read sets the record var and every channel var except
                         ' channel 3, whichever of them was requested. When simulating, nothing is
@@ -336,12 +336,12 @@ Public Class DeviceSM1TCPMETEO
 
             Case CALRAVEL.Tasks.TASK_ACTION.READ_DATALOGGER, CALRAVEL.Tasks.TASK_ACTION.READ_DATALOGGER_CACHE
                 Select Case CType(cmd.Var.Address.EnumID, VARS_SM1TCP)
-                    Case CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL1, _
-                         CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL2, _
-                         CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL4, _
-                         CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL5, _
-                         CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL6, _
-                         CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL7
+                    Case VARS_SM1TCP.VAR_DL_CHANNEL1, _
+                         VARS_SM1TCP.VAR_DL_CHANNEL2, _
+                         VARS_SM1TCP.VAR_DL_CHANNEL4, _
+                         VARS_SM1TCP.VAR_DL_CHANNEL5, _
+                         VARS_SM1TCP.VAR_DL_CHANNEL6, _
+                         VARS_SM1TCP.VAR_DL_CHANNEL7
                         ' Among channels 1, 2 and 4 to 7, only the first channel to ask for a
                         ' datalogger read is kept in VarIDDL. Later requests from the other
                         ' channels skip the download, because one download fills all six.
@@ -352,7 +352,7 @@ Public Class DeviceSM1TCPMETEO
                             Exit Select
                         End If
                         ReadDataloggerTemp(cmd)
-                    Case CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL3
+                    Case VARS_SM1TCP.VAR_DL_CHANNEL3
                         ' Channel 3 always downloads, whatever VarIDDL holds.
                         ReadDataloggerTemp(cmd)
                     Case Else
@@ -362,7 +362,7 @@ Public Class DeviceSM1TCPMETEO
             Case CALRAVEL.Tasks.TASK_ACTION.WRITE
                 'Risposta ad un comando di write ottenuta
                 Select Case CType(cmd.Var.Address.EnumID, VARS_SM1TCP)
-                    Case CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_SERIAL_NUMBER
+                    Case VARS_SM1TCP.VAR_SERIAL_NUMBER
                         ' Serial number and AVVIO writes reach the device only when not
                         ' simulating. DL time and trigger time are written in both cases.
                         If Not cmd.Var.Address.NetConfig.Simulating Then
@@ -370,21 +370,21 @@ Public Class DeviceSM1TCPMETEO
                             WriteSerialNumber(cmd, sn)
                             Me.SetVarValueByNetRequestEx(VARS_SM1TCP.VAR_SERIAL_NUMBER, sn)
                         End If
-                    Case CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_TIME
+                    Case VARS_SM1TCP.VAR_DL_TIME
                         Dim dt As DateTime = CDate(CType(args.Command, ZabutLegacy.Calcara.TaskCommand).Args(0))
                         WriteDLTime(dt, cmd)
                         ' The var takes the value that was sent, not one read back from the
                         ' device.
                         Me.SetVarValueByNetRequestEx(cmd.Var, dt)
 
-                    Case CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_AVVIO
+                    Case VARS_SM1TCP.VAR_AVVIO
                         If Not cmd.Var.Address.NetConfig.Simulating Then
                             Dim Avvio As Boolean = CType(args.Command, ZabutLegacy.Calcara.TaskCommand).Args(0)
                             WriteAvvio(cmd, Avvio)
                             Me.SetVarValueByNetRequestEx(VARS_SM1TCP.VAR_AVVIO, Avvio)
                         End If
 
-                    Case CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_TRIGGERTIME
+                    Case VARS_SM1TCP.VAR_DL_TRIGGERTIME
                         Dim dl As Double = CType(args.Command, ZabutLegacy.Calcara.TaskCommand).Args(0)
                         WriteDLTriggerTime(dl, cmd)
                         Me.SetVarValueByNetRequestEx(cmd.Var, dl)
@@ -641,18 +641,18 @@ Public Class DeviceSM1TCPMETEO
         ' Vars not listed, such as AVVIO, return Nothing instead of throwing, so callers must
         ' handle a null result.
         Select Case CType(V.Address.EnumID, VARS_SM1TCP)
-            Case CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_SERIAL_NUMBER, _
-                 CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_FIRMWARE_VERSION, _
-                 CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_TIME, _
-                 CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_TRIGGERTIME, _
-                 CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_REALTIME_PARAMS, _
-                 CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL1, _
-                 CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL2, _
-               CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL3, _
-                 CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL4, _
-                 CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL5, _
-                 CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL6, _
-                 CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_CHANNEL7
+            Case VARS_SM1TCP.VAR_SERIAL_NUMBER, _
+                 VARS_SM1TCP.VAR_FIRMWARE_VERSION, _
+                 VARS_SM1TCP.VAR_DL_TIME, _
+                 VARS_SM1TCP.VAR_DL_TRIGGERTIME, _
+                 VARS_SM1TCP.VAR_REALTIME_PARAMS, _
+                 VARS_SM1TCP.VAR_DL_CHANNEL1, _
+                 VARS_SM1TCP.VAR_DL_CHANNEL2, _
+               VARS_SM1TCP.VAR_DL_CHANNEL3, _
+                 VARS_SM1TCP.VAR_DL_CHANNEL4, _
+                 VARS_SM1TCP.VAR_DL_CHANNEL5, _
+                 VARS_SM1TCP.VAR_DL_CHANNEL6, _
+                 VARS_SM1TCP.VAR_DL_CHANNEL7
                 Ret = V.Read(New System.Collections.ArrayList)
             Case Else
                 Ret = Nothing
@@ -674,9 +674,9 @@ Public Class DeviceSM1TCPMETEO
 
         ' Only DL time, trigger time and AVVIO can be written. Any other var throws.
         Select Case CType(var.Address.EnumID, VARS_SM1TCP)
-            Case CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_TIME, _
-                 CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_DL_TRIGGERTIME, _
-                 CALRAVEL.Smart1.TCP.WrapperLib.CommonSM1TCP.VARS_SM1TCP.VAR_AVVIO
+            Case VARS_SM1TCP.VAR_DL_TIME, _
+                 VARS_SM1TCP.VAR_DL_TRIGGERTIME, _
+                 VARS_SM1TCP.VAR_AVVIO
 
                 TSNR = New CALRAVEL.Smart1.TCP.WrapperLib.Tasks.TaskSM1TCP(TASK_ACTION.WRITE, _
                                            Me._parent.Parent.Driver, _

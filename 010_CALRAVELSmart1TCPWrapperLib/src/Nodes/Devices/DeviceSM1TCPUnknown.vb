@@ -2,7 +2,6 @@ Imports CALRAVEL.Exceptions
 Imports CALRAVEL.Nodes.Devices
 Imports CALRAVEL.Tasks
 Imports CALRAVEL.Nodes.Drivers
-Imports ZabutLegacy.Calcara
 Imports CALRAVEL.Vars
 Imports CALRAVEL.Simulate.Vars
 Imports CALRAVEL.Smart1.TCP.WrapperLib.Tasks

@@ -103,5 +103,11 @@ Public Enum VARS_SM1TCP
     VAR_TIMEOUT_RESET_MIN
 
     VAR_RESET_DEVICE = 2829
+    ' D9019: the SD channel counts, and its 50 datalogger channels (contiguous).
+    VAR_NUM_STANDARD_CHANNELS = 2830
+    VAR_NUM_DIGITAL_CHANNELS
+    VAR_NUM_DL_CHANNELS
+    VAR_DATALOGGER_1 = 3001
+    VAR_DATALOGGER_50 = 3050
 End Enum
 End Namespace
