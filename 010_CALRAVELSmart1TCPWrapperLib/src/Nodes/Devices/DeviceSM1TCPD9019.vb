@@ -535,7 +535,7 @@ Public Class DeviceSM1TCPD9019
                                     ' parsing depends on a current culture that uses a comma as
                                     ' the decimal separator. A record that fails to decode or
                                     ' convert is logged and skipped.
-                                    dl.Enqueue(New DLEntry(g.MyDate, CDbl(g.MISURE.Replace(".", ","))))
+                                    dl.Enqueue(New DLEntry(g.MyDate, Double.Parse(g.MISURE, Globalization.CultureInfo.InvariantCulture)))
                                     If MyBase.Log Then LogWithTimeStamp(FileLog, String.Format("Dato: CHAN_ID={0} TimeStamp={1} Value={2}", g.CHAN_ID, g.MyDate.ToString("dd/MM/yy HH:mm:ss"), g.MISURE))
                                     If g.MyDate > dataMax Then
                                         dataMax = g.MyDate

@@ -672,11 +672,12 @@ Public Class DeviceSM1TCPMETEO
         Dim TSNR As CALRAVEL.Smart1.TCP.WrapperLib.Tasks.TaskSM1TCP
         Dim Ret As ZabutLegacy.Calcara.TaskAsyncResult
 
-        ' Only DL time, trigger time and AVVIO can be written. Any other var throws.
+        ' Only DL time, trigger time, AVVIO and the serial number can be written. Any other var throws.
         Select Case CType(var.Address.EnumID, VARS_SM1TCP)
             Case VARS_SM1TCP.VAR_DL_TIME, _
                  VARS_SM1TCP.VAR_DL_TRIGGERTIME, _
-                 VARS_SM1TCP.VAR_AVVIO
+                 VARS_SM1TCP.VAR_AVVIO, _
+                 VARS_SM1TCP.VAR_SERIAL_NUMBER
 
                 TSNR = New CALRAVEL.Smart1.TCP.WrapperLib.Tasks.TaskSM1TCP(TASK_ACTION.WRITE, _
                                            Me._parent.Parent.Driver, _

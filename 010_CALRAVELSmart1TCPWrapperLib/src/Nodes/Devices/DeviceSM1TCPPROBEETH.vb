@@ -106,7 +106,7 @@ Namespace Nodes.Devices
             Select Case CType([var].Address.EnumID, VARS_SM1TCP)
 
                 Case VARS_SM1TCP.VAR_DL_TIME, VARS_SM1TCP.VAR_DL_TRIGGERTIME,
-                    VARS_SM1TCP.VAR_AVVIO
+                    VARS_SM1TCP.VAR_AVVIO, VARS_SM1TCP.VAR_SERIAL_NUMBER
 
                     task = New Tasks.TaskSM1TCP(CALRAVEL.Tasks.TASK_ACTION.WRITE, _parent.Parent.Driver, Me, [var], args)
                     VarAsyncResult = TaskAdd(task, ZabutLegacy.Calcara.TASK_PRIORITY.NORMAL)

@@ -56,13 +56,13 @@ Namespace Nodes.Devices
     End Function
 
     ''' <summary>
-    ''' Only DL time, trigger time and start can be queued for writing. Any other variable throws
-    ''' before a task is created.
+    ''' Only DL time, trigger time, start and the serial number can be queued for writing. Any other
+    ''' variable throws before a task is created.
     ''' </summary>
     Protected Overrides Function WriteVar(ByVal var As Var, ByVal args As ArrayList) As Zabut.Calcara.TaskAsyncResult
       Dim res As Zabut.Calcara.TaskAsyncResult
       Select Case var.Address.EnumID
-        Case VARS_SM1TCP.VAR_DL_TIME, VARS_SM1TCP.VAR_DL_TRIGGERTIME, VARS_SM1TCP.VAR_AVVIO
+        Case VARS_SM1TCP.VAR_DL_TIME, VARS_SM1TCP.VAR_DL_TRIGGERTIME, VARS_SM1TCP.VAR_AVVIO, VARS_SM1TCP.VAR_SERIAL_NUMBER
           Dim tw As New TaskSM1TCP(TASK_ACTION.TW, _parent.Parent.Driver, Me, var, args)
           res = TaskAdd(tw, Zabut.Calcara.TASK_PRIORITY.TP_HIGH)
         Case Else

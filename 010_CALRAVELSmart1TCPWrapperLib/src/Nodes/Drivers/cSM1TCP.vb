@@ -265,7 +265,7 @@ Public Class cSM1TCP
         MessageSendAndWait = False
         Dim n As Integer = 0
         While n <= mNumRetry
-            CALRAVEL.Globals.GlobalFunctions.LogWithSizeControlTimeCR(FileLog, "Retry: " & n.ToString)
+            If Log Then CALRAVEL.Globals.GlobalFunctions.LogWithSizeControlTimeCR(FileLog, "Retry: " & n.ToString)
             If OpenSocket() = False Then
                 CloseSocket()
                 Return False
@@ -273,7 +273,7 @@ Public Class cSM1TCP
             If Connect() = True Then
                 Try
                     While n <= mNumRetry
-                        CALRAVEL.Globals.GlobalFunctions.LogWithSizeControlTimeCR(FileLog, "Retry: " & n.ToString)
+                        If Log Then CALRAVEL.Globals.GlobalFunctions.LogWithSizeControlTimeCR(FileLog, "Retry: " & n.ToString)
                         MySock.SendTimeout = 500
                         MySock.Send(strInv, strInv.Length, SocketFlags.None)
                         If Log = True Then
@@ -295,7 +295,7 @@ Public Class cSM1TCP
                         Dim dd As Date = Now
                         While (buffercounter < dataRx)
                             Try
-                                CALRAVEL.Globals.GlobalFunctions.LogWithSizeControlTimeCR(FileLog, "buffercounter: " & buffercounter.ToString)
+                                If Log Then CALRAVEL.Globals.GlobalFunctions.LogWithSizeControlTimeCR(FileLog, "buffercounter: " & buffercounter.ToString)
                                 dataToRead = 0
                                 Dim iar As IAsyncResult = Nothing
                                 iar = MySock.BeginReceive(rx, 0, dataRx - buffercounter, SocketFlags.None, Nothing, Nothing)
