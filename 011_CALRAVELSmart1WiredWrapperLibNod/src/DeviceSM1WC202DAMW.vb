@@ -6,6 +6,7 @@ Imports CALRAVEL.Vars
 Imports CALRAVEL.Vars.Internal
 Imports ZabutLegacy
 Imports ZabutLegacy.Calcara
+Imports TaskCommand = CALRAVEL.Tasks.TaskCommand
 Imports CALRAVEL.Nodes.Drivers
 Imports CALRAVEL.Simulate.Vars
 Imports ZabutLegacy.Adranon

@@ -19,9 +19,6 @@ Partial Public Class DeviceSM1WC312
     Inherits DeviceSM1W
 
 
-    Protected _isVersion2_01,
-        _isVersion2_03,
-        _isVersion2_10 As Boolean
 
     Protected Function ReadDLTimeNew(ByVal cmd As TaskCommand, ByRef theDateTime As DateTime) As Boolean
         Dim result As Boolean = True

@@ -7,6 +7,7 @@ Imports ZabutLegacy.My.Resources
 Imports CALRAVEL.Globals
 Imports CALRAVEL.Drivers
 Imports CALRAVEL.Tasks
+Imports TaskCommand = CALRAVEL.Tasks.TaskCommand
 Imports CALRAVEL.DBMs
 Imports CALRAVEL.Exceptions
 Imports CALRAVEL.Protocols
@@ -19,11 +20,6 @@ Imports System.Text
 Partial Public Class DeviceSM1WC312
     Inherits DeviceSM1W
 
-    ''' <summary>
-    ''' Int16 maximum, used as the probe-fault marker. It is compared against the decoded value
-    ''' before scaling.
-    ''' </summary>
-    Protected Const PROBE_FAULT_VALUE_INT16 As Single = 32767
 
 #Region "Protected Subs"
     ''' <summary>

@@ -17,57 +17,6 @@ Imports CALRAVEL.Tasks
 Partial Public Class DeviceSM1WC312
     Inherits DeviceSM1W
 
-#Region " Dichiarazione variabili "
-
-    ''' <summary>
-    ''' These fields are exposed through GetLogVar. Among them, only DeviceBooked, FineDati,
-    ''' DetectSleeping and the two channel fields can be set through SetLogVar.
-    ''' </summary>
-    Protected _tempoLifeMessage As UInt16
-
-    Protected _lastLifeMessage As DateTime
-
-    Protected _deviceBooked As Boolean
-
-    Protected _fineDati As Boolean
-
-
-    Protected _downloadInProgress As Integer
-
-    Protected _calChannel As Byte
-
-
-    Protected _rtChannel As Byte
-
-
-    Protected _hardwareVersion As String
-
-    Protected mFromFile As Boolean
-    Protected mFileName As String
-
-    '2.0.0.28 fix Fusione versione 1.3.3.18 e 2.0.0.24
-
-    Protected _isNewVersion As Boolean
-
-
-    '2.0.0.29 fix Integrazione last version 1.4.0.20 
-
-    '2.0.3.22
-    Protected _isVersion2_01 As Boolean
-
-    '2.0.0.45
-    Protected _isVersion2_03 As Boolean
-
-    '2.0.0.48
-    Protected _isVersion2_10 As Boolean
-
-    '2.0.2.14
-    Protected _detectSleeping As Boolean
-
-    '2.0.7.0
-    Protected _isUSB As Boolean
-
-#End Region
 
 #Region "Proprietà e metodi"
 

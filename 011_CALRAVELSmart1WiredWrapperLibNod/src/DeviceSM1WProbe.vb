@@ -221,7 +221,7 @@ Partial Public Class DeviceSM1WProbe : Inherits DeviceSM1W
         End If
     End Sub
 
-    Public Overrides Sub Init(ByVal TheParent As Devices, ByVal TheVarAddress As VarAddress)
+    Public Overrides Sub Init(ByVal TheParent As CALRAVEL.Nodes.Devices.Devices, ByVal TheVarAddress As VarAddress)
         _deviceType = DEVICE_TYPE.DT_ANALOG
         _deviceModel = DEVICE_MODEL_SM1W.DM_ANALOG_PROBE.ToString
         _enumDeviceModel = DEVICE_MODEL_SM1W.DM_ANALOG_PROBE

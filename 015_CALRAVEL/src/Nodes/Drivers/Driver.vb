@@ -10,6 +10,11 @@ Namespace Nodes.Drivers
         Public Enum WRONG_MESSAGE_TYPE
             WMT_UNDEFINED
             WMT_NO_ETX
+            ''' <summary>Smart1 Wired (011): an empty event (no answer) and a frame without ETX (parser error).</summary>
+            STCP = WMT_UNDEFINED
+            NoAnswer = WMT_UNDEFINED
+            ETX = WMT_NO_ETX
+            ParserError = WMT_NO_ETX
         End Enum
 
         ''' <summary>
