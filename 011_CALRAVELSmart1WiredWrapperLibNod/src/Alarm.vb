@@ -29,6 +29,8 @@ Public Enum AL_DATA_TYPE As Integer
     ''' Value 15, equal to the number of members above it.
     ''' </summary>
     AL_OFFSET_SENSOR_ENUM
+    ''' <summary>NTC thermistor channel, read unsigned by C312 DecodeInt16ToSingle.</summary>
+    SENSOR_TYPE_NTC_THERMISTOR
 End Enum
 
 Public Enum ALARM_FSAD As Byte

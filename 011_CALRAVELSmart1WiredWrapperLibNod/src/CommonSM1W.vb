@@ -53,7 +53,7 @@ Public Class CommonSM1W
     ''' and the top 7 fraction bits, and the last two bytes hold 16 more. Example: {&amp;H80,
     ''' &amp;H40, 0, 0} is 1.5 * 2^1 = 3.0. data1 needs at least 4 bytes.
     ''' </summary>
-    Public Function PicFloattoPC(data1() As Byte) As Single
+    Public Shared Function PicFloattoPC(data1() As Byte) As Single
         Dim SegnoNumero As Integer
         Dim Vdata(3) As Byte
         Dim ris As Single
@@ -93,7 +93,7 @@ Public Class CommonSM1W
     ''' Inverse of PicFloattoPC. result is replaced by a new 4-byte array. Fraction bits beyond 23
     ''' are truncated, not rounded.
     ''' </summary>
-    Public Sub SinglePCtoPicFloat(ByVal data As Single, ByRef result As Byte())
+    Public Shared Sub SinglePCtoPicFloat(ByVal data As Single, ByRef result As Byte())
         Dim Bits As Integer
         Dim risultato As Single
         Dim MantissaBinaria As Single

@@ -45,4 +45,6 @@ Public Enum DEVICE_MODEL_SM1W As Short
     <DriverMetaDevice()> DM_C202MOVE  'fake model for c202
     <DriverMetaDevice()> DM_C312_RADIO_TEST
     <DriverMetaDevice()> DM_C118
+    ''' <summary>C510R2: C202R2 variant whose mA/mV input publishes temperature; no device class of its own.</summary>
+    DM_C510R2
 End Enum

@@ -644,7 +644,7 @@ Public Class DeviceSM1WC116
             TheVarAddress.ID = VARS_SM1W.VAR_SERIAL_NUMBER.ToString
             TheVarAddress.EnumID = VARS_SM1W.VAR_SERIAL_NUMBER
 
-            Dim tmpVarSim As New Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
+            Dim tmpVarSim As New CALRAVEL.Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
             With tmpVarSim
                 .ProtocolConfig.GetValuesFrom(def_proto_short)
                 _vars.Add(tmpVarSim)
@@ -652,7 +652,7 @@ Public Class DeviceSM1WC116
 
             TheVarAddress.ID = VARS_SM1W.VAR_FIRMWARE_VERSION.ToString
             TheVarAddress.EnumID = VARS_SM1W.VAR_FIRMWARE_VERSION
-            tmpVarSim = New Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
+            tmpVarSim = New CALRAVEL.Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
             With tmpVarSim
                 .ProtocolConfig.GetValuesFrom(def_proto_short)
                 _vars.Add(tmpVarSim)
@@ -660,7 +660,7 @@ Public Class DeviceSM1WC116
 
             TheVarAddress.ID = VARS_SM1W.VAR_PRESSURE.ToString
             TheVarAddress.EnumID = VARS_SM1W.VAR_PRESSURE
-            tmpVarSim = New Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
+            tmpVarSim = New CALRAVEL.Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
             With tmpVarSim
                 .ProtocolConfig.GetValuesFrom(def_proto_short)
                 _vars.Add(tmpVarSim)
@@ -668,7 +668,7 @@ Public Class DeviceSM1WC116
 
             TheVarAddress.ID = VARS_SM1W.VAR_CURRENT.ToString
             TheVarAddress.EnumID = VARS_SM1W.VAR_CURRENT
-            tmpVarSim = New Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
+            tmpVarSim = New CALRAVEL.Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
             With tmpVarSim
                 .ProtocolConfig.GetValuesFrom(def_proto_short)
                 _vars.Add(tmpVarSim)
@@ -676,7 +676,7 @@ Public Class DeviceSM1WC116
 
             TheVarAddress.ID = VARS_SM1W.VAR_CALIBRATION_PARAMS.ToString
             TheVarAddress.EnumID = VARS_SM1W.VAR_CALIBRATION_PARAMS
-            tmpVarSim = New Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
+            tmpVarSim = New CALRAVEL.Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
             With tmpVarSim
                 .ProtocolConfig.GetValuesFrom(def_proto_short)
                 _vars.Add(tmpVarSim)
@@ -685,7 +685,7 @@ Public Class DeviceSM1WC116
 
             TheVarAddress.ID = VARS_SM1W.VAR_OUT_PARAMS.ToString
             TheVarAddress.EnumID = VARS_SM1W.VAR_OUT_PARAMS
-            tmpVarSim = New Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
+            tmpVarSim = New CALRAVEL.Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
             With tmpVarSim
                 .ProtocolConfig.GetValuesFrom(def_proto_short)
                 _vars.Add(tmpVarSim)
@@ -694,7 +694,7 @@ Public Class DeviceSM1WC116
 
             TheVarAddress.ID = VARS_SM1W.VAR_C116_SET_PRESSURE_ZERO.ToString
             TheVarAddress.EnumID = VARS_SM1W.VAR_C116_SET_PRESSURE_ZERO
-            tmpVarSim = New Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
+            tmpVarSim = New CALRAVEL.Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
             With tmpVarSim
                 .ProtocolConfig.GetValuesFrom(def_proto_short)
                 _vars.Add(tmpVarSim)
@@ -703,7 +703,7 @@ Public Class DeviceSM1WC116
 
             TheVarAddress.ID = VARS_SM1W.VAR_C116_SET_MIN_CALIBRATION_PRESSURE.ToString
             TheVarAddress.EnumID = VARS_SM1W.VAR_C116_SET_MIN_CALIBRATION_PRESSURE
-            tmpVarSim = New Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
+            tmpVarSim = New CALRAVEL.Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
             With tmpVarSim
                 .ProtocolConfig.GetValuesFrom(def_proto_short)
                 _vars.Add(tmpVarSim)
@@ -712,7 +712,7 @@ Public Class DeviceSM1WC116
 
             TheVarAddress.ID = VARS_SM1W.VAR_C116_SET_MAX_CALIBRATION_PRESSURE.ToString
             TheVarAddress.EnumID = VARS_SM1W.VAR_C116_SET_MAX_CALIBRATION_PRESSURE
-            tmpVarSim = New Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
+            tmpVarSim = New CALRAVEL.Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
             With tmpVarSim
                 .ProtocolConfig.GetValuesFrom(def_proto_short)
                 _vars.Add(tmpVarSim)

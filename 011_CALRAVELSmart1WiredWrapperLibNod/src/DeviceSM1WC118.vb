@@ -158,7 +158,7 @@ Public Class DeviceSM1WC118
                             For i As Integer = 1 To systemInfo.Channels
                                 Dim chset As New C118ChannelSettings
                                 GetChannelSettings(cmd, CByte(i - 1), chset)
-                                If chset.type = CALRAVEL.Smart1.Wired.WrapperLib.Vars.SENSOR_TYPE_C118.NONE Then
+                                If chset.type = SENSOR_TYPE_C118.NO_SENSOR Then
                                     Exit For
                                 Else
                                     chSettings.Add(chset)

@@ -461,18 +461,18 @@ Public Class DeviceSM1WC2024O
 
 
                 'A
-                TheVarAddress.ID = CALRAVEL.Smart1.Wired.WrapperLib.Tasks.VARS_SM1W.VAR_SERIAL_NUMBER.ToString
-                TheVarAddress.EnumID = CInt(CALRAVEL.Smart1.Wired.WrapperLib.Tasks.VARS_SM1W.VAR_SERIAL_NUMBER)
+                TheVarAddress.ID = VARS_SM1W.VAR_SERIAL_NUMBER.ToString
+                TheVarAddress.EnumID = CInt(VARS_SM1W.VAR_SERIAL_NUMBER)
                 MyBase._vars.Add(Me, TheVarAddress).ProtocolConfig.GetValuesFrom(DefaultProtocolConfig)
 
                 'B
-                TheVarAddress.ID = CALRAVEL.Smart1.Wired.WrapperLib.Tasks.VARS_SM1W.VAR_FIRMWARE_VERSION.ToString
-                TheVarAddress.EnumID = CInt(CALRAVEL.Smart1.Wired.WrapperLib.Tasks.VARS_SM1W.VAR_FIRMWARE_VERSION)
+                TheVarAddress.ID = VARS_SM1W.VAR_FIRMWARE_VERSION.ToString
+                TheVarAddress.EnumID = CInt(VARS_SM1W.VAR_FIRMWARE_VERSION)
                 MyBase._vars.Add(Me, TheVarAddress).ProtocolConfig.GetValuesFrom(DefaultProtocolConfig)
 
                 'C
-                TheVarAddress.ID = CALRAVEL.Smart1.Wired.WrapperLib.Tasks.VARS_SM1W.VAR_RELE_1.ToString
-                TheVarAddress.EnumID = CInt(CALRAVEL.Smart1.Wired.WrapperLib.Tasks.VARS_SM1W.VAR_RELE_1)
+                TheVarAddress.ID = VARS_SM1W.VAR_RELE_1.ToString
+                TheVarAddress.EnumID = CInt(VARS_SM1W.VAR_RELE_1)
                 Dim C As Var = MyBase._vars.Add(Me, TheVarAddress)
                 C.ProtocolConfig.GetValuesFrom(DefaultProtocolConfig)
 
@@ -481,40 +481,40 @@ Public Class DeviceSM1WC2024O
                 CType(C, CALRAVEL.Vars.Internal.iVarToDriver).SetVarValueBehaviour(CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.CHANGE_REASON)
 
                 'D
-                TheVarAddress.ID = CALRAVEL.Smart1.Wired.WrapperLib.Tasks.VARS_SM1W.VAR_RELE_2.ToString
-                TheVarAddress.EnumID = CInt(CALRAVEL.Smart1.Wired.WrapperLib.Tasks.VARS_SM1W.VAR_RELE_2)
+                TheVarAddress.ID = VARS_SM1W.VAR_RELE_2.ToString
+                TheVarAddress.EnumID = CInt(VARS_SM1W.VAR_RELE_2)
                 Dim D As Var = MyBase._vars.Add(Me, TheVarAddress)
                 D.ProtocolConfig.GetValuesFrom(DefaultProtocolConfig)
 
                 CType(D, CALRAVEL.Vars.Internal.iVarToDriver).SetVarValueBehaviour(CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.CHANGE_REASON)
 
                 'E
-                TheVarAddress.ID = CALRAVEL.Smart1.Wired.WrapperLib.Tasks.VARS_SM1W.VAR_RELE_3.ToString
-                TheVarAddress.EnumID = CInt(CALRAVEL.Smart1.Wired.WrapperLib.Tasks.VARS_SM1W.VAR_RELE_3)
+                TheVarAddress.ID = VARS_SM1W.VAR_RELE_3.ToString
+                TheVarAddress.EnumID = CInt(VARS_SM1W.VAR_RELE_3)
                 Dim E As Var = MyBase._vars.Add(Me, TheVarAddress)
                 E.ProtocolConfig.GetValuesFrom(DefaultProtocolConfig)
 
                 CType(E, CALRAVEL.Vars.Internal.iVarToDriver).SetVarValueBehaviour(CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.CHANGE_REASON)
 
                 'F
-                TheVarAddress.ID = CALRAVEL.Smart1.Wired.WrapperLib.Tasks.VARS_SM1W.VAR_RELE_4.ToString
-                TheVarAddress.EnumID = CInt(CALRAVEL.Smart1.Wired.WrapperLib.Tasks.VARS_SM1W.VAR_RELE_4)
+                TheVarAddress.ID = VARS_SM1W.VAR_RELE_4.ToString
+                TheVarAddress.EnumID = CInt(VARS_SM1W.VAR_RELE_4)
                 Dim F As Var = MyBase._vars.Add(Me, TheVarAddress)
                 F.ProtocolConfig.GetValuesFrom(DefaultProtocolConfig)
 
                 CType(F, CALRAVEL.Vars.Internal.iVarToDriver).SetVarValueBehaviour(CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.CHANGE_REASON)
 
                 'G 
-                TheVarAddress.ID = CALRAVEL.Smart1.Wired.WrapperLib.Tasks.VARS_SM1W.VAR_OUT_PARAMS.ToString
-                TheVarAddress.EnumID = CInt(CALRAVEL.Smart1.Wired.WrapperLib.Tasks.VARS_SM1W.VAR_OUT_PARAMS)
+                TheVarAddress.ID = VARS_SM1W.VAR_OUT_PARAMS.ToString
+                TheVarAddress.EnumID = CInt(VARS_SM1W.VAR_OUT_PARAMS)
                 Dim G As Var = MyBase._vars.Add(Me, TheVarAddress)
                 G.ProtocolConfig.GetValuesFrom(DefaultProtocolConfig)
 
                 CType(G, CALRAVEL.Vars.Internal.iVarToDriver).SetVarValueBehaviour(CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.CHANGE_REASON)
 
                 'H 
-                TheVarAddress.ID = CALRAVEL.Smart1.Wired.WrapperLib.Tasks.VARS_SM1W.VAR_ADDRESS.ToString
-                TheVarAddress.EnumID = CInt(CALRAVEL.Smart1.Wired.WrapperLib.Tasks.VARS_SM1W.VAR_ADDRESS)
+                TheVarAddress.ID = VARS_SM1W.VAR_ADDRESS.ToString
+                TheVarAddress.EnumID = CInt(VARS_SM1W.VAR_ADDRESS)
                 Dim H As Var = MyBase._vars.Add(Me, TheVarAddress)
                 H.ProtocolConfig.GetValuesFrom(DefaultProtocolConfig)
 

@@ -99,20 +99,20 @@ Public Class DeviceSM1WC306
         If TheVarAddress.NetConfig.Simulating Then
             VC.DataloggerSupported = False
             TheVarAddress.VarConfig = (VC)
-            Dim v_simulate As Simulate.Vars.SimVarAnalog = Nothing
+            Dim v_simulate As CALRAVEL.Simulate.Vars.SimVarAnalog = Nothing
             TheVarAddress.ID = VARS_SM1W.VAR_SERIAL_NUMBER.ToString()
             TheVarAddress.EnumID = VARS_SM1W.VAR_SERIAL_NUMBER
-            v_simulate = New Simulate.Vars.SimVarAnalog(Me, (TheVarAddress))
+            v_simulate = New CALRAVEL.Simulate.Vars.SimVarAnalog(Me, (TheVarAddress))
             v_simulate.ProtocolConfig.GetValuesFrom((PC))
             _vars.Add((v_simulate))
             TheVarAddress.ID = VARS_SM1W.VAR_FIRMWARE_VERSION.ToString()
             TheVarAddress.EnumID = VARS_SM1W.VAR_FIRMWARE_VERSION
-            v_simulate = New Simulate.Vars.SimVarAnalog(Me, (TheVarAddress))
+            v_simulate = New CALRAVEL.Simulate.Vars.SimVarAnalog(Me, (TheVarAddress))
             v_simulate.ProtocolConfig.GetValuesFrom((PC))
             _vars.Add((v_simulate))
             TheVarAddress.ID = VARS_SM1W.VAR_CALIBRATION_PARAMS.ToString()
             TheVarAddress.EnumID = VARS_SM1W.VAR_CALIBRATION_PARAMS
-            v_simulate = New Simulate.Vars.SimVarAnalog(Me, (TheVarAddress))
+            v_simulate = New CALRAVEL.Simulate.Vars.SimVarAnalog(Me, (TheVarAddress))
             v_simulate.ProtocolConfig.GetValuesFrom((PC))
             _vars.Add((v_simulate))
             CType(v_simulate, CALRAVEL.Vars.Internal.iVarToDriver).SetVarValueBehaviour((CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.PERMANENT_VALUE))

@@ -244,7 +244,7 @@ Partial Public Class DeviceSM1WC312
             ReadStatus(cmd, status)
             _status = status
 
-            If status.status_mode = SystemStatus.STATUS_MODE.STATUS_DOWNLOAD Then
+            If status.status_mode = STATUS_MODE.STATUS_DOWNLOAD Then
                 Throw New Exception("Start mission command failed")
             End If
 
@@ -265,7 +265,7 @@ Partial Public Class DeviceSM1WC312
             _status = status
 
             ' After stop, the device must report download mode.
-            If status.status_mode <> SystemStatus.STATUS_MODE.STATUS_DOWNLOAD Then
+            If status.status_mode <> STATUS_MODE.STATUS_DOWNLOAD Then
                 Throw New Exception("Stop mission command failed")
             End If
 

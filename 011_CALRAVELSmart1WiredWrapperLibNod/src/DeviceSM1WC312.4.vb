@@ -287,14 +287,14 @@ Partial Public Class DeviceSM1WC312
                     Dim b As New StruttureDati.Datalogger.DLBlock(Time0, triggerTime)
                     b.Enqueue(New StruttureDati.Datalogger.DLEntry(se.Time, se.Value))
                     If i = 0 Then
-                        Dim v1 As Var = _vars.ItemFromID(Vars.ID.T0)
+                        Dim v1 As Var = _vars.ItemFromID(CALRAVEL.Vars.ID.T0)
                         CType(v1, Vars.Internal.iVarToDriver).EnqueueDataLoggerBlock(b)
                         SetVarValueByNetRequestExByForce(v1, v1.Value)
                     Else
                         ' Sample 0 goes to T0 and sample i to ADV1 + (i - 1). The IDs from ADV1 on
                         ' must be consecutive, one per channel. Each sample is its own block
                         ' starting at Time0.
-                        Dim v As Var = _vars.ItemFromID(Vars.ID.ADV1 + (i - 1))
+                        Dim v As Var = _vars.ItemFromID(CALRAVEL.Vars.ID.ADV1 + (i - 1))
                         CType(v, Vars.Internal.iVarToDriver).EnqueueDataLoggerBlock(b)
                         SetVarValueByNetRequestExByForce(v, v.Value)
                     End If
@@ -304,13 +304,13 @@ Partial Public Class DeviceSM1WC312
             ' packet time stamp rather than a sample time.
             Dim bat_block As New StruttureDati.Datalogger.DLBlock(time_stamp, triggerTime)
             bat_block.Enqueue(New StruttureDati.Datalogger.DLEntry(time_stamp, battery_level))
-            Dim v1b As Var = _vars.ItemFromID(Vars.ID.BATTERY_LEVEL)
+            Dim v1b As Var = _vars.ItemFromID(CALRAVEL.Vars.ID.BATTERY_LEVEL)
             CType(v1b, Vars.Internal.iVarToDriver).EnqueueDataLoggerBlock(bat_block)
             SetVarValueByNetRequestExByForce(v1b, v1b.Value)
 
             Dim radio_block As New StruttureDati.Datalogger.DLBlock(time_stamp, triggerTime)
             radio_block.Enqueue(New StruttureDati.Datalogger.DLEntry(time_stamp, radio_signal))
-            Dim v1c As Var = _vars.ItemFromID(Vars.ID.RADIO_SIGNAL)
+            Dim v1c As Var = _vars.ItemFromID(CALRAVEL.Vars.ID.RADIO_SIGNAL)
             CType(v1c, Vars.Internal.iVarToDriver).EnqueueDataLoggerBlock(radio_block)
             SetVarValueByNetRequestExByForce(v1c, v1c.Value)
 
@@ -417,7 +417,7 @@ Partial Public Class DeviceSM1WC312
             Try
                 ' Unlike the 203 path there is no T0 slot, so sample i maps to ADV1 + i. A failed
                 ' lookup skips only this sample, and later samples use the rebuilt _vars.
-                v = _vars.ItemFromID(Vars.ID.ADV1 + i)
+                v = _vars.ItemFromID(CALRAVEL.Vars.ID.ADV1 + i)
             Catch ex As Exception
                 If Log() Then
                     Dim str As String = "Eccezione EnqueueSamples209: " & ex.Message & "; " & ex.StackTrace

@@ -90,9 +90,9 @@ Partial Public Class DeviceSM1WC312
                             dBatt.Enqueue(New DLEntry(LastTimeAcc, CSng(AccX)))
                             dX.Enqueue(New DLEntry(LastTimeAcc, CSng(AccY)))
                             dY.Enqueue(New DLEntry(LastTimeAcc, CSng(AccZ)))
-                            Dim v As Vars.Var = _vars.ItemFromID(CALRAVEL.Vars.VARS_PRITAVIK.VAR_G_X) 'accelerometro x
-                            Dim v1 As Vars.Var = _vars.ItemFromID(CALRAVEL.Vars.VARS_PRITAVIK.VAR_G_Y) 'accelerometro y
-                            Dim v2 As Vars.Var = _vars.ItemFromID(CALRAVEL.Vars.VARS_PRITAVIK.VAR_G_Z) 'accelerometro z
+                            Dim v As Vars.Var = _vars.ItemFromID(VARS_PRITAVIK.VAR_G_X) 'accelerometro x
+                            Dim v1 As Vars.Var = _vars.ItemFromID(VARS_PRITAVIK.VAR_G_Y) 'accelerometro y
+                            Dim v2 As Vars.Var = _vars.ItemFromID(VARS_PRITAVIK.VAR_G_Z) 'accelerometro z
                             v.EnqueueDataLoggerBlock(dBatt)
                             v1.EnqueueDataLoggerBlock(dX)
                             v2.EnqueueDataLoggerBlock(dY)
@@ -100,8 +100,8 @@ Partial Public Class DeviceSM1WC312
                             Me.SetVarValueByNetRequestExByForce(v1, v1.Value)
                             Me.SetVarValueByNetRequestExByForce(v2, v2.Value)
                         ElseIf s(nTrigDts).SensorType = SENSOR_TYPE_C312.ST_OXYGEN Then
-                            Dim v As Vars.Var = _vars.ItemFromID(CALRAVEL.Vars.VARS_PRITAVIK.VAR_OXYGEN_PPB)
-                            Dim v1 As Vars.Var = _vars.ItemFromID(CALRAVEL.Vars.VARS_PRITAVIK.VAR_OXYGEN_PPM)
+                            Dim v As Vars.Var = _vars.ItemFromID(VARS_PRITAVIK.VAR_OXYGEN_PPB)
+                            Dim v1 As Vars.Var = _vars.ItemFromID(VARS_PRITAVIK.VAR_OXYGEN_PPM)
                             ' For oxygen, Data0 goes to VAR_OXYGEN_PPB and Data1 to
                             ' VAR_OXYGEN_PPM.
                             v.EnqueueDataLoggerBlock(dBatt)
@@ -112,11 +112,11 @@ Partial Public Class DeviceSM1WC312
                             ' Routing for other sensor types: Data0 goes to VAR_BATT,
                             ' BattLevel to VAR_DL, and Data2 to VAR_FREQ_LOFF. Data1 goes to
                             ' VAR_TEMPERATURE only for SHT71 and DS18.
-                            _vars.ItemFromID(CALRAVEL.Vars.VARS_PRITAVIK.VAR_BATT).EnqueueDataLoggerBlock(dBatt)
-                            _vars.ItemFromID(CALRAVEL.Vars.VARS_SM1W.VAR_DL).EnqueueDataLoggerBlock(dY)
-                            _vars.ItemFromID(CALRAVEL.Vars.VARS_SM1W.VAR_FREQ_LOFF).EnqueueDataLoggerBlock(dZ)
+                            _vars.ItemFromID(VARS_PRITAVIK.VAR_BATT).EnqueueDataLoggerBlock(dBatt)
+                            _vars.ItemFromID(VARS_SM1W.VAR_DL).EnqueueDataLoggerBlock(dY)
+                            _vars.ItemFromID(VARS_SM1W.VAR_FREQ_LOFF).EnqueueDataLoggerBlock(dZ)
                             If s(nTrigDts).SensorType = SENSOR_TYPE_C312.ST_SHT71 Or s(nTrigDts).SensorType = SENSOR_TYPE_C312.ST_DS18 Then
-                                _vars.ItemFromID(CALRAVEL.Vars.VARS_SM1W.VAR_TEMPERATURE).EnqueueDataLoggerBlock(dX)
+                                _vars.ItemFromID(VARS_SM1W.VAR_TEMPERATURE).EnqueueDataLoggerBlock(dX)
                             End If
                             Select Case s(nTrigDts).SensorType
                                 Case SENSOR_TYPE_C312.ST_SHT71, SENSOR_TYPE_C312.ST_DS18
@@ -178,9 +178,9 @@ Partial Public Class DeviceSM1WC312
                 dBatt.Enqueue(New DLEntry(LastTimeAcc, CSng(AccX)))
                 dX.Enqueue(New DLEntry(LastTimeAcc, CSng(AccY)))
                 dY.Enqueue(New DLEntry(LastTimeAcc, CSng(AccZ)))
-                Dim v As Vars.Var = _vars.ItemFromID(CALRAVEL.Vars.VARS_PRITAVIK.VAR_G_X) 'accelerometro x
-                Dim v1 As Vars.Var = _vars.ItemFromID(CALRAVEL.Vars.VARS_PRITAVIK.VAR_G_Y) 'accelerometro y
-                Dim v2 As Vars.Var = _vars.ItemFromID(CALRAVEL.Vars.VARS_PRITAVIK.VAR_G_Z) 'accelerometro z
+                Dim v As Vars.Var = _vars.ItemFromID(VARS_PRITAVIK.VAR_G_X) 'accelerometro x
+                Dim v1 As Vars.Var = _vars.ItemFromID(VARS_PRITAVIK.VAR_G_Y) 'accelerometro y
+                Dim v2 As Vars.Var = _vars.ItemFromID(VARS_PRITAVIK.VAR_G_Z) 'accelerometro z
                 v.EnqueueDataLoggerBlock(dBatt)
                 v1.EnqueueDataLoggerBlock(dX)
                 v2.EnqueueDataLoggerBlock(dY)
@@ -188,18 +188,18 @@ Partial Public Class DeviceSM1WC312
                 Me.SetVarValueByNetRequestExByForce(v1, v1.Value)
                 Me.SetVarValueByNetRequestExByForce(v2, v2.Value)
             ElseIf s(s.Count - 1).SensorType = SENSOR_TYPE_C312.ST_OXYGEN Then
-                Dim v As Vars.Var = _vars.ItemFromID(CALRAVEL.Vars.VARS_PRITAVIK.VAR_OXYGEN_PPB)
-                Dim v1 As Vars.Var = _vars.ItemFromID(CALRAVEL.Vars.VARS_PRITAVIK.VAR_OXYGEN_PPM)
+                Dim v As Vars.Var = _vars.ItemFromID(VARS_PRITAVIK.VAR_OXYGEN_PPB)
+                Dim v1 As Vars.Var = _vars.ItemFromID(VARS_PRITAVIK.VAR_OXYGEN_PPM)
                 v.EnqueueDataLoggerBlock(dBatt)
                 v1.EnqueueDataLoggerBlock(dX)
                 Me.SetVarValueByNetRequestExByForce(v, v.Value)
                 Me.SetVarValueByNetRequestExByForce(v1, v1.Value)
             Else
-                _vars.ItemFromID(CALRAVEL.Vars.VARS_PRITAVIK.VAR_BATT).EnqueueDataLoggerBlock(dBatt)
-                _vars.ItemFromID(CALRAVEL.Vars.VARS_SM1W.VAR_DL).EnqueueDataLoggerBlock(dY)
-                _vars.ItemFromID(CALRAVEL.Vars.VARS_SM1W.VAR_FREQ_LOFF).EnqueueDataLoggerBlock(dZ)
+                _vars.ItemFromID(VARS_PRITAVIK.VAR_BATT).EnqueueDataLoggerBlock(dBatt)
+                _vars.ItemFromID(VARS_SM1W.VAR_DL).EnqueueDataLoggerBlock(dY)
+                _vars.ItemFromID(VARS_SM1W.VAR_FREQ_LOFF).EnqueueDataLoggerBlock(dZ)
                 If s(s.Count - 1).SensorType = SENSOR_TYPE_C312.ST_SHT71 Or s(s.Count - 1).SensorType = SENSOR_TYPE_C312.ST_DS18 Then
-                    _vars.ItemFromID(CALRAVEL.Vars.VARS_SM1W.VAR_TEMPERATURE).EnqueueDataLoggerBlock(dX)
+                    _vars.ItemFromID(VARS_SM1W.VAR_TEMPERATURE).EnqueueDataLoggerBlock(dX)
                 End If
                 Select Case s(s.Count - 1).SensorType
                     Case SENSOR_TYPE_C312.ST_SHT71, SENSOR_TYPE_C312.ST_DS18
@@ -262,9 +262,9 @@ Partial Public Class DeviceSM1WC312
                 dBatt.Enqueue(New DLEntry(s(0).TimeStamp, CSng(AccX)))
                 dX.Enqueue(New DLEntry(s(0).TimeStamp, CSng(AccY)))
                 dY.Enqueue(New DLEntry(s(0).TimeStamp, CSng(AccZ)))
-                Dim v As Vars.Var = _vars.ItemFromID(CALRAVEL.Vars.VARS_PRITAVIK.VAR_G_X) 'accelerometro x
-                Dim v1 As Vars.Var = _vars.ItemFromID(CALRAVEL.Vars.VARS_PRITAVIK.VAR_G_Y) 'accelerometro y
-                Dim v2 As Vars.Var = _vars.ItemFromID(CALRAVEL.Vars.VARS_PRITAVIK.VAR_G_Z) 'accelerometro z
+                Dim v As Vars.Var = _vars.ItemFromID(VARS_PRITAVIK.VAR_G_X) 'accelerometro x
+                Dim v1 As Vars.Var = _vars.ItemFromID(VARS_PRITAVIK.VAR_G_Y) 'accelerometro y
+                Dim v2 As Vars.Var = _vars.ItemFromID(VARS_PRITAVIK.VAR_G_Z) 'accelerometro z
                 v.EnqueueDataLoggerBlock(dBatt)
                 v1.EnqueueDataLoggerBlock(dX)
                 v2.EnqueueDataLoggerBlock(dY)
@@ -275,18 +275,18 @@ Partial Public Class DeviceSM1WC312
                 ' Oxygen is detected from the last sample, while the temperature and channel
                 ' checks below look at the first one.
                 If s(s.Count - 1).SensorType = SENSOR_TYPE_C312.ST_OXYGEN Then
-                    Dim v As Vars.Var = _vars.ItemFromID(CALRAVEL.Vars.VARS_PRITAVIK.VAR_OXYGEN_PPB)
-                    Dim v1 As Vars.Var = _vars.ItemFromID(CALRAVEL.Vars.VARS_PRITAVIK.VAR_OXYGEN_PPM)
+                    Dim v As Vars.Var = _vars.ItemFromID(VARS_PRITAVIK.VAR_OXYGEN_PPB)
+                    Dim v1 As Vars.Var = _vars.ItemFromID(VARS_PRITAVIK.VAR_OXYGEN_PPM)
                     v.EnqueueDataLoggerBlock(dBatt)
                     v1.EnqueueDataLoggerBlock(dX)
                     Me.SetVarValueByNetRequestExByForce(v, v.Value)
                     Me.SetVarValueByNetRequestExByForce(v1, v1.Value)
                 Else
-                    _vars.ItemFromID(CALRAVEL.Vars.VARS_PRITAVIK.VAR_BATT).EnqueueDataLoggerBlock(dBatt)
-                    _vars.ItemFromID(CALRAVEL.Vars.VARS_SM1W.VAR_DL).EnqueueDataLoggerBlock(dY)
-                    _vars.ItemFromID(CALRAVEL.Vars.VARS_SM1W.VAR_FREQ_LOFF).EnqueueDataLoggerBlock(dZ)
+                    _vars.ItemFromID(VARS_PRITAVIK.VAR_BATT).EnqueueDataLoggerBlock(dBatt)
+                    _vars.ItemFromID(VARS_SM1W.VAR_DL).EnqueueDataLoggerBlock(dY)
+                    _vars.ItemFromID(VARS_SM1W.VAR_FREQ_LOFF).EnqueueDataLoggerBlock(dZ)
                     If (s(0).SensorType = SENSOR_TYPE_C312.ST_SHT71 Or s(0).SensorType = SENSOR_TYPE_C312.ST_DS18) Then
-                        _vars.ItemFromID(CALRAVEL.Vars.VARS_SM1W.VAR_TEMPERATURE).EnqueueDataLoggerBlock(dX)
+                        _vars.ItemFromID(VARS_SM1W.VAR_TEMPERATURE).EnqueueDataLoggerBlock(dX)
                     End If
                     Select Case s(0).SensorType 'PRENDO IL PRIMO PERCHE' LO USO SOLO PER CAPIRE CHE TIPO DI SENSORE E'
                         Case SENSOR_TYPE_C312.ST_SHT71, SENSOR_TYPE_C312.ST_DS18
@@ -312,10 +312,10 @@ Partial Public Class DeviceSM1WC312
             Me.SetVarValueByNetRequestExByForce(v, v.Value)
         Next
         Dim v1 As Vars.Var
-        v1 = _vars.ItemFromID(CALRAVEL.Vars.VARS_SM1W.VAR_CH_DETAILS)
+        v1 = _vars.ItemFromID(VARS_SM1W.VAR_CH_DETAILS)
         Me.SetVarValueByNetRequestExByForce(v1, v1.Value)
         Dim v2 As Vars.Var
-        v2 = _vars.ItemFromID(CALRAVEL.Vars.VARS_SM1W.VAR_FREQ_LOFF)
+        v2 = _vars.ItemFromID(VARS_SM1W.VAR_FREQ_LOFF)
         Me.SetVarValueByNetRequestExByForce(v2, v2.Value)
     End Sub
     Protected Sub ReadChannelInfo(ByVal cmd As CALRAVEL.Tasks.TaskCommand, ByRef _chInfo As ChannelInfo)

@@ -65,6 +65,11 @@ Public Class DeviceSM1WC825
         INPUT_CALIBRATION_RESISTANCE_3_WIRE = 252
         INPUT_CALIBRATION_RESISTANCE_4_WIRE = 253
         INPUT_CALIBRATION_MV = 254
+
+        DIGITAL = 12
+        INPUT_MV_LC = 13
+        INPUT_V = 14
+        INPUT_V_LC = 15
     End Enum
 
     <Serializable>
@@ -279,7 +284,7 @@ Public Class DeviceSM1WC825
                                  eInputType.INPUT_NTC, eInputType.INPUT_PTC
                                 SetVarValueByNetRequestEx(VARS_SM1W.VAR_ANALOG_INPUT, rt.Temperature)
                             Case eInputType.INPUT_MA, eInputType.INPUT_MV
-                                If Me.EnumDeviceModel = DEVICE_MODEL_SM1W.DM_C85 Then
+                                If Me.EnumDeviceModel = DEVICE_MODEL_SM1W.DM_C825 Then
                                     SetVarValueByNetRequestEx(VARS_SM1W.VAR_ANALOG_INPUT, rt.Temperature)
                                 Else
                                     SetVarValueByNetRequestEx(VARS_SM1W.VAR_ANALOG_INPUT, rt.millivolt)

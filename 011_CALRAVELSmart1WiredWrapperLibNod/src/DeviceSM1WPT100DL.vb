@@ -722,21 +722,21 @@ Public Class DeviceSM1WPT100DL
             TheVarAddress.VarConfig = varConfig
             TheVarAddress.ID = VARS_SM1W.VAR_SERIAL_NUMBER.ToString
             TheVarAddress.EnumID = VARS_SM1W.VAR_SERIAL_NUMBER
-            Dim sv = New Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
+            Dim sv = New CALRAVEL.Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
             sv.ProtocolConfig.GetValuesFrom(pc)
             _vars.Add(sv)
 
             ' variabili stringa firmware produttore (non responsive) -------------------------------------------------
             TheVarAddress.ID = VARS_SM1W.VAR_FIRMWARE_VERSION.ToString
             TheVarAddress.EnumID = VARS_SM1W.VAR_FIRMWARE_VERSION
-            sv = New Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
+            sv = New CALRAVEL.Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
             sv.ProtocolConfig.GetValuesFrom(pc)
             _vars.Add(sv)
 
             ' Parametri mean interval  --------------------------------------------------------------------------------------
             TheVarAddress.ID = VARS_SM1W.VAR_MEAN_INTERVAL_SECS.ToString
             TheVarAddress.EnumID = VARS_SM1W.VAR_MEAN_INTERVAL_SECS
-            sv = New Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
+            sv = New CALRAVEL.Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
             sv.ProtocolConfig.GetValuesFrom(pc)
             _vars.Add(sv)
             CType(sv, iVarToDriver).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VALUE_NOT_REFRESHABLE)
@@ -744,7 +744,7 @@ Public Class DeviceSM1WPT100DL
             'variabili temperatura o generale -------------------------------------------------------------------------------
             TheVarAddress.ID = VARS_SM1W.VAR_DL_TIME.ToString
             TheVarAddress.EnumID = VARS_SM1W.VAR_DL_TIME
-            sv = New Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
+            sv = New CALRAVEL.Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
             sv.ProtocolConfig.GetValuesFrom(pc)
             _vars.Add(sv)
             CType(sv, iVarToDriver).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VALUE_NOT_REFRESHABLE)
@@ -752,14 +752,14 @@ Public Class DeviceSM1WPT100DL
             ' variabili temperatura o generale
             TheVarAddress.ID = VARS_SM1W.VAR_DL_TRIGGERTIME.ToString
             TheVarAddress.EnumID = VARS_SM1W.VAR_DL_TRIGGERTIME
-            sv = New Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
+            sv = New CALRAVEL.Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
             sv.ProtocolConfig.GetValuesFrom(pc)
             _vars.Add(sv)
 
             ' variabili di controllo ------------------------------------------------------------------------------------------------------------
             TheVarAddress.ID = VARS_SM1W.VAR_DL_ROLLOVER.ToString
             TheVarAddress.EnumID = VARS_SM1W.VAR_DL_ROLLOVER
-            sv = New Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
+            sv = New CALRAVEL.Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
             sv.ProtocolConfig.GetValuesFrom(pc)
             _vars.Add(sv)
             SetVarValueByNetRequestEx(sv, False)
@@ -767,21 +767,21 @@ Public Class DeviceSM1WPT100DL
             ' rollover count
             TheVarAddress.ID = VARS_SM1W.VAR_DL_ROLLOVERCOUNT.ToString
             TheVarAddress.EnumID = VARS_SM1W.VAR_DL_ROLLOVERCOUNT
-            sv = New Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
+            sv = New CALRAVEL.Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
             sv.ProtocolConfig.GetValuesFrom(pc)
             _vars.Add(sv)
 
             ' indirizzo ultimo EEPROM scritto
             TheVarAddress.ID = VARS_SM1W.VAR_DL_EEPROM_LASTADDR.ToString
             TheVarAddress.EnumID = VARS_SM1W.VAR_DL_EEPROM_LASTADDR
-            sv = New Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
+            sv = New CALRAVEL.Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
             sv.ProtocolConfig.GetValuesFrom(pc)
             _vars.Add(sv)
 
             ' Lettura EEPROM buffer ----------------------------------------------------------------------------
             TheVarAddress.ID = VARS_SM1W.VAR_DL_EEPROM.ToString
             TheVarAddress.EnumID = VARS_SM1W.VAR_DL_EEPROM
-            sv = New Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
+            sv = New CALRAVEL.Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
             sv.ProtocolConfig.GetValuesFrom(lpc)
             _vars.Add(sv)
 
@@ -790,7 +790,7 @@ Public Class DeviceSM1WPT100DL
             TheVarAddress.VarConfig = varConfig
             TheVarAddress.ID = VARS_SM1W.VAR_TEMPERATURE.ToString
             TheVarAddress.EnumID = VARS_SM1W.VAR_TEMPERATURE
-            sv = New Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
+            sv = New CALRAVEL.Simulate.Vars.SimVarAnalog(Me, TheVarAddress)
             sv.ProtocolConfig.GetValuesFrom(pc)
             _vars.Add(sv)
 

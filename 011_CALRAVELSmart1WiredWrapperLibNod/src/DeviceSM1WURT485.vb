@@ -1303,7 +1303,7 @@ qua:
 
         MyBase._deviceType = CALRAVEL.Nodes.Devices.DEVICE_TYPE.NW_036
         MyBase._deviceModel = ModelName
-        MyBase._enumDeviceModel = DEVICE_MODEL.DM_SM1W_URT485
+        MyBase._enumDeviceModel = DEVICE_MODEL_SM1W.DM_URT485
         MyBase._deviceOrigin = OriginName
 
 

@@ -121,7 +121,7 @@ Public Class DeviceSM1WURTDL
                     VARS_SM1W.VAR_URT_TEMPERATURE,
                     VARS_SM1W.VAR_URT_RELATIVE_HUMIDITY,
                     VARS_SM1W.VAR_URT_DEWPOINT,
-                    VARS_SM1W.VAR_URT_HEATER_STATUS
+                    VARS_SM1W.VAR_URT_HEATHER_STATUS
                 Dim t As New TaskSM1W(TASK_ACTION.READ, _parent.Parent.Driver, Me, var, args)
                 Return MyBase.TaskAdd(t, ZabutLegacy.Calcara.TASK_PRIORITY.TASK_NORMAL)
 
@@ -159,7 +159,7 @@ Public Class DeviceSM1WURTDL
                     Case VARS_SM1W.VAR_URT_TEMPERATURE,
                             VARS_SM1W.VAR_URT_RELATIVE_HUMIDITY,
                             VARS_SM1W.VAR_URT_DEWPOINT,
-                            VARS_SM1W.VAR_URT_HEATER_STATUS
+                            VARS_SM1W.VAR_URT_HEATHER_STATUS
                         Dim temperature As Single
                         Dim relativeHumidity As Single
                         Dim dewPoint As Single
@@ -170,7 +170,7 @@ Public Class DeviceSM1WURTDL
                         MyBase.SetVarValueByNetRequestEx(VARS_SM1W.VAR_URT_TEMPERATURE, temperature)
                         MyBase.SetVarValueByNetRequestEx(VARS_SM1W.VAR_URT_RELATIVE_HUMIDITY, relativeHumidity)
                         MyBase.SetVarValueByNetRequestEx(VARS_SM1W.VAR_URT_DEWPOINT, dewPoint)
-                        MyBase.SetVarValueByNetRequestEx(VARS_SM1W.VAR_URT_HEATER_STATUS, heatherStatus)
+                        MyBase.SetVarValueByNetRequestEx(VARS_SM1W.VAR_URT_HEATHER_STATUS, heatherStatus)
                         Exit Sub
 
                     Case Else

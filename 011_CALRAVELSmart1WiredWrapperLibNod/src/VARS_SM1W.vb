@@ -157,4 +157,11 @@ Public Enum VARS_SM1W
     VAR_DL_CHANNEL18
     VAR_DL_CHANNEL19
     VAR_DL_CHANNEL20
+    ''' <summary>C312 accelerometer Y/Z datalogger vars and CRF channel-1 subvariables.</summary>
+    VAR_DL
+    VAR_FREQ_LOFF
+    VAR_DL_CHANNEL1_SUBVAR_DATE
+    VAR_DL_CHANNEL1_SUBVAR_CARDNUMBER
+    VAR_DL_CHANNEL1_SUBVAR_RFNUM
+    VAR_CH_DETAILS
 End Enum

@@ -73,7 +73,7 @@ Namespace Vars
         ''' These three pass through to _datalogger. It exists only when
         ''' VarConfig.DataloggerSupported was true at construction; otherwise it is Nothing.
         ''' </summary>
-        Protected Property DLLastStartLoggingDateTime As Date
+        Protected Property DLLastStartLoggingDateTime As Date Implements iVarToDriver.DLLastStartLoggingDateTime
             Get
                 Return _datalogger.LastStartLoggingDateTime
             End Get
@@ -81,7 +81,7 @@ Namespace Vars
                 _datalogger.LastStartLoggingDateTime = value
             End Set
         End Property
-        Protected Property DLLastEEPROMIndex As Integer
+        Protected Property DLLastEEPROMIndex As Integer Implements iVarToDriver.DLLastEEPROMIndex
             Get
                 Return _datalogger.LastEEPROMIndex
             End Get
@@ -89,7 +89,7 @@ Namespace Vars
                 _datalogger.LastEEPROMIndex = value
             End Set
         End Property
-        Protected Property DLLastNextEventTime As String
+        Protected Property DLLastNextEventTime As String Implements iVarToDriver.DLLastNextEventTime
             Get
                 Return _datalogger.LastNextEventTime
             End Get
@@ -97,7 +97,7 @@ Namespace Vars
                 _datalogger.LastNextEventTime = value
             End Set
         End Property
-        Protected Sub SetVarValueBehaviour(ope As VAR_VALUE_BEHAVIOUR) Implements iVarToDriver.SetVarValueBehaviour
+        Public Sub SetVarValueBehaviour(ope As VAR_VALUE_BEHAVIOUR) Implements iVarToDriver.SetVarValueBehaviour
             _valueBehaviour = ope
         End Sub
         ''' <summary>
@@ -284,7 +284,7 @@ Namespace Vars
         ''' Requires the datalogger to exist (see DataloggerSupported). A Nothing block is ignored,
         ''' and no lock is taken.
         ''' </summary>
-        Protected Sub EnqueueDataLoggerBlock(block As StruttureDati.Datalogger.DLBlock) Implements iVarToDriver.EnqueueDataLoggerBlock
+        Public Sub EnqueueDataLoggerBlock(block As StruttureDati.Datalogger.DLBlock) Implements iVarToDriver.EnqueueDataLoggerBlock
             If block Is Nothing Then Exit Sub
             _datalogger.Blocks.Enqueue(block)
         End Sub

@@ -24,5 +24,10 @@ Public Interface iVarToDriver
 
     Function GetSubVariableByID(ID As String) As SubVariable
 
+    ''' <summary>Datalogger download bookmarks kept on the var (Smart1 Wired datalogger devices).</summary>
+    Property DLLastStartLoggingDateTime As Date
+    Property DLLastEEPROMIndex As Integer
+    Property DLLastNextEventTime As String
+
 End Interface
 End Namespace

@@ -824,7 +824,7 @@ Namespace Global.CALRAVEL.Smart1.Wired.WrapperLib.Nodes.Drivers
                 End If
                 ' A USB adapter that is not currently listed is reported as connected without the
                 ' port being opened, so connecting does not fail while it is unplugged.
-                If Not My.Computer.Ports.SerialPortNames.Contains(_serial.PortName) Then
+                If Not CALRAVEL.Smart1.Wired.WrapperLib.Nodes.Devices.My.Computer.Ports.SerialPortNames.Contains(_serial.PortName) Then
                     If _isUSB Then
                         _connected = True
                         MyBase._netWorking = False
@@ -861,7 +861,7 @@ Namespace Global.CALRAVEL.Smart1.Wired.WrapperLib.Nodes.Drivers
                 Else
                     ' An absent USB port is left alone. Exit Sub inside Try still runs the
                     ' Finally, so the flags are cleared anyway.
-                    If Not My.Computer.Ports.SerialPortNames.Contains(_serial.PortName) Then
+                    If Not CALRAVEL.Smart1.Wired.WrapperLib.Nodes.Devices.My.Computer.Ports.SerialPortNames.Contains(_serial.PortName) Then
                         If _isUSB Then Exit Sub
                     End If
                     If _serial.IsOpen Then
