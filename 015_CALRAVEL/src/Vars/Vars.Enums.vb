@@ -10,6 +10,7 @@ Public Enum VAR_MON As Short
     VM_CHANGED
     ''' <summary>Monitaraggio Intervallato</summary>
     VM_INT
+    NOT_POLLED = VM_NONE
     ''' <summary>Smart1 Wired (011): polled at its interval</summary>
     VM_POLL = VM_INT
     ''' <summary>Smart1 Wired (011): connection var whose reads wait for the device to be connected</summary>

@@ -12,6 +12,9 @@ Public Enum PORT_TYPE As Short
     PT_485
     PT_TCP
     PT_232_VIRTUAL_PAIR
+    ASYMETRIC_SERIAL_PORT = PT_232
+    RS485_PORT = PT_485
+    TCPIP_PORT = PT_TCP
     ''' <summary>
     ''' Smart1 Wired (011) names: I_NETSCAN1 is the TCP path (the driver's TCP class); COM_EL and
     ''' COM_USBEL are the serial and USB ports of the EL protocol (no address byte).
