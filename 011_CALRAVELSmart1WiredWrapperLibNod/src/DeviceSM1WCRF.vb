@@ -1010,10 +1010,12 @@ Public Class DeviceSM1WCRF
         Dim defShortOperation As ProtocolConfig = Parent.Parent.Driver.DefaultShortOperation
         Dim defLongOperation As ProtocolConfig = Parent.Parent.Driver.DefaultLongOperation
 
-        With TheVarAddress.NetConfig
+        Dim addressNetConfig As CALRAVEL.Nodes.Drivers.NetConfig = TheVarAddress.NetConfig
+        With addressNetConfig
             .Port.DTREnabled = True
             .Port.RTSEnabled = True
         End With
+        TheVarAddress.NetConfig = addressNetConfig
 
         If Not TheVarAddress.NetConfig.Simulating Then
 
@@ -1152,7 +1154,8 @@ Public Class DeviceSM1WCRF
         ' Serial and wireless ports run at 4800 baud and TCP at 9600, both with 8 data bits,
         ' no parity and one stop bit. Other port types keep the settings they already carry.
         ' These are filled in before InitBase is called.
-        With TheVarAddress.NetConfig
+        Dim addressNetConfig As CALRAVEL.Nodes.Drivers.NetConfig = TheVarAddress.NetConfig
+        With addressNetConfig
             If TheVarAddress.NetConfig.Port.Type = PORT_TYPE.PT_SERIAL _
             Or TheVarAddress.NetConfig.Port.Type = PORT_TYPE.PT_WIRELESS Then
                 .Port.Settings = New COMMSettings(4800, 8, IO.Ports.Parity.None, IO.Ports.StopBits.One).ToString
@@ -1160,6 +1163,7 @@ Public Class DeviceSM1WCRF
                 .Port.Settings = New COMMSettings(9600, 8, IO.Ports.Parity.None, IO.Ports.StopBits.One).ToString
             End If
         End With
+        TheVarAddress.NetConfig = addressNetConfig
 
         MyBase.InitBase(TheParent, TheVarAddress)
         Name = "Smart1 Wired CRF-01" & TheVarAddress.FullFriendlyAddress

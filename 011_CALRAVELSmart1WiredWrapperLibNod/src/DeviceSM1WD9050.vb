@@ -535,10 +535,10 @@ EndSelect:
 
         For i = 0 To st.ChannelNumber - 1
             ti = New TableItem
-            ti.Channel() = PicData(2 + i * 4)
-            ti.DeviceType() = PicData(3 + i * 4)
-            ti.Address() = PicData(4 + i * 4)
-            ti.ProbeType() = PicData(5 + i * 4)
+            ti.Channel = PicData(2 + i * 4)
+            ti.DeviceType = PicData(3 + i * 4)
+            ti.Address = PicData(4 + i * 4)
+            ti.ProbeType = PicData(5 + i * 4)
             st.Channels.Add(ti)
         Next
     End Sub
@@ -566,10 +566,10 @@ EndSelect:
             For i As Integer = 0 To (.ChannelNumber - 1)
                 Dim ti As TableItem = .Channels(i)
 
-                PicData(2 + i * 4) = ti.Channel()
-                PicData(3 + i * 4) = ti.DeviceType()
-                PicData(4 + i * 4) = ti.Address()
-                PicData(5 + i * 4) = ti.ProbeType()
+                PicData(2 + i * 4) = ti.Channel
+                PicData(3 + i * 4) = ti.DeviceType
+                PicData(4 + i * 4) = ti.Address
+                PicData(5 + i * 4) = ti.ProbeType
 
             Next i
         End With

@@ -249,7 +249,8 @@ Public Class DeviceSM1WDigital7Input
         _enumDeviceModel = DEVICE_MODEL_SM1W.DM_DIGITAL_7_IN
         _deviceOrigin = DEVICE_ORIGIN_SM1W.DO_FIELD.ToString
 
-        With TheVarAddress.NetConfig
+        Dim addressNetConfig As CALRAVEL.Nodes.Drivers.NetConfig = TheVarAddress.NetConfig
+        With addressNetConfig
             ' Port settings are always forced to 9600 baud, 8 data bits, no parity and one stop
             ' bit, replacing whatever the passed address carried.
             .Port.Settings = New Castiddana.COMMSettings(9600, _
@@ -258,7 +259,7 @@ Public Class DeviceSM1WDigital7Input
             .Port.Type = CALRAVEL.Nodes.Drivers.PORT_TYPE.CPT_COMM
             ' A clone of the adjusted config is assigned back before InitBase, so the base
             ' initialisation sees the serial port settings.
-            TheVarAddress.NetConfig = .Clone
+            TheVarAddress.NetConfig = addressNetConfig
         End With
 
 

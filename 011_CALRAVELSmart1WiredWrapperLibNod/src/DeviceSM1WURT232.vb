@@ -872,13 +872,14 @@ Public Class DeviceSM1WURT232
     Me._deviceModel = DEVICE_MODEL_SM1W.DM_URT.ToString
     Me._enumDeviceModel = CType(DEVICE_MODEL_SM1W.DM_URT, Integer)
     Me._deviceOrigin = DEVICE_ORIGIN_SM1W.DO_FIELD.ToString
-    With TheVarAddress.NetConfig
+    Dim addressNetConfig As CALRAVEL.Nodes.Drivers.NetConfig = TheVarAddress.NetConfig
+    With addressNetConfig
       ' The port is fixed to 2400 baud, 8 data bits, no parity and one stop bit. These settings
       ' are written into the caller's NetConfig before it is cloned and are in place before
       ' InitBase runs.
       .Port.Settings = New Castiddana.COMMSettings(2400, 8, IO.Ports.Parity.None, IO.Ports.StopBits.One).ToString()
       .Port.Type = CALRAVEL.Nodes.Drivers.PORT_TYPE.pSerialPort
-      TheVarAddress.NetConfig = .Clone
+      TheVarAddress.NetConfig = addressNetConfig
     End With
     Me.InitBase(TheParent, TheVarAddress)
     Me.Name = "Smart1 Wired URT232 " & TheVarAddress.FullFriendlyAddress
