@@ -109,8 +109,9 @@ Namespace Metabase
             For Each v As Object In [Enum].GetValues(tp)
                 Dim ddia() As DriverMetaDeviceAttribute = CType(tp.GetField(v.ToString).GetCustomAttributes(GetType(DriverMetaDeviceAttribute), False), DriverMetaDeviceAttribute())
                 If ddia.Length > 0 Then
-                    ' Fields without the attribute are skipped. A duplicate or Nothing ID makes
-                    ' Dictionary.Add throw.
+                    ' Fields without the attribute are skipped. An attribute without ID takes the
+                    ' field's name; a duplicate ID makes Dictionary.Add throw.
+                    If ddia(0).ID Is Nothing Then ddia(0).ID = v.ToString
                     Me.Devices.Add(ddia(0).ID, New DriverMetaDevice(ddia(0)))
                 End If
             Next

@@ -42,8 +42,8 @@ Namespace Global.CALRAVEL.Smart1.Wired.WrapperLib.Tasks
     Public Class TaskUtils
         ''' <summary>
         ''' Reads are built as poll requests; writes and custom actions are not. Datalog variants
-        ''' differ only in Action. args is read only for TA_CUSTOM, where it must not be Nothing.
-        ''' Unknown actions throw ECO_BAD_ARGS.
+        ''' differ only in Action. args, when given, is copied into the command (write values,
+        ''' custom arguments). Unknown actions throw ECO_BAD_ARGS.
         ''' </summary>
         Public Shared Function CommandTaskForAction(action As TASK_ACTION, driver As Driver, device As Device, var As Var, args As Collections.ArrayList) As TaskCommand
             Dim t As TaskCommand
@@ -55,13 +55,12 @@ Namespace Global.CALRAVEL.Smart1.Wired.WrapperLib.Tasks
                     t = New TaskCommandSM1WSimple(driver, device, var, False)
                 Case TASK_ACTION.TA_CUSTOM
                     t = New TaskCommandSM1WSimple(driver, device, var, False)
-                    ' GetRange from 0 to Count copies every argument into the command.
-                    t.Args.AddRange(args.GetRange(0, args.Count))
 
                 Case Else
                     Throw New CALRAVELException(CALRAVEL_ERR.ECO_BAD_ARGS, "Task Action")
             End Select
 
+            If args IsNot Nothing Then t.Args.AddRange(args)
             t.Action = action
             Return t
         End Function

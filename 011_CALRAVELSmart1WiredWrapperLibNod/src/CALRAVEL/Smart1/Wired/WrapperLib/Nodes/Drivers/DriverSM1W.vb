@@ -119,7 +119,7 @@ Namespace Global.CALRAVEL.Smart1.Wired.WrapperLib.Nodes.Drivers
                         TempoTot = 0
                         Dim _dev As Device = cmd.Var.Parent
                         For Each dv As CALRAVEL.Vars.Var In _dev.Vars
-                            If dv.VarMon = 1 Then
+                            If dv.VarMon = CALRAVEL.Vars.VAR_MON.VM_POLL Then
                                 numero += 1
                                 TempoTot += dv.Interval
                             End If
@@ -371,7 +371,7 @@ Namespace Global.CALRAVEL.Smart1.Wired.WrapperLib.Nodes.Drivers
                     buffercounter = 5
                     ' Inner block: data count, the two command bytes with command(1) first, the
                     ' data, then the XOR of everything before it. Its length is ndata + 4.
-                    ReDim resp(2 + ndata)
+                    ReDim resp(3 + ndata)
                     resp(0) = CByte(ndata)
                     resp(1) = command(1)
                     resp(2) = command(0)
@@ -636,8 +636,8 @@ Namespace Global.CALRAVEL.Smart1.Wired.WrapperLib.Nodes.Drivers
                 End If
 
                 ' The reply address is compared with the address passed in, which NetRequest may
-                ' have replaced with cmd.Args(2).
-                If arch(2) <> address Then
+                ' have replaced with cmd.Args(2). EL replies carry no address byte.
+                If Not (_config.Port.Type = PORT_TYPE.COM_EL Or _config.Port.Type = PORT_TYPE.COM_USBEL) AndAlso arch(2) <> address Then
                     If Log Then
                         Dim stg As String
                         stg = "L'indirizzo non corrisponde a quello di trasmissione" & vbCrLf
@@ -810,11 +810,11 @@ Namespace Global.CALRAVEL.Smart1.Wired.WrapperLib.Nodes.Drivers
                 If _serial.IsOpen Then
                     _serial.Close()
                 End If
-                ' Settings are applied from _conf on the first Connect and after each Disconnect,
-                ' which clears _portInitialized.
+                ' Settings are applied from _config on the first Connect and after each Disconnect,
+                ' which clears _portInitialized, so a reconfiguration in NetRequest takes effect.
                 If Not _portInitialized Then
                     _serial.PortName = MyBase._config.Port.Address
-                    Dim cfg As COMMSettings = New COMMSettings(_conf)
+                    Dim cfg As COMMSettings = New COMMSettings(_config.Port.Settings)
                     _serial.BaudRate = cfg.BaudRate
                     _serial.Parity = cfg.Parity
                     _serial.DataBits = cfg.DataBits
