@@ -6,12 +6,14 @@ Request  1D LEN ADDR | n c_hi c_lo data(n) bcc_in | bcc_out 03    LEN = n+4
 Reply    1D LEN ADDR | n 00 C8 data(n) bcc_in | bcc_out 03         (NAK: 00 C9, no data)
 bcc_in is the XOR of n..data, bcc_out the XOR of LEN..bcc_in. Bytes before a 1D are skipped.
 
-A read returns the register of its command code (NAK when the register was never set); a write
-stores its data in the register(s) its code writes (the read code of the same variable, as the
+A request without data reads the register of its code (a known write code without data is a
+plain command and is acknowledged; any other unset register gets a NAK); a request with data
+stores it in the register(s) its code writes (the read code of the same variable, as the
 driver's ReadCommands/WriteCommands tables pair them, else the code below it) and is acknowledged.
-The datalogger memory answers 0A04 (with a 3-byte address/length payload: that slice; without:
-the first stored record) and 0A0D (the next record), then 201 when no record is left; 0A06
-erases it. Frames for an address not configured get no answer, as on a shared line.
+The relay board keeps one state byte: 0100 (state, monostable, relay number, time) sets or
+clears the relay's bit, 0101 returns the byte. The datalogger memory answers 0A04 (with a 3-byte
+address/length payload: that slice; without: the first stored record) and 0A0D (the next record),
+then 201 when no record is left; 0A06 erases it and answers 255 (content not valid). Frames for an address not configured get no answer, as on a shared line.
 
   python3 smart1_wired_device.py --port 0 --device 5:C825:SN00000005:1.02 [--reg 5:0200:<hex>]
         [--record 7:<hex>]... [--eeprom 7:<hex>]
@@ -29,7 +31,8 @@ PAIRS = {
     0x0B0A: [0x0B0B], 0x0B11: [0x0B12], 0x0B1B: [0x0B1A], 0x0BBA: [0x0BBB], 0x0BBC: [0x0BBD],
 }
 MODEL, FIRMWARE, SERIAL = 0x0001, 0x0006, 0x0007
-DL_READ, DL_NEXT, DL_ERASE, DL_END = 0x0A04, 0x0A0D, 0x0A06, 201
+DL_READ, DL_NEXT, DL_ERASE, DL_END, DL_INVALID = 0x0A04, 0x0A0D, 0x0A06, 201, 255
+RELAY_WRITE, RELAY_READ = 0x0100, 0x0101
 
 
 def xor(bs):
@@ -68,14 +71,20 @@ class Bus:
                 return True, bytes([DL_END])
             if code == DL_ERASE:
                 dev.records, dev.eeprom = [], b""
-            if data or code in PAIRS or code == DL_ERASE:
+                return True, bytes([DL_INVALID])
+            if code == RELAY_WRITE and len(data) >= 3:
+                state = dev.regs.get(RELAY_READ, b"\x00")[0]
+                bit = 1 << data[2]
+                dev.regs[RELAY_READ] = bytes([state | bit if data[0] else state & ~bit & 0xFF])
+                return True, b""
+            if data:
                 for target in PAIRS.get(code, [code - 1]):
                     dev.regs[target] = bytes(data)
                 dev.regs[code] = bytes(data)
                 return True, b""
             if code in dev.regs:
                 return True, dev.regs[code]
-            return False, b""
+            return code in PAIRS, b""
 
 
 def frame(addr, status, data):

@@ -1,4 +1,5 @@
 Imports CALRAVEL.Nodes
+Imports CALRAVEL.Smart1.Wired.Commands
 Imports ZabutLegacy.Calcara
 
 ''' <summary>
@@ -9,8 +10,18 @@ Public Class DeviceJobsTests
     Private Shared Function Done(r As TaskAsyncResult) As TaskAsyncResult
         Assert.NotNull(r)
         Assert.True(r.WaitForComplete(20000), "task did not complete")
-        Assert.True(r.Success, If(r.Error Is Nothing, "failed", r.Error.Message))
+        Assert.True(r.Success, If(r.Error Is Nothing, "failed", r.Error.ToString()))
         Return r
+    End Function
+
+    Private Shared Function Hex(ParamArray parts As Byte()()) As String
+        Return String.Concat(parts.Select(Function(p) BitConverter.ToString(p).Replace("-", "")))
+    End Function
+
+    Private Shared Function PicFloat(value As Single) As Byte()
+        Dim b As Byte() = Nothing
+        CommonSM1W.SinglePCtoPicFloat(value, b)
+        Return b
     End Function
 
     <Fact>
@@ -23,6 +34,85 @@ Public Class DeviceJobsTests
             Done(v.Write(New ArrayList({"SN12345678"})))
             Done(v.Read(New ArrayList))
             Assert.Equal("SN12345678", CStr(v.Value))
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub C825RealTimeIsDecodedFromTheDeviceFloats()
+        ' Setup (0A 01): input type 3 = thermocouple K; real time (0A 00): status, mV, °C, Ω, mA, CJ.
+        Dim setup = Hex({3, 0, 0}, New Byte(39) {})
+        Dim realTime = Hex({1}, PicFloat(1.25F), PicFloat(21.5F), PicFloat(108.4F), PicFloat(0F), PicFloat(19.0F))
+        Using dev As New DeviceStandIn("--device 6:C825:SN00000006:1.02", "--reg 6:0A01:" & setup, "--reg 6:0A00:" & realTime), nodes As New Nodes
+            Dim v = nodes.Add(dev.Address(6, "DM_C825", "VAR_REALTIME_PARAMS"))
+            nodes.Online = True
+            Done(v.Read(New ArrayList))
+            Dim rt = CType(v.Value, DeviceSM1WC825.RealTime)
+            Assert.Equal(21.5F, rt.Temperature, 3)
+            Assert.Equal(1.25F, rt.millivolt, 3)
+            Assert.Equal(19.0F, rt.CJ_Temperature, 3)
+            Assert.False(rt.isSBD)
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub C202MoveRelaysAndAlarmDelaysReachTheDevice()
+        Using dev As New DeviceStandIn("--device 7:C202-MOVE:SN00000007:02.00"), nodes As New Nodes
+            Dim rele2 = nodes.Add(dev.Address(7, "DM_C202MOVE", "VAR_RELE_2"))
+            Dim rele1 = rele2.Parent.Vars.ItemFromID(VARS_SM1W.VAR_RELE_1)
+            Dim alarms = rele2.Parent.Vars.ItemFromID(VARS_SM1W.VAR_ALARMS)
+            nodes.Online = True
+            Done(rele2.Write(New ArrayList({True, False, CUShort(0)})))
+            Done(rele1.Read(New ArrayList))
+            Assert.False(CBool(rele1.Value))
+            Assert.True(CBool(rele2.Value))
+
+            Dim written As New C202Move_Delay With {.Delay1 = 300, .Delay2 = 5}
+            Done(alarms.Write(New ArrayList({written})))
+            Done(alarms.Read(New ArrayList))
+            Dim delays = CType(alarms.Value, C202Move_Delay)
+            Assert.NotSame(written, delays)
+            Assert.Equal(300, delays.Delay1)
+            Assert.Equal(5, delays.Delay2)
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub C118PasswordsAreWrittenAndReadBack()
+        Using dev As New DeviceStandIn("--device 8:C118:SN00000008:1.00"), nodes As New Nodes
+            Dim v = nodes.Add(dev.Address(8, "DM_C118", "VAR_PASSWORD"))
+            nodes.Online = True
+            Done(v.Write(New ArrayList({New C118Passwords With {.PwdUser = "alfa", .PwdService = "beta12"}})))
+            Done(v.Read(New ArrayList))
+            Dim pwd = CType(v.Value, C118Passwords)
+            Assert.Equal("alfa", pwd.PwdUser.TrimEnd())
+            Assert.Equal("beta12", pwd.PwdService.TrimEnd())
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub C309DataloggerDownloadFillsTheChannelAndErasesTheMemory()
+        Dim start = Date.Now.Date.AddHours(8)
+        ' day, month, hour, minute, second, minutes between samples, mission, data bytes; two floats
+        Dim record = Hex({CByte(start.Day), CByte(start.Month), 8, 0, 0, 10, 1, 8}, PicFloat(12.5F), PicFloat(13.75F))
+        Using dev As New DeviceStandIn("--device 9:C309:SN00000009:1.00", "--record 9:" & record), nodes As New Nodes
+            Dim v = nodes.Add(dev.Address(9, "DM_C309", "VAR_DL_CHANNEL1"))
+            nodes.Online = True
+            Done(v.Read(New ArrayList))
+            Dim block = v.Datalogger.Blocks.Dequeue()
+            Assert.NotNull(block)
+            Dim first = block.Dequeue()
+            Dim second = block.Dequeue()
+            Assert.Equal(12.5, CDbl(first.Value), 3)
+            Assert.Equal(start, first.Time)
+            Assert.Equal(13.75, CDbl(second.Value), 3)
+            Assert.Equal(start.AddMinutes(10), second.Time)
+            ' The memory was erased at the end: a second download finds nothing.
+            Done(v.Read(New ArrayList))
+            Assert.False(v.Datalogger.Blocks.Read())
             nodes.Online = False
         End Using
     End Sub
