@@ -25,6 +25,21 @@ Public Class DeviceJobsTests
     End Function
 
     <Fact>
+    Public Sub AnUnknownDeviceReportsItsModelAsTheScanReadsIt()
+        Using dev As New DeviceStandIn("--device 3:C309:SN00000003:1.00", "--device 4:C202-MOVE:SN00000004:02.00"), nodes As New Nodes
+            Dim models As New List(Of String)
+            For Each address In {3, 4}
+                Dim v = nodes.Add(dev.Address(address, "DM_UNKNOWN", "VAR_MODEL"))
+                nodes.Online = True
+                Done(v.Read(New ArrayList))
+                models.Add(CStr(v.Value))
+            Next
+            Assert.Equal({"C309", "C202-MOVE"}, models)
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub C825SerialNumberIsReadAndWritten()
         Using dev As New DeviceStandIn("--device 5:C825:SN00000005:1.02"), nodes As New Nodes
             Dim v = nodes.Add(dev.Address(5, "DM_C825", "VAR_SERIAL_NUMBER"))
