@@ -16,8 +16,8 @@ Public Class DeviceSM1WC2024I
     Public Overrides Sub Init(ByVal TheParent As CALRAVEL.Nodes.Devices.Devices, ByVal TheVarAddress As VarAddress)
 
         _deviceType = DEVICE_TYPE.DT_DEVICE_HMIP
-        _deviceModel = DEVICE_MODEL_SM1W.DM_C202MOVE.ToString()
-        _enumDeviceModel = 33
+        _deviceModel = DEVICE_MODEL_SM1W.DM_C2024I.ToString()
+        _enumDeviceModel = DEVICE_MODEL_SM1W.DM_C2024I
         _deviceOrigin = DEVICE_ORIGIN_SM1W.DO_FIELD.ToString()
 
         Dim ncfg As NetConfig = TheVarAddress.NetConfig
@@ -35,7 +35,7 @@ Public Class DeviceSM1WC2024I
 
         MyBase.InitBase(TheParent, TheVarAddress)
 
-        Name = "Smart1 Wired C202-MOVE " & TheVarAddress.FullFriendlyAddress
+        Name = "Smart1 Wired C202-4I " & TheVarAddress.FullFriendlyAddress
 
     End Sub
 

@@ -1147,7 +1147,7 @@ Public Class DeviceSM1WCRF
 
     Public Overrides Sub Init(ByVal TheParent As CALRAVEL.Nodes.Devices.Devices, ByVal TheVarAddress As VarAddress)
         _deviceType = DEVICE_TYPE.DT_SIMPLEDEVICE
-        _deviceModel = CInt(DEVICE_MODEL_SM1W.DM_CRF).ToString
+        _deviceModel = DEVICE_MODEL_SM1W.DM_CRF.ToString
         _enumDeviceModel = DEVICE_MODEL_SM1W.DM_CRF
         _deviceOrigin = CInt(DEVICE_ORIGIN_SM1W.DO_FIELD).ToString
 

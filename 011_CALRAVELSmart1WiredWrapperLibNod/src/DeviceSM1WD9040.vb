@@ -530,8 +530,8 @@ VarSimulata:
 
     Public Overrides Sub Init(ByVal TheParent As CALRAVEL.Nodes.Devices.Devices, ByVal TheVarAddress As VarAddress)
         Me._deviceType = DEVICE_TYPE.DT_GATWAY
-        Me._deviceModel = DEVICE_MODEL_SM1W.DM_D9020.ToString
-        Me._enumDeviceModel = DEVICE_MODEL_SM1W.DM_D9020
+        Me._deviceModel = DEVICE_MODEL_SM1W.DM_D9040.ToString
+        Me._enumDeviceModel = DEVICE_MODEL_SM1W.DM_D9040
         Me._deviceOrigin = DEVICE_ORIGIN_SM1W.DO_FIELD.ToString
 
         Dim nc As NetConfig = TheVarAddress.NetConfig

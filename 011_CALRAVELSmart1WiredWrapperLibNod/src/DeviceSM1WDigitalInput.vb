@@ -414,8 +414,8 @@ Public Class DeviceSM1WRele
 
         'Identifica il modello
         _deviceType = DEVICE_TYPE.DT_SM1W
-        _deviceModel = DEVICE_MODEL_SM1W.DM_DIGITAL_7_IN.ToString
-        _enumDeviceModel = DEVICE_MODEL_SM1W.DM_DIGITAL_7_IN
+        _deviceModel = DEVICE_MODEL_SM1W.DM_RELE.ToString
+        _enumDeviceModel = DEVICE_MODEL_SM1W.DM_RELE
         _deviceOrigin = DEVICE_ORIGIN_SM1W.DO_FIELD.ToString
 
         NewNetConfig = TheVarAddress.NetConfig
@@ -428,7 +428,7 @@ Public Class DeviceSM1WRele
         TheVarAddress.NetConfig = NewNetConfig
 
         MyBase.InitBase(TheParent, TheVarAddress)
-        Name = "Smart1 Wired Digital 7 Inputs " & TheVarAddress.FullFriendlyAddress
+        Name = "Smart1 Wired Rele " & TheVarAddress.FullFriendlyAddress
 
     End Sub
 
