@@ -99,6 +99,8 @@ namespace ZabutLegacy.Calcara
         public TaskCommand Command { get { return _task.Command; } }
         public bool WaitForComplete(int msecs) { _task.Done.WaitOne(msecs); return IsCompleted; }
         public bool WaitForComplete() { return WaitForComplete(Timeout.Infinite); }
+        /// <summary>Waits for r; a missing result is already complete.</summary>
+        public static bool WaitForComplete(TaskAsyncResult r) { return r == null || r.WaitForComplete(); }
 
         public object AsyncState { get { return _task; } }
         public WaitHandle AsyncWaitHandle { get { return _task.Done; } }

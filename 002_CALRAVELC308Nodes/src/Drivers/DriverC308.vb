@@ -128,7 +128,7 @@ Namespace Drivers
         '  Represents usually the Driver API
         ' Side Effects:
         '----------------------------------------------------------------------------
-        Protected Overrides Sub NetRequest(ByVal args As TaskCommandEventArgs)
+        Protected Overrides Sub NetRequest(ByVal args As ZabutLegacy.Calcara.TaskCommandEventArgs)
 
             Dim taskCmd As CALRAVEL.Tasks.TaskCommand
             ' In simulation the command returns untouched: RtnArgs is not cleared and the error

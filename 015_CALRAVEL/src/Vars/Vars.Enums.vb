@@ -10,6 +10,8 @@ Public Enum VAR_MON As Short
     VM_CHANGED
     ''' <summary>Monitaraggio Intervallato</summary>
     VM_INT
+    ''' <summary>C308 (002): the polled mode, as AllPolledDevicesInError reads it</summary>
+    VM_POLLED = VM_CHANGED
 End Enum
 
 ''' <summary>
@@ -31,6 +33,14 @@ Public Enum VAR_VALUE_BEHAVIOUR As UInteger
     VVB_WRITE = 16
     ''' <summary>La variabile Può essere usata pe il datalogger</summary>
     VVB_DATALOGGER = 32
+    ' C308 (002): B21 and B22 names, as access bits
+    VALUE_BEHAVIOUR_R_AFTER_W = VVB_OBJECT Or VVB_READ
+    VALUE_BEHAVIOUR_AFTER_W = 0
+    VALUE_BEHAVIOUR_NOREAD = VVB_WRITE
+    VALUE_BEHAVIOUR_NOWRITE = VVB_READ
+    READPOSTWRITE_ALWAYS = VVB_READ
+    WRITEINCACHE = VVB_WRITE
+    READWHATEVER = VVB_READ
 End Enum
 
 End Namespace
