@@ -12,6 +12,7 @@ Public Enum VAR_MON As Short
     VM_INT
     ''' <summary>C308 (002): the polled mode, as AllPolledDevicesInError reads it</summary>
     VM_POLLED = VM_CHANGED
+    NOT_POLLED = VM_NONE
 End Enum
 
 ''' <summary>
