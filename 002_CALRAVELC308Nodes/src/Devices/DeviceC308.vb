@@ -55,11 +55,11 @@ Namespace Devices
         End Sub
 
         ''' <summary>
-        ''' The driver result is converted to Boolean.
+        ''' The driver returns the whole status; the alarm is its BatteryAlarm.
         ''' </summary>
         Protected Sub ReadBatteryAlarm(ByVal cmd As CALRAVEL.Tasks.TaskCommand, ByRef batteryAlarm As Boolean)
             Me.SimpleReadRequest(VARS_C308.VAR_BATTERY, cmd)
-            batteryAlarm = CType(cmd.RtnArgs(0), Boolean)
+            batteryAlarm = CType(cmd.RtnArgs(0), CALRAVEL.C308.Nodes.Drivers.Status22New).BatteryAlarm
         End Sub
 
         Protected Sub ReadDeviceConnected(ByVal cmd As CALRAVEL.Tasks.TaskCommand, ByRef serialNumber As String)

@@ -320,7 +320,7 @@ Namespace Devices
         Public Overrides Function ExecuteVarWrite(VarName As String, Value As Object) As ZabutLegacy.Calcara.TaskAsyncResult
             Dim theVar As CALRAVEL.Vars.Var = Vars.ItemFromID(VarName)
             Select Case CType(theVar.Address.EnumID, VARS_C308)
-                Case VARS_C308.VAR_START
+                Case VARS_C308.VAR_START, VARS_C308.VAR_CLEAR_MISSION
                     Dim args As New ArrayList()
                     Select Case CType(theVar.Address.EnumID, VARS_C308)
                         Case VARS_C308.VAR_START
@@ -346,14 +346,14 @@ Namespace Devices
             Dim argsArray As New ArrayList()
             argsArray.Add(True)
             argsArray.Add(mStatus)
-            Return Me.ExecuteVarWrite("VAR_START", argsArray)
+            Return Me.ExecuteVarWrite("VAR_START", ZabutLegacy.Adranon.BinSerializeEx.ObjectToBytes(argsArray))
         End Function
 
         Public Overrides Function StopMission() As ZabutLegacy.Calcara.TaskAsyncResult
             Dim argsArray As New ArrayList
             argsArray.Add(False)
             argsArray.Add(mStatus)
-            Return Me.ExecuteVarWrite("VAR_START", argsArray)
+            Return Me.ExecuteVarWrite("VAR_START", ZabutLegacy.Adranon.BinSerializeEx.ObjectToBytes(argsArray))
         End Function
 
         Public Overrides Function ReadMissionStatus() As ZabutLegacy.Calcara.TaskAsyncResult

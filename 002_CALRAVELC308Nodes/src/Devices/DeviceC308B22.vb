@@ -81,7 +81,7 @@ Namespace Devices
                   VARS_C308.VAR_SETUP_PARAMS, _
                   VARS_C308.VAR_START, _
                   VARS_C308.VAR_DEVICE_CONNECTED, _
-                  VARS_C308.VAR_MISSION_INPROGRESS
+                  VARS_C308.VAR_MISSION_INPROGRESS, VARS_C308.VAR_BATTERY
 
                t = New TaskC308(CALRAVEL.Tasks.TASK_ACTION.TA_READ, _parent.Parent.Driver, Me, var, args)
                Return MyBase.TaskAdd(t, 1)

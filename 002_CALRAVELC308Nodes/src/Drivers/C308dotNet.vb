@@ -356,8 +356,8 @@ Namespace Drivers
                 c41.SetTemperatureCalibrationRegisterUsage(False)
                 s22.State = b
                 clock = c41.GetClock(b)
-                ' Clock values are treated as .NET ticks.
-                s22.RTCDate = New Date(clock)
+                ' The 1-Wire clock counts milliseconds since 1970.
+                s22.RTCDate = C308.FromUnixTime(clock / 1000)
                 s22.IsClockEnabled = c41.IsClockRunning(b)
 
                 'get base config parameters
@@ -388,7 +388,7 @@ Namespace Drivers
                     End Try
                 End While
 
-                s22.Mission.FirstSampleDate = New Date(c41.GetMissionTimeStamp(0))
+                s22.Mission.FirstSampleDate = C308.FromUnixTime(c41.GetMissionTimeStamp(0) / 1000)
                 s22.Mission.RolloverOccurred = c41.HasMissionRolloverOccurred()
                 s22.Mission.InProgress = c41.IsMissionRunning()
                 ' The resolution is compared exactly with 0.0625. Any other value, including 0.5,
@@ -759,11 +759,11 @@ Namespace Drivers
                 b = c21.ReadDevice()
                 s22.State = b
                 clock = c21.GetClock(b)
-                s22.RTCDate = New Date(clock)
+                s22.RTCDate = C308.FromUnixTime(clock / 1000)
                 s22.IsClockEnabled = c21.IsClockRunning(b)
 
                 'get mission status
-                s22.Mission.FirstSampleDate = New Date(c21.GetMissionTimeStamp(b))
+                s22.Mission.FirstSampleDate = C308.FromUnixTime(c21.GetMissionTimeStamp(b) / 1000)
                 ' The logger's clock yields dates a century early when the stored year is before
                 ' 1980, so 100 years are added. For example, 1905 becomes 2005, while 1999 is left
                 ' unchanged.
@@ -828,9 +828,9 @@ Namespace Drivers
 
                 ' set the clock if need be
                 If (Status.Mission.TimeSync) Then
-                    ' The clock is set from local time in .NET ticks, the same unit that
+                    ' The clock is set from local time in milliseconds since 1970, the unit that
                     ' GetDeviceStatus21 turns back into a Date.
-                    c21.SetClock(DateAndTime.Now.Ticks, b)
+                    c21.SetClock(CLng(C308.ToUnixTime(DateAndTime.Now) * 1000), b)
                 End If
 
                 ' start the clock
