@@ -443,9 +443,9 @@ Partial Public Class fC308B21
         End With
 
         chLog.Series(chLog.Series.Count - 1).Points.AddXY(SampleDate, s21.Mission.HighTemp)
-        ' The alarm line runs from the first to the last sample time. With an empty log, Count - 1
-        ' is -1, so the end point falls one interval before the start.
-        chLog.Series(chLog.Series.Count - 1).Points.AddXY(SampleDate.AddSeconds(Rate * (mLogData.Count - 1)), s21.Mission.HighTemp)
+        ' The alarm line runs from the first to the last sample time; with an empty log it ends
+        ' where it starts.
+        chLog.Series(chLog.Series.Count - 1).Points.AddXY(SampleDate.AddSeconds(Rate * Math.Max(mLogData.Count - 1, 0)), s21.Mission.HighTemp)
 
 
         chLog.Series.Add("Low Alarm")
@@ -457,7 +457,7 @@ Partial Public Class fC308B21
         End With
 
         chLog.Series(chLog.Series.Count - 1).Points.AddXY(SampleDate, s21.Mission.LowTemp)
-        chLog.Series(chLog.Series.Count - 1).Points.AddXY(SampleDate.AddSeconds(Rate * (mLogData.Count - 1)), s21.Mission.LowTemp)
+        chLog.Series(chLog.Series.Count - 1).Points.AddXY(SampleDate.AddSeconds(Rate * Math.Max(mLogData.Count - 1, 0)), s21.Mission.LowTemp)
 
     End Sub
 
@@ -493,7 +493,7 @@ Partial Public Class fC308B21
                     mFileName = sfdMission.FileName
                     Dim cnt As New ButtonContainer21New
                     cnt.SerialNumber = lSerialNumber.Text
-                    cnt.s21 = s21
+                    cnt.StatusData = s21
                     cnt.LogData = mLogData
                     cnt.Description = description
                     Dim buffer As Byte() = cnt.ObjectToBytes()

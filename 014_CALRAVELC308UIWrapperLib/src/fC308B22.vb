@@ -387,7 +387,7 @@ Public Class fC308B22
         sHigh.Color = Color.Red
         sHigh.BorderWidth = 2
         sHigh.Points.AddXY(initDate, s22.Mission.HighTemp)
-        sHigh.Points.AddXY(initDate.AddSeconds(rate * (mLogData.Count - 1)), s22.Mission.HighTemp)
+        sHigh.Points.AddXY(initDate.AddSeconds(rate * Math.Max(mLogData.Count - 1, 0)), s22.Mission.HighTemp)
 
         chLog.Series.Add("Low Alarm")
         Dim sLow As System.Windows.Forms.DataVisualization.Charting.Series = chLog.Series(chLog.Series.Count - 1)
@@ -396,7 +396,7 @@ Public Class fC308B22
         sLow.Color = Color.DarkBlue
         sLow.BorderWidth = 2
         sLow.Points.AddXY(initDate, s22.Mission.LowTemp)
-        sLow.Points.AddXY(initDate.AddSeconds(rate * (mLogData.Count - 1)), s22.Mission.LowTemp)
+        sLow.Points.AddXY(initDate.AddSeconds(rate * Math.Max(mLogData.Count - 1, 0)), s22.Mission.LowTemp)
     End Sub
 
     Private Sub bSaveToFile_Click(sender As Object, e As EventArgs) Handles bSaveToFile.Click
