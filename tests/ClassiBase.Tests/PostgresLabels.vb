@@ -3,15 +3,15 @@ Imports System.Reflection
 Imports OP = ClassiBase.cCustomLabel.OPERATORE_LABEL
 
 ''' <summary>
-''' The local PostgreSQL (started by .ci/run) with a role and database "etichette" holding the
+''' The local PostgreSQL (started by .ci/run) with a role "etichette" and a database "etichette_test" holding the
 ''' example's table and procedures, created here through psql as the postgres user.
 ''' </summary>
 Public Class PostgresLabels
-    Public Const ConnStr As String = "Host=127.0.0.1;Port=5432;Username=etichette;Password=etichette;Database=etichette"
+    Public Const ConnStr As String = "Host=127.0.0.1;Port=5432;Username=etichette;Password=etichette;Database=etichette_test"
 
     Public Sub New()
         Psql("DO $$ BEGIN IF NOT EXISTS (SELECT FROM pg_roles WHERE rolname = 'etichette') THEN CREATE ROLE etichette LOGIN PASSWORD 'etichette'; END IF; END $$")
-        If Psql("SELECT 1 FROM pg_database WHERE datname = 'etichette'").Trim() = "" Then Psql("CREATE DATABASE etichette OWNER etichette")
+        If Psql("SELECT 1 FROM pg_database WHERE datname = 'etichette_test'").Trim() = "" Then Psql("CREATE DATABASE etichette_test OWNER etichette")
         GlobalFunctions._dbType = GlobalFunctions.DBType.DB_POSTGRE_SQL
         Dim dir As String = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location)
         Dim schema As String = Path.Combine(dir, "..", "001_ClassiBase", "examples", "Etichette", "etichette.sql")
