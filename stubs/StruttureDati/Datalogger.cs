@@ -20,6 +20,8 @@ namespace StruttureDati.Datalogger
 
         public DLBlock(DateTime time, object interval) { Time = time; Interval = interval; }
         public DateTime Time { get; set; }
+        /// <summary>The block's start, the same as Time.</summary>
+        public DateTime StartDateTime { get { return Time; } }
         public object Interval { get; set; }
         public int Count { get { lock (_entries) return _entries.Count; } }
 

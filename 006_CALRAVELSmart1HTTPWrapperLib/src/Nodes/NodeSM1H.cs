@@ -1,4 +1,4 @@
-using PeldedorLegacy.Dorsara;
+using ZabutLegacy.Dorsara;
 using CALRAVEL.Exceptions;
 using CALRAVEL.Nodes;
 using CALRAVEL.Nodes.Drivers;
@@ -38,7 +38,7 @@ namespace CALRAVEL.Smart1.HTTP.WrapperLib.Nodes
                     {
                         // Skipping variables with a read already requested prevents queuing
                         // duplicate tasks on every poll.
-                        if (varObj.VarMon == Vars.VAR_MON.POLL & varObj.PolledValueIsOld & !varObj.ReadRequested)
+                        if (varObj.VarMon == CALRAVEL.Vars.VAR_MON.POLL & varObj.PolledValueIsOld & !varObj.ReadRequested)
                         {
                             Tasks.TaskSM1H t;
                             Vars.VarAddress addr = varObj.Address;
@@ -53,7 +53,7 @@ namespace CALRAVEL.Smart1.HTTP.WrapperLib.Nodes
                             {
                                 t = new Tasks.TaskSM1H(TASK_ACTION.READ, this.Driver, device, varObj);
                             }
-                            this.TaskAdd(t);
+                            this.TaskAdd(t, ZabutLegacy.Calcara.TASK_PRIORITY.TP_NORMAL);
                         }
                     }
                 }

@@ -12,6 +12,7 @@ Namespace Exceptions
         Inherits Exception
 
         Private Const Default_Message As String = "PRITAVIK DAC Unknown Error"
+        Public Const OPERATION_NOT_FOUND As CALRAVEL_ERR = CALRAVEL_ERR.ERR_UNSUPPORTED_VALUE
         Private _errorCode As CALRAVEL_ERR
         Private _message As String
 

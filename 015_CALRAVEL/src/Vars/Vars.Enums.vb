@@ -10,6 +10,8 @@ Public Enum VAR_MON As Short
     VM_CHANGED
     ''' <summary>Monitaraggio Intervallato</summary>
     VM_INT
+    ''' <summary>Smart1 HTTP (006): polled by the node</summary>
+    POLL = VM_CHANGED
 End Enum
 
 ''' <summary>
@@ -31,6 +33,18 @@ Public Enum VAR_VALUE_BEHAVIOUR As UInteger
     VVB_WRITE = 16
     ''' <summary>La variabile Può essere usata pe il datalogger</summary>
     VVB_DATALOGGER = 32
+    ''' <summary>Smart1 HTTP (006) names</summary>
+    VAR_VALUE_BEHAVIOUR_MODE_NORMAL = VVB_ANALOG
+    VAR_VALUE_BEHAVIOUR_ACCESS_READONLY = VVB_READ
+    VAR_VALUE_BEHAVIOUR_ACCESS_READWRITE = VVB_READ Or VVB_WRITE
+End Enum
+
+''' <summary>
+''' How a var's value is converted (VarGenericParameters.ValueType). VCT_POSITION is a
+''' "longitude,latitude" text split into the var's subvariables.
+''' </summary>
+Public Enum VAR_CONVERT_TYPE As Short
+    VCT_POSITION = 6
 End Enum
 
 End Namespace

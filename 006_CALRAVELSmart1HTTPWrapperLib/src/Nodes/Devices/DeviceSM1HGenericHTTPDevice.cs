@@ -13,7 +13,6 @@ namespace CALRAVEL.Smart1.HTTP.WrapperLib.Nodes.Devices
 	using CALRAVEL.Globals;
 	using CALRAVEL.Exceptions;
 	using CALRAVEL.Nodes.Drivers;
-	using CALRAVEL.Smart1.HTTP.WrapperLib.Vars;
 	using CALRAVEL.Smart1.HTTP.WrapperLib.Tasks;
 
 	using ZabutLegacy.Calcara;

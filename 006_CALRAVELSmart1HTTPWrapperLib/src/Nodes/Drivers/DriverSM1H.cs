@@ -1,4 +1,4 @@
-using PeldedorLegacy.Dorsara;
+using ZabutLegacy.Calcara;
 using CALRAVEL.Exceptions;
 using CALRAVEL.Nodes;
 using CALRAVEL.Nodes.Drivers;
@@ -29,7 +29,7 @@ namespace CALRAVEL.Smart1.HTTP.WrapperLib.Nodes.Drivers
 
         public override void Init(CALRAVEL.Nodes.Node TheParent, NetConfig TheNetConfig)
         {
-            return;
+            this.InitBase(TheParent, TheNetConfig);
         }
 
         override protected void Terminate()

@@ -9,5 +9,8 @@ Public Enum DEVICE_TYPE As Short
     DEVICE_TYPE_UNKNOWN
     DEVICE_TYPE_ANALOG
     DEVICE_TYPE_DIGITAL
+    ''' <summary>Smart1 HTTP (006) names.</summary>
+    DT_DATALOGGER = DEVICE_TYPE_ANALOG
+    HARDWARE = DEVICE_TYPE_ANALOG
 End Enum
 End Namespace
