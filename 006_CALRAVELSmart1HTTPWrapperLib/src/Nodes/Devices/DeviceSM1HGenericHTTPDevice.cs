@@ -246,30 +246,7 @@ namespace CALRAVEL.Smart1.HTTP.WrapperLib.Nodes.Devices
 
 									rdr.Close();
 
-									List<string> deviceList1 = new List<string>();
-									foreach (string dev in deviceList)
-									{
-										List<string> v1 = new List<string>();
-										if (devChan.ContainsKey(dev))
-											v1 = devChan[dev];
-
-										string dev1 = dev;
-										if (v1.Count > 0)
-										{
-											// Channels follow after ";;", each with a leading ";".
-											// For example "M;;;G;;D" with channels a and b becomes
-											// "M;;;G;;D;;;a;b".
-											dev1 += ";;";
-											foreach (string chan in v1)
-											{
-												dev1 += ";" + chan;
-											}
-										}
-
-										deviceList1.Add(dev1);
-									}
-
-									deviceList = deviceList1;
+									deviceList = FormatModelList(deviceList, devChan);
 
 									SetVarValueByNetRequestEx(cmd.Var, deviceList);
 								}
@@ -315,6 +292,37 @@ namespace CALRAVEL.Smart1.HTTP.WrapperLib.Nodes.Devices
 
 					throw new CALRAVELException(CALRAVELException.OPERATION_NOT_FOUND,"undefined Action");
 			}
+		}
+		/// <summary>
+		/// Appends each device entry's channels, so the model-list entries read
+		/// "model;;;gateway;;device;;;var1;var2".
+		/// </summary>
+		protected static List<string> FormatModelList(List<string> deviceList, Dictionary<string, List<string>> devChan)
+		{
+			List<string> deviceList1 = new List<string>();
+			foreach (string dev in deviceList)
+			{
+				List<string> v1 = new List<string>();
+				if (devChan.ContainsKey(dev))
+					v1 = devChan[dev];
+
+				string dev1 = dev;
+				if (v1.Count > 0)
+				{
+					// Channels follow after ";;", each with a leading ";".
+					// For example "M;;;G;;D" with channels a and b becomes
+					// "M;;;G;;D;;;a;b".
+					dev1 += ";;";
+					foreach (string chan in v1)
+					{
+						dev1 += ";" + chan;
+					}
+				}
+
+				deviceList1.Add(dev1);
+			}
+
+			return deviceList1;
 		}
 		protected void LogWithTimeStamp(string text)
 		{
