@@ -12,6 +12,7 @@ Public Enum VAR_MON As Short
     VM_INT
     ''' <summary>Smart1 HTTP (006): polled by the node</summary>
     POLL = VM_CHANGED
+    NOT_POLLED = VM_NONE
 End Enum
 
 ''' <summary>
