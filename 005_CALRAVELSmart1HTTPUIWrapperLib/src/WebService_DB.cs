@@ -122,7 +122,6 @@ namespace CALRAVEL.Smart1.HTTP.UI.WrapperLib
 
         public void Dispose()
         {
-            ConnStr = null;
             cGatewayIdList = null;
             cDeviceIdList = null;
 
