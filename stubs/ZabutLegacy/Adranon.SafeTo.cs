@@ -1,17 +1,15 @@
-// Stand-in for ZabutLegacy.Adranon's safe conversions (outside library, not served by any registry).
+// Stand-in for ZabutLegacy.Adranon.SafeTo (outside library): conversions that fall back to a default instead of throwing.
 using System;
 
 namespace ZabutLegacy.Adranon
 {
-    public static partial class SafeTo
+    public static class SafeTo
     {
-        /// <summary>The enum item named (or numbered) by the text, or the default when it can't be parsed.</summary>
-        public static T ToEnumItem<T>(string value, T defaultValue) where T : struct
+        /// <summary>The enum member named by text (case ignored), or defaultValue when none is.</summary>
+        public static T ToEnumItem<T>(string text, T defaultValue) where T : struct
         {
-            if (string.IsNullOrEmpty(value)) return defaultValue;
-            try { return (T)Enum.Parse(typeof(T), value.Trim(), true); }
-            catch (ArgumentException) { return defaultValue; }
-            catch (OverflowException) { return defaultValue; }
+            T value;
+            return Enum.TryParse(text, true, out value) && Enum.IsDefined(typeof(T), value) ? value : defaultValue;
         }
     }
 }

@@ -13,6 +13,8 @@ Public Enum VAR_MON As Short
     ''' <summary>Smart1 HTTP (006): polled by the node</summary>
     POLL = VM_CHANGED
     NOT_POLLED = VM_NONE
+    ' 008 Smart1 Modbus
+    VM_POLL = VM_INT
 End Enum
 
 ''' <summary>
@@ -34,6 +36,11 @@ Public Enum VAR_VALUE_BEHAVIOUR As UInteger
     VVB_WRITE = 16
     ''' <summary>La variabile Può essere usata pe il datalogger</summary>
     VVB_DATALOGGER = 32
+    ' 008 Smart1 Modbus: holding registers are read and written, events and ON_WRITE vars only written
+    VVB_HOLD = VVB_READ Or VVB_WRITE
+    VVB_EVENT = VVB_WRITE
+    VAR_VALUE_ON_WRITE = VVB_WRITE
+    VAR_VALUE_SYNC_BEFORE_POLL = VVB_READ Or VVB_WRITE
     ''' <summary>Smart1 HTTP (006) names</summary>
     VAR_VALUE_BEHAVIOUR_MODE_NORMAL = VVB_ANALOG
     VAR_VALUE_BEHAVIOUR_ACCESS_READONLY = VVB_READ

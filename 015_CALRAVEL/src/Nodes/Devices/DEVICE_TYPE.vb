@@ -9,6 +9,10 @@ Public Enum DEVICE_TYPE As Short
     DEVICE_TYPE_UNKNOWN
     DEVICE_TYPE_ANALOG
     DEVICE_TYPE_DIGITAL
+    ' 008 Smart1 Modbus
+    DT_WIZARD
+    DT_DEVICE
+    Sensor
     ''' <summary>Smart1 HTTP (006) names.</summary>
     DT_DATALOGGER = DEVICE_TYPE_ANALOG
     HARDWARE = DEVICE_TYPE_ANALOG
