@@ -19,7 +19,15 @@ Public Class TestNode
     Protected Overrides Sub TaskExecuted(te As Tasks.TaskExecution)
         If Not te.Task.Command.Success Then ProcessTaskError(te)
     End Sub
+    ''' <summary>One poll read for each monitored var that has none pending.</summary>
     Protected Overrides Sub PollDevices()
+        For Each d As Device In Devices
+            For Each v As Var In d.Vars
+                If v.VarMon <> VAR_MON.VM_NONE AndAlso Not v.ReadRequested Then
+                    TaskAdd(New TestTask(New TestCommand(TASK_ACTION.TA_POLL_VAR, Driver, d, v, Nothing, True)), TASK_PRIORITY.NORMAL)
+                End If
+            Next
+        Next
     End Sub
 End Class
 
@@ -85,8 +93,8 @@ End Class
 
 Public Class TestCommand
     Inherits Tasks.TaskCommand
-    Public Sub New(action As TASK_ACTION, driver As Driver, device As Device, var As Var, args As ArrayList)
-        MyBase.New(driver, device, var, False)
+    Public Sub New(action As TASK_ACTION, driver As Driver, device As Device, var As Var, args As ArrayList, Optional poll As Boolean = False)
+        MyBase.New(driver, device, var, poll)
         Me.Action = action
         If args IsNot Nothing Then Me.Args.AddRange(args)
     End Sub

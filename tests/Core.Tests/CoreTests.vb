@@ -52,6 +52,25 @@ Public Class CoreTests
     End Sub
 
     <Fact>
+    Public Sub AMonitoredVarIsPolledAgainAfterEachPoll()
+        Registers()("6/VALUE") = 1
+        Using nodes As New Nodes
+            Dim v = nodes.Add(Address("port-poll", "6", "VALUE"), New VarGenericParameters)
+            v.VarMon = VAR_MON.VM_INT
+            nodes.Online = True
+            For Each expected In {1, 2, 3}
+                Registers()("6/VALUE") = expected
+                Dim until = Date.Now.AddSeconds(10)
+                Do Until (v.ValueIsValid AndAlso CInt(v.Value) = expected) OrElse Date.Now > until
+                    Threading.Thread.Sleep(50)
+                Loop
+                Assert.Equal(expected, CInt(v.Value))
+            Next
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AReadOfAMissingRegisterFailsWithTheDriversError()
         Using nodes As New Nodes
             Dim v = nodes.Add(Address("port-err", "9", "SETPOINT"), New VarGenericParameters)
