@@ -364,12 +364,15 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 						_master.WriteSingleRegister(address, 1112, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_PT100_GAIN:
+                        Data = (float)((TaskCommand)cmd).Args[1];
                         _master.WriteMultipleRegisters(address, 1108, ConvertSingle2DWord(Data));
                         break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_PT100_OFFSET:
+                        Data = (float)((TaskCommand)cmd).Args[1];
                         _master.WriteMultipleRegisters(address, 1110, ConvertSingle2DWord(Data));
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_UR_GAIN:
+                        Data = (float)((TaskCommand)cmd).Args[1];
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_URTBB.VAR_UR_GAIN - address: " + address.ToString());
                         _master.WriteMultipleRegisters(address, 1100, ConvertSingle2DWord(Data)); //OK
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_URTBB.VAR_UR_GAIN - ConvertSingle2DWord(OutData): " + ConvertSingle2DWord(Data).ToString());
@@ -378,12 +381,14 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
                         Thread.Sleep(1500);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_UR_OFFSET:
+                        Data = (float)((TaskCommand)cmd).Args[1];
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_URTBB.VAR_UR_OFFSET - address: " + address.ToString());
                         _master.WriteMultipleRegisters(address, 1102, ConvertSingle2DWord(Data));
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_URTBB.VAR_UR_OFFSET - ConvertSingle2DWord(OutData): " + ConvertSingle2DWord(Data).ToString());
                         Thread.Sleep(1500);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_T_GAIN:
+                        Data = (float)((TaskCommand)cmd).Args[1];
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_URTBB.VAR_T_GAIN - address: " + address.ToString());
                         _master.WriteMultipleRegisters(address, 1104, 
                             ConvertSingle2DWord(Data));
@@ -391,6 +396,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 						Thread.Sleep(1500);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_T_OFFSET:
+                        Data = (float)((TaskCommand)cmd).Args[1];
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_URTBB.VAR_T_OFFSET - address: " + address.ToString());
                         _master.WriteMultipleRegisters(address, 1106, ConvertSingle2DWord(Data));
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_URTBB.VAR_T_OFFSET - ConvertSingle2DWord(OutData): " + ConvertSingle2DWord(Data).ToString());
@@ -1054,12 +1060,15 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 						_master.WriteSingleRegister(address, 1112, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_GAIN:
+						Data = (float)((TaskCommand)cmd).Args[1];
 						_master.WriteMultipleRegisters(address, 1108, ConvertSingle2DWord(Data));
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_OFFSET:
+						Data = (float)((TaskCommand)cmd).Args[1];
 						_master.WriteMultipleRegisters(address, 1110, ConvertSingle2DWord(Data));
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_UR_GAIN:
+                        Data = (float)((TaskCommand)cmd).Args[1];
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_LoRaWAN.VAR_UR_GAIN - address: " + address.ToString());
                         _master.WriteMultipleRegisters(address, 1100, ConvertSingle2DWord(Data));
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_LoRaWAN.VAR_UR_GAIN - ConvertSingle2DWord(OutData): " + ConvertSingle2DWord(Data).ToString());
@@ -1067,18 +1076,21 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 						Thread.Sleep(1500);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_UR_OFFSET:
+                        Data = (float)((TaskCommand)cmd).Args[1];
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_LoRaWAN.VAR_UR_OFFSET - address: " + address.ToString());
                         _master.WriteMultipleRegisters(address, 1102, ConvertSingle2DWord(Data));
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_LoRaWAN.VAR_UR_OFFSET - ConvertSingle2DWord(OutData): " + ConvertSingle2DWord(Data).ToString());
 						Thread.Sleep(1500);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_T_GAIN:
+                        Data = (float)((TaskCommand)cmd).Args[1];
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_LoRaWAN.VAR_T_GAIN - address: " + address.ToString());
                         _master.WriteMultipleRegisters(address, 1104, ConvertSingle2DWord(Data));
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_LoRaWAN.VAR_T_GAIN - ConvertSingle2DWord(OutData): " + ConvertSingle2DWord(Data).ToString());
 						Thread.Sleep(1500);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_T_OFFSET:
+                        Data = (float)((TaskCommand)cmd).Args[1];
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_LoRaWAN.VAR_T_OFFSET - address: " + address.ToString());
                         _master.WriteMultipleRegisters(address, 1106, ConvertSingle2DWord(Data));
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_LoRaWAN.VAR_T_OFFSET - ConvertSingle2DWord(OutData): " + ConvertSingle2DWord(Data).ToString());
