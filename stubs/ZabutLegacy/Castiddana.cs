@@ -1,5 +1,5 @@
 // Stand-in for ZabutLegacy.Castiddana (outside library): COMMSettings, a serial line setting kept as the
-// text that NetConfig.Port.Settings holds ("baud,databits,parity,stopbits", e.g. "9600,8,None,One").
+// text that NetConfig.Port.Settings holds ("9600, 8, N, 1": baud, data bits, parity letter, stop bits).
 using System;
 using System.IO.Ports;
 
@@ -7,19 +7,21 @@ namespace ZabutLegacy.Castiddana
 {
     public class COMMSettings
     {
+        private static readonly string[] StopBitsText = { "0", "1", "2", "1.5" };   // by StopBits value
+
         public COMMSettings(int baudRate, int dataBits, Parity parity, StopBits stopBits)
         {
             BaudRate = baudRate; DataBits = dataBits; Parity = parity; StopBits = stopBits;
         }
 
-        /// <summary>Parses ToString's text; fields left out keep 9600, 8, None, One (a lone number is the baud rate).</summary>
+        /// <summary>Parses ToString's text; fields left out keep 9600, 8, N, 1 (a lone number is the baud rate).</summary>
         public COMMSettings(string settings) : this(9600, 8, Parity.None, StopBits.One)
         {
             string[] f = (settings ?? "").Split(',');
             if (f[0].Trim() != "") BaudRate = int.Parse(f[0]);
             if (f.Length > 1) DataBits = int.Parse(f[1]);
-            if (f.Length > 2) Parity = (Parity)Enum.Parse(typeof(Parity), f[2], true);
-            if (f.Length > 3) StopBits = (StopBits)Enum.Parse(typeof(StopBits), f[3], true);
+            if (f.Length > 2) Parity = (Parity)"NOEMS".IndexOf(char.ToUpperInvariant(f[2].Trim()[0]));
+            if (f.Length > 3) StopBits = (StopBits)Array.IndexOf(StopBitsText, f[3].Trim());
         }
 
         public int BaudRate { get; set; }
@@ -29,7 +31,7 @@ namespace ZabutLegacy.Castiddana
 
         public override string ToString()
         {
-            return string.Format("{0},{1},{2},{3}", BaudRate, DataBits, Parity, StopBits);
+            return string.Format("{0}, {1}, {2}, {3}", BaudRate, DataBits, "NOEMS"[(int)Parity], StopBitsText[(int)StopBits]);
         }
     }
 }

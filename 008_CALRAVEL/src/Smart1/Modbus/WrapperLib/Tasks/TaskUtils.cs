@@ -25,6 +25,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Tasks
                 case TASK_ACTION.TOA_READ:
                 case TASK_ACTION.TOA_WRITE:
                     tc = new TaskCommandURTBBSimple(driver, device, var, true);
+                    if (args != null) tc.Args.AddRange(args);
                     break;
                 case TASK_ACTION.TOA_READ_HIGH_PRI:
                 case TASK_ACTION.TOA_WRITE_HIGH_PRI:
@@ -32,8 +33,8 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Tasks
                     break;
                 case TASK_ACTION.TOA_TEST:
                     tc = new TaskCommandURTBBSimple(driver, device, var, false);
-                    // Only the test action copies args, so it must not be null here; the other
-                    // actions ignore args.
+                    // The test action needs args; reads and writes copy them when given (the
+                    // value of a write), the high-priority actions ignore them.
                     tc.Args.AddRange(args.GetRange(0, args.Count));
                     break;
                 default:

@@ -1059,6 +1059,36 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 1112, dataToSetSingle);
 						break;
+					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_TYPE:
+						Data = (float)((TaskCommand)cmd).Args[1];
+						dataToSetSingle = (ushort)Data;
+						_master.WriteSingleRegister(address, 204, dataToSetSingle);
+						break;
+					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_LOW:
+						Data = (float)((TaskCommand)cmd).Args[1];
+						dataToSetSingle = (ushort)Data;
+						_master.WriteSingleRegister(address, 205, dataToSetSingle);
+						break;
+					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_HIGH:
+						Data = (float)((TaskCommand)cmd).Args[1];
+						dataToSetSingle = (ushort)Data;
+						_master.WriteSingleRegister(address, 206, dataToSetSingle);
+						break;
+					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_BREAK:
+						Data = (float)((TaskCommand)cmd).Args[1];
+						dataToSetSingle = (ushort)Data;
+						_master.WriteSingleRegister(address, 207, dataToSetSingle);
+						break;
+					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_SAMPLING_TIME:
+						Data = (float)((TaskCommand)cmd).Args[1];
+						dataToSetSingle = (ushort)Data;
+						_master.WriteSingleRegister(address, 352, dataToSetSingle);
+						break;
+					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_TX_TIME:
+						Data = (float)((TaskCommand)cmd).Args[1];
+						dataToSetSingle = (ushort)Data;
+						_master.WriteSingleRegister(address, 353, dataToSetSingle);
+						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_GAIN:
 						Data = (float)((TaskCommand)cmd).Args[1];
 						_master.WriteMultipleRegisters(address, 1108, ConvertSingle2DWord(Data));
