@@ -2,7 +2,7 @@ Imports System.Data.Common
 Imports ClassiBase.GlobalFunctions
 
 ''' <summary>
-''' Table collection contract for grouped objects; it adds only this enum.
+''' Table collection contract for grouped objects; it adds the group settings and this enum.
 ''' </summary>
 Public Interface IMyTableCollBaseGroup(Of T1 As {IMyCollObj(Of T2)}, T2 As IComparable) : Inherits IMyTableCollBase(Of T1, T2)
     ''' <summary>
@@ -12,5 +12,13 @@ Public Interface IMyTableCollBaseGroup(Of T1 As {IMyCollObj(Of T2)}, T2 As IComp
         TP_INTEGER = 0
         TP_STRING = 1
     End Enum
+
+    Property CampoGruppo As String
+
+    Property StoredProcedureGruppi As String
+
+    Property Parametro As String
+
+    Property TipoParametro As TIPO_PARAMETRO
 
 End Interface

@@ -111,7 +111,7 @@ Public Class NodeC308
                             _task = New TaskC308(taskaction, Me.Driver, device, var)
 
                         End If
-                        TaskAdd(_task, PeldedorLegacy.Dorsara.TASK_PRIORITY.TSP_NORMAL)
+                        TaskAdd(_task, ZabutLegacy.Calcara.TASK_PRIORITY.TSP_NORMAL)
 
                     End If
 
