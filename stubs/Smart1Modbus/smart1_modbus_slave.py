@@ -6,8 +6,9 @@ Input and holding registers live in memory per slave address, so reads return wh
 
   python3 stubs/Smart1Modbus/smart1_modbus_slave.py [--link /tmp/ttyCALRAVEL0] [--timeout SECS]
           [--device ADDR:MODEL ...]     (default 1:URT-BB-A 2:RTD-BB-A 3:URT-BB-L 4:RTD-BB-L 10:C901 11:PD1000)
+The program is then started with MONO_CONFIG=<link>.mono-config (written here, see write_mono_config).
 """
-import argparse, ctypes, os, signal, struct, subprocess, sys, termios, time, tty
+import argparse, ctypes, os, re, signal, struct, subprocess, sys, termios, time, tty
 
 SENSOR_TYPE = {"URT-BB-A": 0, "URT-BB-L": 0, "RTD-BB-A": 2, "RTD-BB-L": 2}
 
@@ -135,6 +136,23 @@ def serve(fd, slaves, deadline):
                 os.write(fd, frame(bytes([req[0], req[1]]) + result))
 
 
+def write_mono_config(path):
+    """Mono's SerialPort sets DTR/RTS when it opens a port; on a pseudo-terminal this kernel answers ENOTTY
+    and Open fails. This copy of Mono's config answers that one call with isatty(fd) (the pty has no
+    modem lines); a program run with MONO_CONFIG=path opens the link like a serial port."""
+    try:
+        with open("/etc/mono/config") as f:
+            text = f.read()
+    except OSError:
+        return None
+    entry = '<dllmap dll="MonoPosixHelper" target="$mono_libdir/libMonoPosixHelper.so" os="!windows">' \
+            '<dllentry dll="libMonoPosixHelper.so" name="set_signal" target="isatty"/></dllmap>'
+    text = re.sub(r'<dllmap dll="MonoPosixHelper"[^>]*/>', lambda m: entry, text)
+    with open(path, "w") as f:
+        f.write(text)
+    return path
+
+
 def main():
     ap = argparse.ArgumentParser()
     ap.add_argument("--link", default="/tmp/ttyCALRAVEL0")
@@ -160,7 +178,10 @@ def main():
     fd = os.open(own, os.O_RDWR | os.O_NOCTTY)
     tty.setraw(fd)
     signal.signal(signal.SIGTERM, lambda *_: sys.exit(0))
+    mono_config = write_mono_config(a.link + ".mono-config")
     print("Smart1 Modbus stand-in on %s: %s" % (a.link, ", ".join(devices)), flush=True)
+    if mono_config:
+        print("start the program with MONO_CONFIG=" + mono_config, flush=True)
     try:
         serve(fd, slaves, None if a.timeout is None else time.time() + a.timeout)
     finally:
