@@ -1,7 +1,9 @@
 using System;
 using System.Collections;
+using System.Collections.Generic;
 using System.IO.Ports;
 using CALRAVEL.Exceptions;
+using CALRAVEL.NetScanLibrary;
 using CALRAVEL.Nodes.Devices;
 using CALRAVEL.Nodes.Drivers;
 using CALRAVEL.Vars;
@@ -135,6 +137,28 @@ namespace Smart1Modbus.Tests
             Done(lora.ExecuteVarWrite("VAR_LOOP_HIGH", 80f));
             Read(lora, "VARS_FD_SETUP_LOOP");
             Assert.Equal(80d, Convert.ToDouble(lora.GetVarProp("VAR_LOOP_HIGH", "Value")));
+        }
+
+        [Fact]
+        public void Smart1ModbusScanListsTheDevicesByModel()
+        {
+            var found = new List<string>();
+            var complete = new System.Threading.ManualResetEvent(false);
+            var scan = new Scan
+            {
+                deviceType = Scan.DEVTYPE_ENUM.SMART1_MODBUS, portType = PORT_TYPE.RS485_PORT, address = _standIn.Link,
+                fromAddress = 1, toAddress = 5, timeout = 500, retry = 1, IsNetScan = true,
+                filePath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd('/') + "/",
+            };
+            scan.AddScanResult += (model, address, sr) => found.Add(address + " " + model);
+            scan.LabelStatus += text => { };
+            scan.ProgressBar += (minimum, maximum, value) => { };
+            scan.ScanComplete += () => complete.Set();
+            Assert.True(scan.StartScan(), scan.myEx.Message);
+            Assert.True(complete.WaitOne(120000), "scan not complete");
+            Assert.Equal(4, found.Count);
+            Assert.Contains(found, f => f.StartsWith("1 URT-BB"));
+            Assert.Contains(found, f => f.StartsWith("3 URT-BB-L"));
         }
     }
 }
