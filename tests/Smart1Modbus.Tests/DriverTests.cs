@@ -152,11 +152,13 @@ namespace Smart1Modbus.Tests
             };
             scan.AddScanResult += (model, address, sr) => found.Add(address + " " + model);
             scan.LabelStatus += text => { };
+            var info = new List<string>();
+            scan.InfoText += text => info.Add(text);
             scan.ProgressBar += (minimum, maximum, value) => { };
             scan.ScanComplete += () => complete.Set();
             Assert.True(scan.StartScan(), scan.myEx.Message);
             Assert.True(complete.WaitOne(120000), "scan not complete");
-            Assert.Equal(4, found.Count);
+            Assert.True(found.Count == 4, string.Join("; ", found) + " / " + string.Join("; ", info));
             Assert.Contains(found, f => f.StartsWith("1 URT-BB"));
             Assert.Contains(found, f => f.StartsWith("3 URT-BB-L"));
         }
