@@ -104,11 +104,16 @@ namespace Smart1Modbus.Tests
         }
 
         [Fact]
-        public void CalibrationGainAndOffsetWritesAreReadBack()
+        public void CalibrationGainAndOffsetWritesAreReadBackLowWordFirst()
         {
             Device pt100 = Add(2, "DM_PT100", "VAR_PT100_GAIN").Parent;
             Done(pt100.ExecuteVarWrite("VAR_PT100_GAIN", 1.25f));
             Assert.Equal(1.25f, Convert.ToSingle(Read(pt100, "VAR_PT100_GAIN")));
+            using (var port = new SerialPort(_standIn.Link))
+            {
+                port.Open();   // 1.25f is 0x3FA00000: the low word goes to the first register
+                Assert.Equal(new ushort[] { 0x0000, 0x3FA0 }, CALRAVEL.Modbus.Device.ModbusSerialMaster.CreateRtu(port).ReadHoldingRegisters(2, 1108, 2));
+            }
             Done(pt100.ExecuteVarWrite("VARS_FD_CAL_URT_WRITE", BinSerializeEx.ObjectToBytes(new float[] { 1.5f, -2.25f, 0.75f, 3f })));
             Read(pt100, "VARS_FD_CAL_URT");
             Assert.Equal(-2.25f, Convert.ToSingle(pt100.GetVarProp("VAR_UR_OFFSET", "Value")));
