@@ -5,10 +5,10 @@ pair. The other end is a link (default /tmp/ttyCALRAVEL0) that the program's por
 Input and holding registers live in memory per slave address, so reads return what writes stored.
 
   python3 stubs/Smart1Modbus/smart1_modbus_slave.py [--link /tmp/ttyCALRAVEL0] [--timeout SECS]
-          [--device ADDR:MODEL ...]     (default 1:URT-BB-A 2:RTD-BB-A 3:URT-BB-L 4:RTD-BB-L 10:C901 11:PD1000)
+          [--die-with-parent] [--device ADDR:MODEL ...]     (default 1:URT-BB-A 2:RTD-BB-A 3:URT-BB-L 4:RTD-BB-L 10:C901 11:PD1000)
 The program is then started with MONO_CONFIG=<link>.mono-config (written here, see write_mono_config).
 """
-import argparse, ctypes, os, re, signal, struct, subprocess, sys, termios, time, tty
+import argparse, ctypes, os, re, select, signal, struct, subprocess, sys, termios, time, tty
 
 SENSOR_TYPE = {"URT-BB-A": 0, "URT-BB-L": 0, "RTD-BB-A": 2, "RTD-BB-L": 2}
 
@@ -106,9 +106,11 @@ def request_length(buf):
     return 8
 
 
-def serve(fd, slaves, deadline):
+def serve(fd, slaves, deadline, parent):
     buf = b""
-    while deadline is None or time.time() < deadline:
+    while (deadline is None or time.time() < deadline) and (parent is None or os.getppid() == parent):
+        if not select.select([fd], [], [], 0.5)[0]:
+            continue
         try:
             chunk = os.read(fd, 256)
         except OSError:
@@ -158,6 +160,7 @@ def main():
     ap.add_argument("--link", default="/tmp/ttyCALRAVEL0")
     ap.add_argument("--timeout", type=float, default=None, help="exit after this many seconds")
     ap.add_argument("--device", action="append", default=None, help="ADDR:MODEL")
+    ap.add_argument("--die-with-parent", action="store_true", help="exit when the process that started it ends")
     a = ap.parse_args()
     devices = a.device or ["1:URT-BB-A", "2:RTD-BB-A", "3:URT-BB-L", "4:RTD-BB-L", "10:C901", "11:PD1000"]
     slaves = {}
@@ -183,7 +186,7 @@ def main():
     if mono_config:
         print("start the program with MONO_CONFIG=" + mono_config, flush=True)
     try:
-        serve(fd, slaves, None if a.timeout is None else time.time() + a.timeout)
+        serve(fd, slaves, None if a.timeout is None else time.time() + a.timeout, os.getppid() if a.die_with_parent else None)
     finally:
         socat.terminate()
         socat.wait()

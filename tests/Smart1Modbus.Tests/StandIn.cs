@@ -23,7 +23,7 @@ namespace Smart1Modbus.Tests
             string root = AppDomain.CurrentDomain.BaseDirectory;
             while (!File.Exists(Path.Combine(root, "CALRAVEL.sln"))) root = Path.GetDirectoryName(root.TrimEnd('/'));
             _process = Process.Start(new ProcessStartInfo("python3",
-                "\"" + Path.Combine(root, "stubs", "Smart1Modbus", "smart1_modbus_slave.py") + "\" --timeout 600 --link " + Link)
+                "\"" + Path.Combine(root, "stubs", "Smart1Modbus", "smart1_modbus_slave.py") + "\" --die-with-parent --timeout 600 --link " + Link)
             { UseShellExecute = false, RedirectStandardOutput = true });
             _process.StandardOutput.ReadLine();   // the ready line
             for (int i = 0; i < 100 && !File.Exists(Link); i++) Thread.Sleep(50);
