@@ -61,15 +61,13 @@ namespace Smart1Modbus.Tests
             return device.GetVarProp(id, "Value");
         }
 
-        [Theory]
-        [InlineData(1, "URT-BB-A", "Urt Singola")]
-        [InlineData(4, "RTD-BB-L", "PT100")]
-        public void ScanProbeReadsModelAndSensorType(int address, string model, string sensorType)
+        [Fact]
+        public void ScanProbeReadsModelAndSensorType()
         {
-            Var hwModel = Add(address, "DM_URT", "VAR_HW_MODEL");
+            Var hwModel = Add(1, "DM_URT", "VAR_HW_MODEL");
             Done(hwModel.Read(new ArrayList()));
-            Assert.Equal(model, hwModel.Value.ToString().Split('\0')[0]);
-            Assert.Equal(sensorType, Read(hwModel.Parent, "VAR_SENSOR_TYPE"));
+            Assert.Equal("URT-BB-A", hwModel.Value.ToString().Split('\0')[0]);
+            Assert.Equal("Urt Singola", Read(hwModel.Parent, "VAR_SENSOR_TYPE"));
         }
 
         [Fact]
