@@ -132,6 +132,14 @@ namespace Smart1Modbus.Tests
         }
 
         [Fact]
+        public void ManufacturerSensorSerialNumberIsWrittenOneCharacterPerRegister()
+        {
+            Device urt = Add(2, "DM_PT100", "VAR_SENSOR_SN").Parent;
+            Done(urt.ExecuteVarWrite("VAR_SENSOR_SN", "AB12"));
+            Assert.StartsWith("AB12004002", Read(urt, "VAR_SENSOR_SN").ToString());
+        }
+
+        [Fact]
         public void LoRaDeviceReadsAndWritesThroughItsOwnChain()
         {
             Device lora = Add(3, "DM_URT_BB_L", "VARS_FD_REALTIME1").Parent;
