@@ -190,6 +190,8 @@ def main():
     finally:
         socat.terminate()
         socat.wait()
+        if mono_config:
+            os.remove(mono_config)
 
 
 if __name__ == "__main__":

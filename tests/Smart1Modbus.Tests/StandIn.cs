@@ -34,6 +34,7 @@ namespace Smart1Modbus.Tests
         public void Dispose()
         {
             if (!_process.HasExited) { _process.Kill(); _process.WaitForExit(5000); }
+            File.Delete(Link + ".mono-config");
         }
     }
 }
