@@ -159,7 +159,7 @@ namespace CALRAVEL.OneWire.Container
         private double _highAlarm = 85;
         private double _lowAlarm = -40;
 
-        internal OneWireContainer21(byte[] rom) : base(rom) { }
+        internal OneWireContainer21(byte[] rom) : base(rom) { RateMs = 60000; }
 
         public byte[] ReadDevice()
         {
@@ -259,7 +259,7 @@ namespace CALRAVEL.OneWire.Container
             internal double[] Samples;
         }
 
-        internal OneWireContainer41(byte[] rom, bool batteryFlag) : base(rom) { _batteryFlag = batteryFlag; }
+        internal OneWireContainer41(byte[] rom, bool batteryFlag) : base(rom) { _batteryFlag = batteryFlag; RateMs = 1000; }
 
         public byte[] ReadDevice()
         {
