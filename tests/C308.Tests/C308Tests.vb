@@ -55,17 +55,30 @@ Public Class C308Tests
     End Function
 
     <Fact>
-    Public Sub TheScanFindsTheButtonAndItsModelAtAddressZero()
-        Using nodes As New Nodes
-            For Each b In {New With {.Port = 31, .Rom = B21, .Model = "Temp"}, New With {.Port = 32, .Rom = B22, .Model = "Temp 1F"}}
-                Dim serial = Open(nodes, b.Port, b.Rom, "DM_UNKNOWN", "0", "VAR_SERIAL_NUMBER")
-                Dim model = serial.Parent.Vars.ItemFromID("VAR_MODEL")
-                Done(serial.Read(New ArrayList))
-                Assert.Equal(b.Rom, CStr(serial.Value))
-                Assert.Equal(b.Model, CStr(model.Value))
-            Next
-            nodes.Online = False
-        End Using
+    Public Sub TheStartsScanFindsTheButtonAndItsModel()
+        For Each b In {New With {.Port = 31, .Rom = B21, .Model = "C308 Temp Datalogger"}, New With {.Port = 32, .Rom = B22, .Model = "C308 Temp 1F Datalogger"}}
+            Environment.SetEnvironmentVariable("ONEWIRE_BUTTONS_COM" & b.Port, b.Rom)
+            Dim f As New CALRAVEL.Start.fMain()
+            Try
+                f.Show()
+                f.cmbDeviceType.SelectedItem = "C308"
+                f.cmbPortType.SelectedItem = "ASYMETRIC_SERIAL_PORT"
+                f.txtAddress.Text = "COM" & b.Port
+                f.txtFilePath.Text = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c) & "/"
+                f.btnScan.PerformClick()
+                Dim until = Date.Now.AddSeconds(30)
+                Do While (f.btnScan.Text <> "Scan" OrElse Not f.btnScan.Enabled) AndAlso Date.Now < until
+                    Windows.Forms.Application.DoEvents()
+                    Threading.Thread.Sleep(20)
+                Loop
+                Windows.Forms.Application.DoEvents()
+                Assert.Equal(1, f.lvDevices.Items.Count)
+                Assert.Equal(b.Model, f.lvDevices.Items(0).Text)
+                Assert.Equal(b.Rom, f.lvDevices.Items(0).SubItems(1).Text)
+            Finally
+                f.Close()
+            End Try
+        Next
     End Sub
 
     <Fact>
