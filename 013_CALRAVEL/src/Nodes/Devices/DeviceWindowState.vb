@@ -42,6 +42,12 @@ Public Class DeviceWindowState
     ''' </summary>
     Public Property SettingControls As Boolean
 
+    ''' <summary>
+    ''' True during the first pass only, before any read has had time to finish (the C308 windows
+    ''' keep showing "updating..." until it has gone).
+    ''' </summary>
+    Public Property FirstTime As Boolean = True
+
     Public ReadOnly Property Vars As New MonitoredVars
 
     Public Property MonitorEnabled As Boolean
@@ -75,6 +81,7 @@ Public Class DeviceWindowState
                 v.Poll()
             Next
             RaiseEvent UpdateUI()
+            FirstTime = False
         Finally
             If _monitorEnabled Then _timer.Start()
         End Try

@@ -23,8 +23,13 @@ Public Class MonitoredVar
         _service = service
     End Sub
 
+    ''' <summary>
+    ''' After a good read, the variable's current value, so a read made through the service since
+    ''' (ExecuteVarRead, as the C308 windows do before reading this) shows here too.
+    ''' </summary>
     Public ReadOnly Property Value As Object
         Get
+            If _valueIsValid Then Return _service.Var_GetValue(_address, _varName)
             Return _value
         End Get
     End Property
