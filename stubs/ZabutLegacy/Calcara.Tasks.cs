@@ -86,7 +86,8 @@ namespace ZabutLegacy.Calcara
         public void LinkTask(Task task, object target) { _linked.Add(new KeyValuePair<Task, object>(task, target)); }
         public Task Clone() { var t = (Task)MemberwiseClone(); return t; }
 
-        protected virtual void Dispose(bool disposing) { }
+        /// <summary>Disposing a task disposes its command.</summary>
+        protected virtual void Dispose(bool disposing) { if (disposing && Command != null) Command.Dispose(); }
         public void Dispose() { Dispose(true); GC.SuppressFinalize(this); }
     }
 
@@ -126,7 +127,8 @@ namespace ZabutLegacy.Calcara
         public TASK_PRIORITY Priority { get; private set; }
         public double MSecsTimeout { get; private set; }
         public TaskAsyncResult AsyncResult { get; private set; }
-        public void Dispose() { }
+        /// <summary>Disposing an execution disposes its task.</summary>
+        public void Dispose() { if (Task != null) Task.Dispose(); }
     }
 
     /// <summary>Passive priority queue: the owner locks it and runs items from index 0.</summary>

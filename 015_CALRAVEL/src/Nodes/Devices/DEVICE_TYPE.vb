@@ -55,5 +55,7 @@ Public Enum DEVICE_TYPE As Short
     ' C308 (002)
     DT_C308 = DEVICE_TYPE_ANALOG
     DEVICE_TYPE_NONE = DEVICE_TYPE_UNKNOWN
+    ''' <summary>Smart1 HTTP (006) names.</summary>
+    HARDWARE = DEVICE_TYPE_ANALOG
 End Enum
 End Namespace
