@@ -394,8 +394,9 @@ Namespace Tasks
         End Property
 
         ''' <summary>
-        ''' Hides the base Dispose by signature. It runs only through a TaskExecution reference; a
-        ''' call through Calcara.TaskExecution leaves ReadRequested set.
+        ''' Hides the base Dispose by signature. A call through Calcara.TaskExecution disposes the
+        ''' task and its command, whose Dispose clears ReadRequested for poll requests too.
+
         ''' </summary>
         Public Overloads Sub Dispose()
             Dim tc As Tasks.TaskCommand = _task.Command

@@ -12,6 +12,8 @@ Public Enum VAR_MON As Short
     VM_INT
     ''' <summary>C308 (002): the polled mode, as AllPolledDevicesInError reads it</summary>
     VM_POLLED = VM_CHANGED
+    ''' <summary>Smart1 HTTP (006): polled by the node</summary>
+    POLL = VM_CHANGED
     NOT_POLLED = VM_NONE
     ' 008 Smart1 Modbus
     VM_POLL = VM_INT
@@ -149,6 +151,16 @@ Public Enum VAR_VALUE_BEHAVIOUR As UInteger
     READPOSTWRITE_ALWAYS = VVB_READ
     WRITEINCACHE = VVB_WRITE
     READWHATEVER = VVB_READ
+    ''' <summary>Smart1 HTTP (006) names</summary>
+    VAR_VALUE_BEHAVIOUR_MODE_NORMAL = VVB_ANALOG
+    VAR_VALUE_BEHAVIOUR_ACCESS_READONLY = VVB_READ
+    VAR_VALUE_BEHAVIOUR_ACCESS_READWRITE = VVB_READ Or VVB_WRITE
+End Enum
+
+''' How a var's value is converted (VarGenericParameters.ValueType). VCT_POSITION is a
+''' "longitude,latitude" text split into the var's subvariables.
+Public Enum VAR_CONVERT_TYPE As Short
+    VCT_POSITION = 6
 End Enum
 
 End Namespace
