@@ -47,6 +47,7 @@ Public Module Driver
     ''' <summary>Polls a var as the node does when a window monitors it, until its datalogger holds blocks.</summary>
     Public Function Download(v As Var, Optional msecs As Integer = 40000) As List(Of StruttureDati.Datalogger.DLEntry)
         v.Datalogger.Enabled = True
+        v.Datalogger.DownloadInterval = 1
         v.Interval = 1
         v.VarMon = VAR_MON.VAR_CONT_MON
         Dim entries As New List(Of StruttureDati.Datalogger.DLEntry)

@@ -424,7 +424,7 @@ Namespace Tasks
             Return CType(MyBase.Item(index), TaskExecution)
         End Function
 
-        Public Shadows Sub Remove(ByVal te As Calcara.TaskExecution)
+        Public Shadows Sub Remove(ByVal te As TaskExecution)
             SyncLock _lockObj
                 If te IsNot Nothing Then
                     If MyBase.Contains(te) Then
