@@ -3,7 +3,7 @@ Imports System.ComponentModel
 Imports CALRAVEL.Nodes
 Imports CALRAVEL.Nodes.Devices
 Public Class fSM1TCPD9018
-    Inherits Devices.DeviceWindowPlus
+    Inherits DeviceWindowPlus
 
     'Designer: Manufacturer tab
 

@@ -176,6 +176,43 @@ Partial Public Class fSM1TCPD9019
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Opens the window of the Smart1 device on the double-clicked channel, reached through this
+    ''' device's Smart1 pass-through, in a node collection of its own. This window hides until that
+    ''' one closes (FormClosedEventHandler, finishFD).
+    ''' </summary>
+    Private Sub ucChannels_dgwChannelsCellDoubleClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles ucChannels.dgwChannelsCellDoubleClick
+        If e.RowIndex < 0 OrElse _channels Is Nothing OrElse e.RowIndex >= _channels.Length Then Exit Sub
+        Try
+            Dim nc As CALRAVEL.Nodes.Drivers.NetConfig
+            nc.Assembly.FilePath = CALRAVEL.Globals.GlobalFunctions.GetAssemblyDirectory() & "\"
+            nc.Assembly.FileName = "CALRAVEL.Smart1.Wired.WrapperLib.dll"
+            nc.Port.Type = CALRAVEL.Nodes.Drivers.PORT_TYPE.PT_TCP
+            nc.Port.Address = CStr(_service.GetLogVar(_address, "AddressDriver"))
+            Dim va As New CALRAVEL.Vars.VarAddress
+            va.NetConfig = nc
+            va.DeviceModel = "DM_UNKNOWN"
+            va.DeviceAddress = _channels(e.RowIndex).ADDRESS.ToString
+            va.ID = "VAR_MODEL"
+            pr_nodes = New CALRAVEL.Nodes.Nodes
+            Dim v = pr_nodes.Add(va)
+            v.Parent.Parent.Parent.Driver.ExtDriver = New RalravikTCPD9019
+            pr_nodes.Online = True
+            pr_dw = v.Parent.DeviceWindow
+            pr_dw.IsManufacturerLogon = _IsManufacturerLogon
+            pr_dw.IsMaintenanceLogon = _IsMaintenanceLogon
+            pr_dw.IsUserLogon = _IsUserLogon
+            AddHandler CType(pr_dw, Form).FormClosed, AddressOf FormClosedEventHandler
+            Me.Hide()
+            pr_dw.Show()
+        Catch ex As Exception
+            If pr_nodes IsNot Nothing Then pr_nodes.Dispose()
+            pr_nodes = Nothing
+            pr_dw = Nothing
+            Windows.Forms.MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End Try
+    End Sub
+
     Private Sub ucManufacturer_bSetClick(sender As Object, e As EventArgs) Handles ucManufacturer.bSetClick
         _service.SetLogVar(_address, "SDMemThreshold", CDbl(ucManufacturer.nudSDMemDelTresh.Value))
         _service.SetLogVar(_address, "SDNumFilesThreshold", CInt(ucManufacturer.nudSDMaxFileTresh.Value))

@@ -73,7 +73,6 @@ Partial Public Class fSM1TCPIMPCOUNTOld
 
     Protected Overridable Sub Destroy()
         Try
-            Stop
             If Not _dws Is Nothing Then _dws.Unloading = True
         Catch
         End Try

@@ -66,7 +66,7 @@ Partial Public Class fSM1TCPIMPCOUNTOld
     ''' <summary>
     ''' Sends the daily automatic network reset time as one serialized AutoReset value.
     ''' </summary>
-    Private Sub SetETH_Click(sender As Object, e As EventArgs)
+    Private Sub SetETH_Click(sender As Object, e As EventArgs) Handles SetETH.Click
         SetETH.Enabled = False
         Try
             Dim Data As New AutoReset()

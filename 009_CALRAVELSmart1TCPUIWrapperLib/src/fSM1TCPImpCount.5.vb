@@ -395,7 +395,7 @@ Partial Public Class fSM1TCPImpCount
             _varDLTimeOldMonitorStatus = _service.GetVarProp(_address, "VAR_DL_TIME", Props.VarMon)
             _varDLTimeOldInterval = _service.GetVarProp(_address, "VAR_DL_TIME", Props.Interval)
             _service.SetVarProp(_address, "VAR_DL_TIME", Props.Interval, 10)
-            _service.SetVarProp(_address, "VAR_DL_TIME", Props.VarMon, True)
+            _service.SetVarProp(_address, "VAR_DL_TIME", Props.VarMon, CShort(CALRAVEL.Vars.VAR_MON.VAR_CONT_MON))
         End If
 
     End Sub

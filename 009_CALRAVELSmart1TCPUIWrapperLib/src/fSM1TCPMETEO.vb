@@ -72,7 +72,6 @@ Public Class fSM1TCPMETEO
 
     Protected Overridable Sub Destroy()
         Try
-            Stop
 
             If _dws IsNot Nothing Then _dws.Unloading = True
         Catch

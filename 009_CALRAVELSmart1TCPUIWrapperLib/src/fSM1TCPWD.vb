@@ -64,7 +64,6 @@ Public Class fSM1TCPWD
     Protected Overridable Sub Destroy()
         Try
 
-            Debugger.Break()
 
             If _dws IsNot Nothing Then
                 _dws.Unloading = True

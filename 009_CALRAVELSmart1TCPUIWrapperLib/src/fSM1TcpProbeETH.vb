@@ -96,7 +96,6 @@ Public Class fSM1TCPPROBEETH
     End Sub
     Protected Overridable Sub Destroy()
         Try
-            Stop
 
             If _dws IsNot Nothing Then
                 _dws.Unloading = True

@@ -101,6 +101,8 @@ namespace ZabutLegacy.Calcara
         public bool Success { get { return IsCompleted && _task.Command != null && _task.Command.Success && _task.Command.Exception == null; } }
         public Exception Error { get { return _task.Command == null ? null : _task.Command.Exception; } }
         public TaskCommand Command { get { return _task.Command; } }
+        /// <summary>The first value the command returned, if any.</summary>
+        public object Value { get { return Command == null || Command.RtnArgs.Count == 0 ? null : Command.RtnArgs[0]; } }
         public bool WaitForComplete(int msecs) { _task.Done.WaitOne(msecs); return IsCompleted; }
         public bool WaitForComplete() { return WaitForComplete(Timeout.Infinite); }
         public static bool WaitForComplete(TaskAsyncResult ar) { return ar != null && ar.WaitForComplete(); }

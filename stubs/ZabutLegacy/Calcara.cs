@@ -121,6 +121,8 @@ namespace ZabutLegacy.Calcara
     /// <summary>Raises an event to each of its handlers; a missing handler raises nothing.</summary>
     public class InvocationHelper<TDelegate> where TDelegate : class
     {
+        public static void Invoke(TDelegate handler) { Invoke(handler, new object[0]); }
+
         public static void Invoke(TDelegate handler, object[] args)
         {
             var d = handler as Delegate;
