@@ -69,11 +69,12 @@ Public Class fSM1TCPD9018
         Case "VAR_MICRO_RESET_COUNT"
             If _tar.IsCompleted Then
                 If _tar.Success Then
-                    MessageBox.Show("Timeout set successfully.", Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    MessageBox.Show("Micro reset counter reset successfully.", Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Else
                     MessageBox.Show(_tar.Error.Message, Me.Text & " error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
                 _tar = Nothing
+                _writeVariable = ""
 
                 ' After a reset write completes, the same counter is queued for reading again so
                 ' its label shows the device's value. _writeArg is still set here, which stops the
@@ -91,6 +92,7 @@ Public Class fSM1TCPD9018
                     MessageBox.Show(_tar.Error.Message, Me.Text & " error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
                 _tar = Nothing
+                _writeVariable = ""
 
                 _dws.Vars.Add("VAR_TIMEOUT_RESET_COUNT", New MonitoredVar("VAR_TIMEOUT_RESET_COUNT", _address, _service))
                 _initTime = Date.Now
@@ -129,7 +131,8 @@ Public Class fSM1TCPD9018
 
                 If readVar.ValueIsValid Then
                     readVar.ValueIsInUI = True
-                    lMicResCount.Text = _service.Var_GetValue(_address, "VAR_MICRO_RESET_COUNT").ToString
+                    _MicroResetCount = CInt(_service.Var_GetValue(_address, "VAR_MICRO_RESET_COUNT"))
+                    lMicResCount.Text = _MicroResetCount.ToString
                 Else
                     MessageBox.Show(readVar.Error.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 End If
@@ -143,7 +146,7 @@ Public Class fSM1TCPD9018
                 Else
                     Me.Enabled = True
                     _dws.MonitorEnabled = False
-                    _writeArg = False
+                    _writeArg = Nothing
 
                     _dws.Vars.Clear()
                 End If
@@ -168,7 +171,7 @@ Public Class fSM1TCPD9018
                 Else
                     Me.Enabled = True
                     _dws.MonitorEnabled = False
-                    _writeArg = False
+                    _writeArg = Nothing
 
                     _dws.Vars.Clear()
                 End If
@@ -217,7 +220,7 @@ Public Class fSM1TCPD9018
             ' Zero clears the counter. It is boxed as Integer, while the timeout minutes are
             ' written as UShort.
             Dim newValue As Object = CType(0, Integer)
-            WriteInit("VAR_MICRO_RESET_COUNT", newValue)
+            WriteInit("VAR_MICRO_RESET_COUNT", newValue, newValue)
         Catch ex As Exception
             MessageBox.Show(ex.Message, Me.Text & " error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
@@ -226,7 +229,7 @@ Public Class fSM1TCPD9018
     Protected Sub ResetTimeoutCount()
         Try
             Dim newValue As Object = CType(0, Integer)
-            WriteInit("VAR_TIMEOUT_RESET_COUNT", newValue)
+            WriteInit("VAR_TIMEOUT_RESET_COUNT", newValue, newValue)
         Catch ex As Exception
             MessageBox.Show(ex.Message, Me.Text & " error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
