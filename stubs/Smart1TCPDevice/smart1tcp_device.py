@@ -26,7 +26,8 @@ import argparse, datetime, math, os, socket, socketserver, struct, sys, threadin
 
 VAR_SERIAL, VAR_FIRMWARE, VAR_MODEL, VAR_FACTORY = 1, 2, 3, 5
 VAR_DL_TIME, VAR_TRIGGER, VAR_EEPROM, VAR_REALTIME, VAR_SETUP = 16, 17, 21, 0x2D, 0x2E
-VAR_RESET, VAR_EEPROM_ACK, VAR_AVVIO = 0x49, 0x64, 0x65
+VAR_RESET, VAR_PRINTER, VAR_EEPROM_ACK, VAR_AVVIO, VAR_DIGITALTIME = 0x49, 0x4A, 0x64, 0x65, 0x66
+VAR_RESET_ETH = 4
 VAR_PROBE_TAB, VAR_MICRO_RESET, VAR_TIMEOUT_RESET, VAR_TIMEOUT_MIN = 1281, 1300, 1301, 1302
 VAR_RESET_DEVICE = 2829
 
@@ -60,6 +61,12 @@ class Device:
         if kind == 'D9018':
             self.regs.update({VAR_MICRO_RESET: struct.pack('<H', 3), VAR_TIMEOUT_RESET: struct.pack('<H', 5),
                               VAR_TIMEOUT_MIN: struct.pack('<H', 30)})
+        if kind == 'IMPCOUNT':  # firmware 5: 28-byte setup, 78-byte printer settings
+            self.regs[VAR_SETUP] = pic_float(1.0) * 4 + bytes(12)
+            self.regs[VAR_PRINTER] = (bytes([1, 1, 1, 0, 0]) + b'm3  ') * 4 + b'CALRAVEL'.ljust(21) + b'C840'.ljust(21)
+            self.regs[VAR_RESET] = bytes(1) + pic_float(0.0) * 4
+            self.regs[VAR_RESET_ETH] = bytes([0, 3, 1])
+            self.regs[VAR_DIGITALTIME] = bytes([0, 10])
         if kind == 'D9050':
             # two probes: channel, device type, address, probe type
             self.regs[VAR_PROBE_TAB] = bytes([1, 1, 1, 1, 2, 1, 2, 1])
@@ -96,8 +103,8 @@ class Device:
         start = self.now().replace(microsecond=0) - datetime.timedelta(hours=1)
         t0 = time.time() - 3600
 
-        def header(tag, length, interval=b'\x0a'):
-            return bytes([start.day, start.month, start.hour, start.minute, start.second]) + interval + bytes([tag, length])
+        def header(tag, length):
+            return bytes([start.day, start.month, start.hour, start.minute, start.second, 10, tag, length])
         if self.kind == 'PROBEETH':  # SHT probe: temperature and humidity per sample
             data = b''.join(pic_float(self.sensor(0, t0 + i * 600)) + pic_float(self.sensor(1, t0 + i * 600) + 30) for i in range(6))
             return [header(1, len(data)) + data]
@@ -107,9 +114,9 @@ class Device:
             return [header(4, len(data)) + data]
         if self.kind == 'D9050':  # one block per probe address
             return [header(ch, 24) + b''.join(pic_float(self.sensor(ch, t0 + i * 600)) for i in range(6)) for ch in (1, 2)]
-        if self.kind == 'IMPCOUNT':  # 32 floats per record; interval as minutes + hours * 60
-            data = b''.join(pic_float(float(i)) for i in range(32))
-            return [header(0, len(data), interval=b'\x0a\x00')[:8] + data]
+        if self.kind == 'IMPCOUNT':  # 32 floats per record; interval as minutes, hours (the tag)
+            data = b''.join(pic_float(i + 0.5) for i in range(32))
+            return [header(0, len(data)) + data]
         return []
 
     # --- Smart1 registers --------------------------------------------------------------------

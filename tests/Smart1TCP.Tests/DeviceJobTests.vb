@@ -22,8 +22,8 @@ Public Module Driver
     End Function
 
     ''' <summary>The device of that model at ip, its node online.</summary>
-    Public Function Open(nodes As Nodes, ip As String, model As String, Optional port As Integer = 1001) As Device
-        Dim v = nodes.Add(Address(ip & ":" & port, model, "VAR_SERIAL_NUMBER"))
+    Public Function Open(nodes As Nodes, ip As String, model As String, Optional port As Integer = 1001, Optional id As String = "VAR_SERIAL_NUMBER") As Device
+        Dim v = nodes.Add(Address(ip & ":" & port, model, id))
         nodes.Online = True
         Return v.Parent
     End Function
@@ -245,5 +245,146 @@ Public Class DataloggerTests
         _nodes.Online = False
         _nodes.Dispose()
         _device.Dispose()
+    End Sub
+End Class
+
+Public Class PulseCounterTests
+    Implements IDisposable
+    Private ReadOnly _device As New DeviceStandIn(41, "IMPCOUNT")
+    Private ReadOnly _nodes As New Nodes
+
+    <Fact>
+    Public Sub RealTimeCountersAreReadAndCleared()
+        Dim dev = Open(_nodes, _device.Ip(0), "DM_IMPCOUNT")
+        Dim first = CType(Read(dev, "VAR_REALTIME_PARAMS"), RealTimeCountStruct)
+        Assert.Equal(2.5F, first.Counters(1).Medio)
+        Assert.Equal(1, CInt(first.DigIn(0)))
+        Dim second = CType(Read(dev, "VAR_REALTIME_PARAMS"), RealTimeCountStruct)
+        Assert.True(second.Counters(3).Totale > first.Counters(3).Totale)
+        Write(dev, "VAR_RESET", ZabutLegacy.Adranon.BinSerializeEx.ObjectToBytes(New Offsets With {.choice = 15}))
+        Dim cleared = CType(Read(dev, "VAR_REALTIME_PARAMS"), RealTimeCountStruct)
+        Assert.True(cleared.Counters(3).Totale < second.Counters(3).Totale)
+    End Sub
+
+    <Fact>
+    Public Sub TheKFactorsAndCounterTypesAreWrittenAndReadBack()
+        Dim dev = Open(_nodes, _device.Ip(0), "DM_IMPCOUNT")
+        Dim setup = CType(Read(dev, "VAR_SETUP_PARAMS"), KfactorStruct)
+        Assert.Equal(1.0F, setup.K(0).K)
+        setup.K(2).K = 0.125F
+        setup.K(2).Type = 3
+        setup.K(1).TimeH = 6
+        Write(dev, "VAR_SETUP_PARAMS", ZabutLegacy.Adranon.BinSerializeEx.ObjectToBytes(setup))
+        Dim back = CType(Read(dev, "VAR_SETUP_PARAMS"), KfactorStruct)
+        Assert.Equal(0.125F, back.K(2).K)
+        Assert.Equal(3, CInt(back.K(2).Type))
+        Assert.Equal(6, CInt(back.K(1).TimeH))
+    End Sub
+
+    <Fact>
+    Public Sub ThePrinterSettingsAreWrittenAndReadBack()
+        Dim dev = Open(_nodes, _device.Ip(0), "DM_IMPCOUNT")
+        Done(dev.Vars.ItemFromID("VAR_PRINTER_SETTINGS").Read(New ArrayList))
+        Dim ps = CType(dev.Vars.ItemFromID("VAR_PRINTER_SETTINGS").Value, PrintSettings)
+        Assert.Equal("m3  ", ps.Counters(0).UM)
+        ps.Counters(2).UM = "kWh "
+        ps.Counters(2).EnTotale = False
+        ps.Intestazione_1 = "PLANT 7"
+        Write(dev, "VAR_PRINTER_SETTINGS", ZabutLegacy.Adranon.BinSerializeEx.ObjectToBytes(ps))
+        Done(dev.Vars.ItemFromID("VAR_PRINTER_SETTINGS").Read(New ArrayList))
+        Dim back = CType(dev.Vars.ItemFromID("VAR_PRINTER_SETTINGS").Value, PrintSettings)
+        Assert.Equal("kWh ", back.Counters(2).UM)
+        Assert.False(back.Counters(2).EnTotale)
+        Assert.StartsWith("PLANT 7", back.Intestazione_1)
+    End Sub
+
+    <Fact>
+    Public Sub ThePolledChannelDownloadsTheCounterRecords()
+        Dim dev = Open(_nodes, _device.Ip(0), "DM_IMPCOUNT")
+        Dim media1 = dev.Vars.ItemFromID(260)
+        Download(dev.Vars.ItemFromID("VAR_DL_CHANNEL1"))
+        Assert.True(DeviceStandIn.WaitFor(Function() media1.Datalogger.Blocks.Read(), 10000), "the record reached the first mean")
+        Assert.Equal(0.5F, CSng(media1.Datalogger.Blocks.Dequeue().Dequeue().Value))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _nodes.Online = False
+        _nodes.Dispose()
+        _device.Dispose()
+    End Sub
+End Class
+
+Public Class SdDataloggerTests
+    Implements IDisposable
+    Private ReadOnly _device As DeviceStandIn
+    Private ReadOnly _nodes As Nodes
+
+    Public Sub New()
+        For Each f In IO.Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*127.0.0.5*.xml")
+            IO.File.Delete(f)
+        Next
+        _device = New DeviceStandIn(51, "D9019", "--sd-kb 1000000")
+        _nodes = New Nodes
+    End Sub
+
+    <Fact>
+    Public Sub TheChannelListIsReadFromTheCard()
+        Dim dev = Open(_nodes, _device.Ip(0), "DM_D9019", 7945, "VAR_SETUP_PARAMS")
+        Dim channels = CType(Read(dev, "VAR_SETUP_PARAMS"), D9019Channel())
+        Assert.Equal({"Temperature", "Humidity"}, channels.Select(Function(c) c.CHANNEL_NAME).ToArray())
+        Assert.Equal(2, channels(1).ADDRESS)
+        Assert.Equal("%", channels(1).UnitMis)
+    End Sub
+
+    <Fact>
+    Public Sub TheRecordsAreDownloadedAndTheClockRewritten()
+        Dim dev = Open(_nodes, _device.Ip(0), "DM_D9019", 7945, "VAR_SETUP_PARAMS")
+        Dim entries = Download(dev.Vars.ItemFromID("VAR_DL_CHANNEL1"))
+        Assert.True(entries.Count > 24, "yesterday's file and today's records")
+        Assert.All(entries, Sub(e) Assert.InRange(CDbl(e.Value), 21.9, 28.1))
+        Dim sd As New RalravikTCPD9019 With {.Address = Net.IPAddress.Parse(_device.Ip(0)), .Port = 7945}
+        Assert.True(sd.Connect())
+        Dim t As Date, valid As Boolean
+        Assert.True(sd.ReadRTC(t, valid))
+        sd.Disconnect()
+        Assert.True(Math.Abs((t - Date.Now).TotalMinutes) < 2, "the drifting clock was rewritten")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _nodes.Online = False
+        _nodes.Dispose()
+        _device.Dispose()
+    End Sub
+End Class
+
+Public Class SdCardFullTests
+    <Fact>
+    Public Sub TheOldestDaysAreDeletedWhenTheCardFillsUp()
+        For Each f In IO.Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*127.0.0.56*.xml")
+            IO.File.Delete(f)
+        Next
+        Using device As New DeviceStandIn(56, "D9019", "--sd-kb 4"), nodes As New Nodes
+            Dim dev = Open(nodes, device.Ip(0), "DM_D9019", 7945, "VAR_SETUP_PARAMS")
+            Download(dev.Vars.ItemFromID("VAR_DL_CHANNEL1"))
+            Assert.True(DeviceStandIn.WaitFor(Function() device.Lines.Any(Function(l) l.StartsWith("DELETED Data_" & Date.Now.AddDays(-1).ToString("yyyyMMdd"))), 10000))
+            nodes.Online = False
+        End Using
+    End Sub
+End Class
+
+Public Class ScanTests
+    <Fact>
+    Public Sub AnUnknownDeviceReadsEachModel()
+        Using device As New DeviceStandIn(61, "WD,D9050,PROBEETH,IMPCOUNT,METEO,D9018,D9019"), nodes As New Nodes
+            Dim models As New List(Of String)
+            For i = 0 To 6
+                Dim v = nodes.Add(Address(device.Ip(i) & ":1001", "DM_UNKNOWN", "VAR_MODEL"))
+                nodes.Online = True
+                Done(v.Read(New ArrayList))
+                models.Add(CStr(v.Value))
+            Next
+            Assert.Equal({"WATCHDOG", "D9050", "PROBEETH", "IMPCOUNT", "METEODL", "D9018", "D9019"}, models.ToArray())
+            nodes.Online = False
+        End Using
     End Sub
 End Class

@@ -13,6 +13,7 @@ Public Class DeviceStandIn
     Public Sub New(first As Integer, models As String, Optional extra As String = "")
         Me.First = first
         Base = "127.0.0"
+        If IO.Directory.Exists(SdFolder(first)) Then IO.Directory.Delete(SdFolder(first), True)
         Dim script = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "stubs", "Smart1TCPDevice", "smart1tcp_device.py"))
         Dim psi As New ProcessStartInfo("python3", String.Format("-u ""{0}"" --first {1} --models {2} --timeout 120 --sd-kb 4096 --sd ""{3}"" {4}", script, first, models, SdFolder(first), extra))
         psi.UseShellExecute = False

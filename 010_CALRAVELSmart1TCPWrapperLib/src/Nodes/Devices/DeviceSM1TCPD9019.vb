@@ -651,7 +651,7 @@ Public Class DeviceSM1TCPD9019
                 ' runs before SD size is read again on the next day change or first call. Dropping
                 ' the first two local entries mirrors the two-day range just deleted.
                 Me.SDAvailSizeKB = Me.SDSizeKB
-                Me.FileList.RemoveAt(1)
+                If Me.FileList.Count > 1 Then Me.FileList.RemoveAt(1)
                 Me.FileList.RemoveAt(0)
             End If
 
