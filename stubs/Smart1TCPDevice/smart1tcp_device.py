@@ -15,7 +15,8 @@ The D9019 also serves its SD card (a folder) over the "Ralravik TCP" file protoc
 "Welcome", identification, "Connected", then cmd|subcmd|len_lo|len_hi|payload requests.
 
 Fault switches for trying the driver's recovery: --noise N sends N stray bytes before each reply,
---drop N leaves the first N requests unanswered, --mute answers nothing until a UDP reset.
+--drop N closes the connection of each of the first N requests unanswered, --mute answers
+nothing until a UDP reset.
 
     python3 stubs/Smart1TCPDevice/smart1tcp_device.py [--base 127.0.0] [--first 1]
         [--models WD,D9050,PROBEETH,IMPCOUNT,METEO,D9018,D9019] [--port 1001] [--d9019-port 7945]
@@ -184,10 +185,12 @@ class Smart1Handler(socketserver.BaseRequestHandler):
                 continue
             cmd, var, data = req[3], req[4] << 8 | req[5], req[6:-1]
             with dev.lock:
-                silent = dev.muted or dev.drop > 0
-                if dev.drop > 0:
+                muted, dropped = dev.muted, dev.drop > 0
+                if dropped:
                     dev.drop -= 1
-            if silent:
+            if dropped:  # a busy device drops the connection unanswered
+                return
+            if muted:
                 continue
             reply = dev.handle(cmd, var, data)
             if reply is not None:

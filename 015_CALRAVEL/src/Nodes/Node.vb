@@ -517,6 +517,8 @@ Public MustInherit Class Node
               Console.WriteLine(t.ToString())
               If t.Command.Device.ReadTasksAreLinked(task, t) Then
                 t.ReadLinkedResult(task)
+                ' Run with the copied result, so it completes without a request of its own.
+                t.RunSync()
 
                 _taskQueue.Remove(t)
               End If
