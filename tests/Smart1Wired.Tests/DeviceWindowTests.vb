@@ -1,0 +1,50 @@
+Imports CALRAVEL.Nodes
+Imports CALRAVEL.Nodes.Devices
+
+''' <summary>
+''' Opening a device as the start program does: the device loads its window from
+''' CALRAVEL.Smart1.Wired.UI.WrapperLib.dll by form name, and the window reads firmware and serial
+''' number from the device stand-in through the device service; a serial number written through
+''' that service reaches the device.
+''' </summary>
+Public Class DeviceWindowTests
+    Private Shared Function Label(form As Form, name As String) As String
+        Return form.Controls.Find(name, True).Single().Text
+    End Function
+
+    <Fact>
+    Public Sub TheC825WindowShowsFirmwareAndSerialReadFromTheDevice()
+        ' The core looks for the window library in the directory part of the program folder's path,
+        ' which ends with a separator in the program; the test runner's folder path lacks it.
+        If String.IsNullOrEmpty(AppDomain.CurrentDomain.RelativeSearchPath) AndAlso Not AppDomain.CurrentDomain.BaseDirectory.EndsWith("/") Then
+#Disable Warning BC40000
+            AppDomain.CurrentDomain.AppendPrivatePath(AppDomain.CurrentDomain.BaseDirectory & "/")
+#Enable Warning BC40000
+        End If
+        Using dev As New DeviceStandIn("--device 5:C825:SN00000005:1.02"), nodes As New Nodes
+            Dim v = nodes.Add(dev.Address(5, "DM_C825", "VAR_REALTIME_PARAMS"))
+            nodes.Online = True
+            Dim window = v.Parent.DeviceWindow
+            Dim form = CType(window, Form)
+            Assert.Equal("fSM1WC825", form.GetType().Name)
+            window.Show()
+            Dim until = Date.Now.AddSeconds(30)
+            Do While (Label(form, "lFirmwareVersion") <> "1.02" OrElse Label(form, "lSN") <> "SN00000005") AndAlso Date.Now < until
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            Loop
+            Assert.Equal("1.02", Label(form, "lFirmwareVersion"))
+            Assert.Equal("SN00000005", Label(form, "lSN"))
+
+            ' the window's serial number write: the device service with the window's address
+            Dim service = CType(v.Parent, IDeviceService)
+            Dim w = service.ExecuteVarWrite("", "VAR_SERIAL_NUMBER", "SN87654321")
+            Assert.True(w.WaitForComplete(20000) AndAlso w.Success)
+            Dim r = service.ExecuteVarRead("", "VAR_SERIAL_NUMBER")
+            Assert.True(r.WaitForComplete(20000) AndAlso r.Success)
+            Assert.Equal("SN87654321", CStr(service.Var_GetValue("", "VAR_SERIAL_NUMBER")))
+            window.Close()
+            nodes.Online = False
+        End Using
+    End Sub
+End Class
