@@ -36,14 +36,19 @@ Public Class DeviceWindowTests
             Assert.Equal("1.02", Label(form, "lFirmwareVersion"))
             Assert.Equal("SN00000005", Label(form, "lSN"))
 
-            ' the window's serial number write: the device service with the window's address
+            window.Close()
+
+            ' the window's serial number write: the device service with the window's address; a
+            ' read the window queued before the write may still answer first, so the read is repeated
             Dim service = CType(v.Parent, IDeviceService)
             Dim w = service.ExecuteVarWrite("", "VAR_SERIAL_NUMBER", "SN87654321")
             Assert.True(w.WaitForComplete(20000) AndAlso w.Success)
-            Dim r = service.ExecuteVarRead("", "VAR_SERIAL_NUMBER")
-            Assert.True(r.WaitForComplete(20000) AndAlso r.Success)
+            until = Date.Now.AddSeconds(10)
+            Do
+                Dim r = service.ExecuteVarRead("", "VAR_SERIAL_NUMBER")
+                Assert.True(r.WaitForComplete(20000) AndAlso r.Success)
+            Loop Until CStr(service.Var_GetValue("", "VAR_SERIAL_NUMBER")) = "SN87654321" OrElse Date.Now > until
             Assert.Equal("SN87654321", CStr(service.Var_GetValue("", "VAR_SERIAL_NUMBER")))
-            window.Close()
             nodes.Online = False
         End Using
     End Sub
