@@ -131,4 +131,40 @@ Public Class DeviceJobsTests
             nodes.Online = False
         End Using
     End Sub
+
+    <Fact>
+    Public Sub D9050SetupTableIsWrittenAndReadBack()
+        Using dev As New DeviceStandIn("--device 11:D9050:SN00000011:1.00"), nodes As New Nodes
+            Dim v = nodes.Add(dev.Address(11, "DM_D9050", "VAR_SETUP_PARAMS"))
+            nodes.Online = True
+            Dim table As New SetupTable With {.ChannelNumber = 2, .SamplingTimeMin = 15}
+            table.Channels.Add(New TableItem With {.Channel = 1, .DeviceType = 2, .Address = 21, .ProbeType = 2})
+            table.Channels.Add(New TableItem With {.Channel = 2, .DeviceType = 2, .Address = 22, .ProbeType = 1})
+            Done(v.Write(New ArrayList({table})))
+            ' the read fills the var's current table in place: empty it first
+            table.SamplingTimeMin = 0
+            table.Channels.Clear()
+            Done(v.Read(New ArrayList))
+            Dim read = CType(v.Value, SetupTable)
+            Assert.Equal(15, CInt(read.SamplingTimeMin))
+            Assert.Equal({"1/21/Temperature", "2/22/Millivolt"}, read.Channels.Select(Function(c) c.Channel & "/" & c.Address & "/" & c.ProbeTypeStr))
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub URT485TemperatureHumidityDewPointAndHeaterComeFromOneRead()
+        Dim reading = Hex(PicFloat(20.0F), PicFloat(50.0F), {1})
+        Using dev As New DeviceStandIn("--device 12:URT485:SN00000012:1.00", "--reg 12:0100:" & reading), nodes As New Nodes
+            Dim t = nodes.Add(dev.Address(12, "DM_URT485", "VAR_URT_TEMPERATURE"))
+            nodes.Online = True
+            Done(t.Read(New ArrayList))
+            Dim vars = t.Parent.Vars
+            Assert.Equal(20.0F, CSng(t.Value), 3)
+            Assert.Equal(50.0F, CSng(vars.ItemFromID(VARS_SM1W.VAR_URT_RELATIVE_HUMIDITY).Value), 3)
+            Assert.Equal(9.3F, CSng(vars.ItemFromID(VARS_SM1W.VAR_URT_DEWPOINT).Value), 1)
+            Assert.True(CBool(vars.ItemFromID(VARS_SM1W.VAR_URT_HEATHER_STATUS).Value))
+            nodes.Online = False
+        End Using
+    End Sub
 End Class
