@@ -167,4 +167,21 @@ Public Class DeviceJobsTests
             nodes.Online = False
         End Using
     End Sub
+
+    <Fact>
+    Public Sub WDDataloggerClockAndTriggerTimeAreWrittenAndReadBack()
+        Using dev As New DeviceStandIn("--device 14:WATCHDOG:SN00000014:1.00"), nodes As New Nodes
+            Dim trigger = nodes.Add(dev.Address(14, "DM_WD", "VAR_DL_TRIGGERTIME"))
+            Dim clock = trigger.Parent.Vars.ItemFromID(VARS_SM1W.VAR_DL_TIME)
+            nodes.Online = True
+            Done(trigger.Write(New ArrayList({3930.0})))
+            Dim time As New Date(2026, 3, 14, 15, 9, 26)
+            Done(clock.Write(New ArrayList({time})))
+            Done(trigger.Read(New ArrayList))
+            Done(clock.Read(New ArrayList))
+            Assert.Equal(3930.0, CDbl(trigger.Value))
+            Assert.Equal(time, CDate(clock.Value))
+            nodes.Online = False
+        End Using
+    End Sub
 End Class
