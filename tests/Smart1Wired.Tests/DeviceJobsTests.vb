@@ -184,4 +184,30 @@ Public Class DeviceJobsTests
             nodes.Online = False
         End Using
     End Sub
+
+    <Fact>
+    Public Sub C2024OFourRelaysAreSwitchedOneByOne()
+        Using dev As New DeviceStandIn("--device 15:C202-4OUT:SN00000015:1.00"), nodes As New Nodes
+            Dim rele3 = nodes.Add(dev.Address(15, "DM_C2024O", "VAR_RELE_3"))
+            Dim vars = rele3.Parent.Vars
+            nodes.Online = True
+            Done(rele3.Write(New ArrayList({True, False, CUShort(0)})))
+            Done(vars.ItemFromID(VARS_SM1W.VAR_RELE_1).Write(New ArrayList({True, False, CUShort(0)})))
+            Done(vars.ItemFromID(VARS_SM1W.VAR_RELE_4).Read(New ArrayList))
+            Assert.Equal({True, False, True, False}, {VARS_SM1W.VAR_RELE_1, VARS_SM1W.VAR_RELE_2, VARS_SM1W.VAR_RELE_3, VARS_SM1W.VAR_RELE_4}.Select(Function(id) CBool(vars.ItemFromID(id).Value)))
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub C202DAMWRadioChannelIsWrittenAndReadBack()
+        Using dev As New DeviceStandIn("--device 16:C202-DAMW:SN00000016:1.00"), nodes As New Nodes
+            Dim rf = nodes.Add(dev.Address(16, "DM_C202DAMW", "VAR_RF_CHANNEL"))
+            nodes.Online = True
+            Done(rf.Write(New ArrayList({7})))
+            Done(rf.Read(New ArrayList))
+            Assert.Equal(7, CInt(rf.Value))
+            nodes.Online = False
+        End Using
+    End Sub
 End Class

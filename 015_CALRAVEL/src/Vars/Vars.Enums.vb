@@ -70,8 +70,9 @@ Public Enum VAR_VALUE_BEHAVIOUR As UInteger
     AllowRequestBeforeResponse = VVB_WRITE
 
     ''' <summary>
-    ''' Smart1 Wired (011) names, as the core flags they stand for: the options that only tune
-    ''' caching, events or saving leave the var readable and writable; the device's WriteVar decides.
+    ''' Smart1 Wired (011) names, as the core flags they stand for: the options that tune caching,
+    ''' events, saving or polling leave the var readable and writable (the device's ReadVar and
+    ''' WriteVar decide); only the names of a direction or of datalogger/object values narrow it.
     ''' </summary>
     ALL = VVB_ANALOG Or VVB_DIGITAL Or VVB_OBJECT Or VVB_READ Or VVB_WRITE Or VVB_DATALOGGER
     Buffered = VVB_READ Or VVB_WRITE
@@ -85,13 +86,13 @@ Public Enum VAR_VALUE_BEHAVIOUR As UInteger
     DEVONLY_Datalogger = VVB_READ Or VVB_DATALOGGER
     DEVONLY_Settings = VVB_READ Or VVB_WRITE
     DONTWRITEONSAVEDFILE = VVB_READ Or VVB_WRITE
-    DONTWRITETODRIVER = VVB_READ
+    DONTWRITETODRIVER = VVB_READ Or VVB_WRITE
     ForceSameValueChangedEvent = VVB_READ Or VVB_WRITE
     LiveRawNormal = VVB_READ Or VVB_WRITE
     LoggedMultiBlock = VVB_READ Or VVB_DATALOGGER
-    NOT_CHANGEABLE = VVB_READ
+    NOT_CHANGEABLE = VVB_READ Or VVB_WRITE
     NOT_POLLABLE = VVB_READ Or VVB_WRITE
-    NOT_SETTABLE = VVB_READ
+    NOT_SETTABLE = VVB_READ Or VVB_WRITE
     OFFLINE_IGNORE = VVB_READ Or VVB_WRITE
     ONCE_IF_POLLING_OR_ALWAYS = VVB_READ Or VVB_WRITE
     PERMANENT_VALUE = VVB_READ Or VVB_WRITE
@@ -103,8 +104,8 @@ Public Enum VAR_VALUE_BEHAVIOUR As UInteger
     SVB_WRITE_ONLY = VVB_WRITE
     USE_NET_OBJ_SERIALIZER = VVB_OBJECT
     VALUE_CACHED_UNTIL_REFRESH = VVB_READ Or VVB_WRITE
-    VALUE_NOT_REFRESHABLE = VVB_WRITE
-    VALUE_NOT_SETTABLE_BY_NET = VVB_READ
+    VALUE_NOT_REFRESHABLE = VVB_READ Or VVB_WRITE
+    VALUE_NOT_SETTABLE_BY_NET = VVB_READ Or VVB_WRITE
     VALUE_UPDATED_BY_DEVICE = VVB_READ Or VVB_WRITE
     VALUE_UPDATED_BY_OPERATOR_PROT_REQ = VVB_READ Or VVB_WRITE
     VAR_EXECUTE_CONDITION = VVB_READ Or VVB_WRITE
