@@ -10,6 +10,10 @@ Public Enum VAR_MON As Short
     VM_CHANGED
     ''' <summary>Monitaraggio Intervallato</summary>
     VM_INT
+    ''' <summary>C308 (002): the polled mode, as AllPolledDevicesInError reads it</summary>
+    VM_POLLED = VM_CHANGED
+    ''' <summary>Smart1 HTTP (006): polled by the node</summary>
+    POLL = VM_CHANGED
     NOT_POLLED = VM_NONE
     ' 008 Smart1 Modbus
     VM_POLL = VM_INT
@@ -140,6 +144,24 @@ Public Enum VAR_VALUE_BEHAVIOUR As UInteger
     VVB_USE_DRIVERREQUEST_READ = VVB_READ
     VVB_USE_DRIVERREQUEST_WRITE = VVB_WRITE
     WaitForDriverValue = VVB_READ Or VVB_WRITE
+    ' C308 (002): B21 and B22 names, as access bits
+    VALUE_BEHAVIOUR_R_AFTER_W = VVB_OBJECT Or VVB_READ
+    VALUE_BEHAVIOUR_AFTER_W = 0
+    VALUE_BEHAVIOUR_NOREAD = VVB_WRITE
+    VALUE_BEHAVIOUR_NOWRITE = VVB_READ
+    READPOSTWRITE_ALWAYS = VVB_READ
+    WRITEINCACHE = VVB_WRITE
+    READWHATEVER = VVB_READ
+    ''' <summary>Smart1 HTTP (006) names</summary>
+    VAR_VALUE_BEHAVIOUR_MODE_NORMAL = VVB_ANALOG
+    VAR_VALUE_BEHAVIOUR_ACCESS_READONLY = VVB_READ
+    VAR_VALUE_BEHAVIOUR_ACCESS_READWRITE = VVB_READ Or VVB_WRITE
+End Enum
+
+''' How a var's value is converted (VarGenericParameters.ValueType). VCT_POSITION is a
+''' "longitude,latitude" text split into the var's subvariables.
+Public Enum VAR_CONVERT_TYPE As Short
+    VCT_POSITION = 6
 End Enum
 
 End Namespace
