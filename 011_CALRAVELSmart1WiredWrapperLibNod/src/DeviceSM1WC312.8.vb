@@ -135,10 +135,10 @@ Partial Public Class DeviceSM1WC312
     ''' </summary>
     Protected Sub LoadTriggers()
         If _parent IsNot Nothing Then
-            _status.triggers.normal_trigger_sec = DirectCast(_parent.Parent.Settings.GetVal(Address, "normal_trigger_sec", 30), UInteger)
-            _status.triggers.alarm_trigger_sec = DirectCast(_parent.Parent.Settings.GetVal(Address, "alarm_trigger_sec", 30), UInteger)
-            _status.triggers.normal_tx_trigger_sec = DirectCast(_parent.Parent.Settings.GetVal(Address, "normal_tx_trigger_sec", 60), UInteger)
-            _status.triggers.alarm_tx_trigger_sec = DirectCast(_parent.Parent.Settings.GetVal(Address, "alarm_tx_trigger_sec", 60), UInteger)
+            _status.triggers.normal_trigger_sec = CType(_parent.Parent.Settings.GetVal(Address, "normal_trigger_sec", 30), UInteger)
+            _status.triggers.alarm_trigger_sec = CType(_parent.Parent.Settings.GetVal(Address, "alarm_trigger_sec", 30), UInteger)
+            _status.triggers.normal_tx_trigger_sec = CType(_parent.Parent.Settings.GetVal(Address, "normal_tx_trigger_sec", 60), UInteger)
+            _status.triggers.alarm_tx_trigger_sec = CType(_parent.Parent.Settings.GetVal(Address, "alarm_tx_trigger_sec", 60), UInteger)
         End If
     End Sub
 
@@ -195,7 +195,7 @@ Partial Public Class DeviceSM1WC312
     Protected Sub LoadBookingInfo()
         If _parent IsNot Nothing Then
             _lastLifeMessage = DirectCast(_parent.Parent.Settings.GetVal(Address, "lastLifeMessage", Date.MinValue), Date)
-            _tempoLifeMessage = DirectCast(_parent.Parent.Settings.GetVal(Address, "tempoLifeMessage", 0), UInt16)
+            _tempoLifeMessage = CType(_parent.Parent.Settings.GetVal(Address, "tempoLifeMessage", 0), UInt16)
             _deviceBooked = DirectCast(_parent.Parent.Settings.GetVal(Address, "deviceBooked", False), Boolean)
             _isNewVersion = DirectCast(_parent.Parent.Settings.GetVal(Address, "isNewVersion", False), Boolean)
         End If

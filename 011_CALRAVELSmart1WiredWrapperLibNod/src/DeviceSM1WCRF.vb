@@ -339,7 +339,7 @@ Public Class DeviceSM1WCRF
             End If
             If ReadEverything Then
             Else
-                page = DirectCast(_parent.Parent.Settings.GetVal(Me.Address, "LastPage", 0), UInt16)
+                page = CType(_parent.Parent.Settings.GetVal(Me.Address, "LastPage", 0), UInt16)
                 ' A stored event number above the device count, together with the ROL flag,
                 ' means the counter has wrapped. The download first runs to the end of flash,
                 ' with page MAX_PAGES - 1 (7) read in full, before starting again from page 0.

@@ -579,7 +579,7 @@ VarSimulata:
                     Dim con As New ConnectedC312
                     con.Address = DirectCast(Me._parent.Parent.Settings.GetVal(Me.Address, "address" & i, CByte(0)), Byte)
                     con.LastLifeMessage = DirectCast(Me._parent.Parent.Settings.GetVal(Me.Address, "lastLifeMessage" & i, Date.MinValue), Date)
-                    con.LifeMessageTime = DirectCast(Me._parent.Parent.Settings.GetVal(Me.Address, "tempoLifeMessage" & i, 0), UShort)
+                    con.LifeMessageTime = CType(Me._parent.Parent.Settings.GetVal(Me.Address, "tempoLifeMessage" & i, 0), UShort)
                     Me.ConnectedDeviceList.Add(con.Address, con)
                 Next
             End If

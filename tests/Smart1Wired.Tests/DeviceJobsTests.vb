@@ -210,4 +210,18 @@ Public Class DeviceJobsTests
             nodes.Online = False
         End Using
     End Sub
+
+    <Fact>
+    Public Sub C312ProbeSerialAndFirmwareAreRead()
+        Using dev As New DeviceStandIn("--device 17:C312:SN00000017:2.10"), nodes As New Nodes
+            Dim sn = nodes.Add(dev.Address(17, "DM_C312", "VAR_SERIAL_NUMBER"))
+            Dim fw = sn.Parent.Vars.ItemFromID(VARS_SM1W.VAR_FIRMWARE_VERSION)
+            nodes.Online = True
+            Done(sn.Read(New ArrayList))
+            Done(fw.Read(New ArrayList))
+            Assert.Equal("SN00000017", CStr(sn.Value))
+            Assert.Equal("2.10", CStr(fw.Value))
+            nodes.Online = False
+        End Using
+    End Sub
 End Class
