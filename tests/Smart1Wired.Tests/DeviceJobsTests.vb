@@ -224,4 +224,34 @@ Public Class DeviceJobsTests
             nodes.Online = False
         End Using
     End Sub
+
+    ''' <summary>The load job of every device window: firmware and serial number from the device.</summary>
+    <Theory>
+    <InlineData("DM_EASYLINK", "EASYLINK")>
+    <InlineData("DM_C310", "C310")>
+    <InlineData("DM_CLF485", "CLF485")>
+    <InlineData("DM_C306", "C306")>
+    <InlineData("DM_C309P", "C309P")>
+    <InlineData("DM_CRF", "CRF-01")>
+    <InlineData("DM_D9020", "D9020")>
+    <InlineData("DM_D9040", "D9040")>
+    <InlineData("DM_D125", "D125")>
+    <InlineData("DM_C202R2", "C202R2")>
+    <InlineData("DM_C202L2", "C202L2")>
+    <InlineData("DM_C202DAM", "C202-DAM")>
+    <InlineData("DM_C2022I2O", "C202-2I2O")>
+    <InlineData("DM_C2024I", "C202-4I")>
+    <InlineData("DM_C312_RADIO_TEST", "C312RT")>
+    Public Sub EachDeviceReadsFirmwareAndSerialNumber(model As String, modelText As String)
+        Using dev As New DeviceStandIn("--device 18:" & modelText & ":SN00000018:1.23"), nodes As New Nodes
+            Dim sn = nodes.Add(dev.Address(18, model, "VAR_SERIAL_NUMBER"))
+            Dim fw = sn.Parent.Vars.ItemFromID(VARS_SM1W.VAR_FIRMWARE_VERSION)
+            nodes.Online = True
+            Done(sn.Read(New ArrayList))
+            Done(fw.Read(New ArrayList))
+            Assert.Equal("SN00000018", CStr(sn.Value))
+            Assert.Equal("1.23", CStr(fw.Value))
+            nodes.Online = False
+        End Using
+    End Sub
 End Class
