@@ -225,7 +225,7 @@ Public Class DeviceJobsTests
         End Using
     End Sub
 
-    ''' <summary>The load job of every device window: firmware and serial number from the device.</summary>
+    ''' <summary>Every device's window, and its load job: firmware and serial number from the device.</summary>
     <Theory>
     <InlineData("DM_EASYLINK", "EASYLINK")>
     <InlineData("DM_C310", "C310")>
@@ -251,6 +251,10 @@ Public Class DeviceJobsTests
             Done(fw.Read(New ArrayList))
             Assert.Equal("SN00000018", CStr(sn.Value))
             Assert.Equal("1.23", CStr(fw.Value))
+            DeviceStandIn.LetTheCoreFindTheWindows()
+            Using window = CType(sn.Parent.DeviceWindow, Form)
+                Assert.StartsWith("fSM1W", window.GetType().Name)
+            End Using
             nodes.Online = False
         End Using
     End Sub

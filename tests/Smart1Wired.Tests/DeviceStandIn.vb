@@ -33,6 +33,18 @@ Public NotInheritable Class DeviceStandIn
         Return va
     End Function
 
+    ''' <summary>
+    ''' The core looks for the window library in the directory part of the program folder's path,
+    ''' which ends with a separator in the program; the test runner's folder path lacks it.
+    ''' </summary>
+    Public Shared Sub LetTheCoreFindTheWindows()
+        If String.IsNullOrEmpty(AppDomain.CurrentDomain.RelativeSearchPath) AndAlso Not AppDomain.CurrentDomain.BaseDirectory.EndsWith("/") Then
+#Disable Warning BC40000
+            AppDomain.CurrentDomain.AppendPrivatePath(AppDomain.CurrentDomain.BaseDirectory & "/")
+#Enable Warning BC40000
+        End If
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
             If Not _process.HasExited Then _process.Kill()

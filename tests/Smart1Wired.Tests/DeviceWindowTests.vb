@@ -14,13 +14,7 @@ Public Class DeviceWindowTests
 
     <Fact>
     Public Sub TheC825WindowShowsFirmwareAndSerialReadFromTheDevice()
-        ' The core looks for the window library in the directory part of the program folder's path,
-        ' which ends with a separator in the program; the test runner's folder path lacks it.
-        If String.IsNullOrEmpty(AppDomain.CurrentDomain.RelativeSearchPath) AndAlso Not AppDomain.CurrentDomain.BaseDirectory.EndsWith("/") Then
-#Disable Warning BC40000
-            AppDomain.CurrentDomain.AppendPrivatePath(AppDomain.CurrentDomain.BaseDirectory & "/")
-#Enable Warning BC40000
-        End If
+        DeviceStandIn.LetTheCoreFindTheWindows()
         Using dev As New DeviceStandIn("--device 5:C825:SN00000005:1.02"), nodes As New Nodes
             Dim v = nodes.Add(dev.Address(5, "DM_C825", "VAR_REALTIME_PARAMS"))
             nodes.Online = True
