@@ -258,4 +258,20 @@ Public Class DeviceJobsTests
             nodes.Online = False
         End Using
     End Sub
+
+    <Fact>
+    Public Sub CLF485AlarmThresholdsAreWrittenAndReadBack()
+        Using dev As New DeviceStandIn("--device 19:CLF485:SN00000019:1.00"), nodes As New Nodes
+            Dim alarms = nodes.Add(dev.Address(19, "DM_CLF485", "VAR_URT232_OUT1"))
+            nodes.Online = True
+            Dim written As New CLFAlarm With {.DB1 = 300, .DB2 = 2, .A1L1 = 1200, .A1L1type = 1, .A2L1 = 65535, .A2L1type = 0, .A1L2 = 7, .A1L2type = 2}
+            Done(alarms.Write(New ArrayList({written})))
+            ' the read fills the var's current object in place: empty it first
+            written.DB1 = 0 : written.A1L1 = 0 : written.A1L2type = 0
+            Done(alarms.Read(New ArrayList))
+            Dim read = CType(alarms.Value, CLFAlarm)
+            Assert.Equal({300, 2, 1200, 1, 65535, 0, 7, 2}, {CInt(read.DB1), read.DB2, read.A1L1, read.A1L1type, read.A2L1, read.A2L1type, read.A1L2, read.A1L2type})
+            nodes.Online = False
+        End Using
+    End Sub
 End Class
