@@ -131,4 +131,147 @@ Public Class DeviceJobsTests
             nodes.Online = False
         End Using
     End Sub
+
+    <Fact>
+    Public Sub D9050SetupTableIsWrittenAndReadBack()
+        Using dev As New DeviceStandIn("--device 11:D9050:SN00000011:1.00"), nodes As New Nodes
+            Dim v = nodes.Add(dev.Address(11, "DM_D9050", "VAR_SETUP_PARAMS"))
+            nodes.Online = True
+            Dim table As New SetupTable With {.ChannelNumber = 2, .SamplingTimeMin = 15}
+            table.Channels.Add(New TableItem With {.Channel = 1, .DeviceType = 2, .Address = 21, .ProbeType = 2})
+            table.Channels.Add(New TableItem With {.Channel = 2, .DeviceType = 2, .Address = 22, .ProbeType = 1})
+            Done(v.Write(New ArrayList({table})))
+            ' the read fills the var's current table in place: empty it first
+            table.SamplingTimeMin = 0
+            table.Channels.Clear()
+            Done(v.Read(New ArrayList))
+            Dim read = CType(v.Value, SetupTable)
+            Assert.Equal(15, CInt(read.SamplingTimeMin))
+            Assert.Equal({"1/21/Temperature", "2/22/Millivolt"}, read.Channels.Select(Function(c) c.Channel & "/" & c.Address & "/" & c.ProbeTypeStr))
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub URT485TemperatureHumidityDewPointAndHeaterComeFromOneRead()
+        Dim reading = Hex(PicFloat(20.0F), PicFloat(50.0F), {1})
+        Using dev As New DeviceStandIn("--device 12:URT485:SN00000012:1.00", "--reg 12:0100:" & reading), nodes As New Nodes
+            Dim t = nodes.Add(dev.Address(12, "DM_URT485", "VAR_URT_TEMPERATURE"))
+            nodes.Online = True
+            Done(t.Read(New ArrayList))
+            Dim vars = t.Parent.Vars
+            Assert.Equal(20.0F, CSng(t.Value), 3)
+            Assert.Equal(50.0F, CSng(vars.ItemFromID(VARS_SM1W.VAR_URT_RELATIVE_HUMIDITY).Value), 3)
+            Assert.Equal(9.3F, CSng(vars.ItemFromID(VARS_SM1W.VAR_URT_DEWPOINT).Value), 1)
+            Assert.True(CBool(vars.ItemFromID(VARS_SM1W.VAR_URT_HEATHER_STATUS).Value))
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WDDataloggerClockAndTriggerTimeAreWrittenAndReadBack()
+        Using dev As New DeviceStandIn("--device 14:WATCHDOG:SN00000014:1.00"), nodes As New Nodes
+            Dim trigger = nodes.Add(dev.Address(14, "DM_WD", "VAR_DL_TRIGGERTIME"))
+            Dim clock = trigger.Parent.Vars.ItemFromID(VARS_SM1W.VAR_DL_TIME)
+            nodes.Online = True
+            Done(trigger.Write(New ArrayList({3930.0})))
+            Dim time As New Date(2026, 3, 14, 15, 9, 26)
+            Done(clock.Write(New ArrayList({time})))
+            Done(trigger.Read(New ArrayList))
+            Done(clock.Read(New ArrayList))
+            Assert.Equal(3930.0, CDbl(trigger.Value))
+            Assert.Equal(time, CDate(clock.Value))
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub C2024OFourRelaysAreSwitchedOneByOne()
+        Using dev As New DeviceStandIn("--device 15:C202-4OUT:SN00000015:1.00"), nodes As New Nodes
+            Dim rele3 = nodes.Add(dev.Address(15, "DM_C2024O", "VAR_RELE_3"))
+            Dim vars = rele3.Parent.Vars
+            nodes.Online = True
+            Done(rele3.Write(New ArrayList({True, False, CUShort(0)})))
+            Done(vars.ItemFromID(VARS_SM1W.VAR_RELE_1).Write(New ArrayList({True, False, CUShort(0)})))
+            Done(vars.ItemFromID(VARS_SM1W.VAR_RELE_4).Read(New ArrayList))
+            Assert.Equal({True, False, True, False}, {VARS_SM1W.VAR_RELE_1, VARS_SM1W.VAR_RELE_2, VARS_SM1W.VAR_RELE_3, VARS_SM1W.VAR_RELE_4}.Select(Function(id) CBool(vars.ItemFromID(id).Value)))
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub C202DAMWRadioChannelIsWrittenAndReadBack()
+        Using dev As New DeviceStandIn("--device 16:C202-DAMW:SN00000016:1.00"), nodes As New Nodes
+            Dim rf = nodes.Add(dev.Address(16, "DM_C202DAMW", "VAR_RF_CHANNEL"))
+            nodes.Online = True
+            Done(rf.Write(New ArrayList({7})))
+            Done(rf.Read(New ArrayList))
+            Assert.Equal(7, CInt(rf.Value))
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub C312ProbeSerialAndFirmwareAreRead()
+        Using dev As New DeviceStandIn("--device 17:C312:SN00000017:2.10"), nodes As New Nodes
+            Dim sn = nodes.Add(dev.Address(17, "DM_C312", "VAR_SERIAL_NUMBER"))
+            Dim fw = sn.Parent.Vars.ItemFromID(VARS_SM1W.VAR_FIRMWARE_VERSION)
+            nodes.Online = True
+            Done(sn.Read(New ArrayList))
+            Done(fw.Read(New ArrayList))
+            Assert.Equal("SN00000017", CStr(sn.Value))
+            Assert.Equal("2.10", CStr(fw.Value))
+            nodes.Online = False
+        End Using
+    End Sub
+
+    ''' <summary>Every device's window, and its load job: firmware and serial number from the device.</summary>
+    <Theory>
+    <InlineData("DM_EASYLINK", "EASYLINK")>
+    <InlineData("DM_C310", "C310")>
+    <InlineData("DM_CLF485", "CLF485")>
+    <InlineData("DM_C306", "C306")>
+    <InlineData("DM_C309P", "C309P")>
+    <InlineData("DM_CRF", "CRF-01")>
+    <InlineData("DM_D9020", "D9020")>
+    <InlineData("DM_D9040", "D9040")>
+    <InlineData("DM_D125", "D125")>
+    <InlineData("DM_C202R2", "C202R2")>
+    <InlineData("DM_C202L2", "C202L2")>
+    <InlineData("DM_C202DAM", "C202-DAM")>
+    <InlineData("DM_C2022I2O", "C202-2I2O")>
+    <InlineData("DM_C2024I", "C202-4I")>
+    <InlineData("DM_C312_RADIO_TEST", "C312RT")>
+    Public Sub EachDeviceReadsFirmwareAndSerialNumber(model As String, modelText As String)
+        Using dev As New DeviceStandIn("--device 18:" & modelText & ":SN00000018:1.23"), nodes As New Nodes
+            Dim sn = nodes.Add(dev.Address(18, model, "VAR_SERIAL_NUMBER"))
+            Dim fw = sn.Parent.Vars.ItemFromID(VARS_SM1W.VAR_FIRMWARE_VERSION)
+            nodes.Online = True
+            Done(sn.Read(New ArrayList))
+            Done(fw.Read(New ArrayList))
+            Assert.Equal("SN00000018", CStr(sn.Value))
+            Assert.Equal("1.23", CStr(fw.Value))
+            DeviceStandIn.LetTheCoreFindTheWindows()
+            Using window = CType(sn.Parent.DeviceWindow, Form)
+                Assert.StartsWith("fSM1W", window.GetType().Name)
+            End Using
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CLF485AlarmThresholdsAreWrittenAndReadBack()
+        Using dev As New DeviceStandIn("--device 19:CLF485:SN00000019:1.00"), nodes As New Nodes
+            Dim alarms = nodes.Add(dev.Address(19, "DM_CLF485", "VAR_URT232_OUT1"))
+            nodes.Online = True
+            Dim written As New CLFAlarm With {.DB1 = 300, .DB2 = 2, .A1L1 = 1200, .A1L1type = 1, .A2L1 = 65535, .A2L1type = 0, .A1L2 = 7, .A1L2type = 2}
+            Done(alarms.Write(New ArrayList({written})))
+            ' the read fills the var's current object in place: empty it first
+            written.DB1 = 0 : written.A1L1 = 0 : written.A1L2type = 0
+            Done(alarms.Read(New ArrayList))
+            Dim read = CType(alarms.Value, CLFAlarm)
+            Assert.Equal({300, 2, 1200, 1, 65535, 0, 7, 2}, {CInt(read.DB1), read.DB2, read.A1L1, read.A1L1type, read.A2L1, read.A2L1type, read.A1L2, read.A1L2type})
+            nodes.Online = False
+        End Using
+    End Sub
 End Class
