@@ -201,9 +201,11 @@ namespace NetScan
                     serialport.DataBits = 8;
                     serialport.Parity = Parity.Even;
                     serialport.StopBits = StopBits.Two;
+                    serialport.ReadTimeout = timeout;
                     serialport.Open();
 
                     ModbusSerialMaster master = ModbusSerialMaster.CreateRtu(serialport);
+                    master.Transport.Retries = timeoutRetry;
 
                     byte slaveAddress;
                     ushort startAddress = 1;
@@ -272,9 +274,11 @@ namespace NetScan
                     serialport.DataBits = 8;
                     serialport.Parity = Parity.Even;
                     serialport.StopBits = StopBits.Two;
+                    serialport.ReadTimeout = timeout;
                     serialport.Open();
 
                     ModbusSerialMaster master = ModbusSerialMaster.CreateRtu(serialport);
+                    master.Transport.Retries = timeoutRetry;
 
                     byte slaveAddress;
                     ushort registerAddress = 2;

@@ -207,9 +207,11 @@ namespace NetScan
                     sp.DataBits = 8;
                     sp.Parity = Parity.None;
                     sp.StopBits = StopBits.One;
+                    sp.ReadTimeout = timeout;
                     sp.Open();
 
                     var master = CALRAVEL.Modbus.Device.ModbusSerialMaster.CreateRtu(sp);
+                    master.Transport.Retries = retry;
                     byte slaveAddress;
                     // The identifying block is 18 holding registers starting at 0x1000.
                     ushort startRegister = (0x1000);
