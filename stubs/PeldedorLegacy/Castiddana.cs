@@ -1,27 +1,15 @@
-// Stand-in for PeldedorLegacy.Castiddana (outside library, not served by any registry): serial-line
-// settings written as "9600, 8, N, 1" into NetConfig.Port.Settings, and this machine's serial ports.
+// Stand-in for PeldedorLegacy.Castiddana (outside library, not served by any registry): the same
+// serial-line settings as ZabutLegacy.Castiddana, reachable under this name too, and this machine's
+// serial ports.
 using System.Collections;
 using System.Collections.Generic;
 using System.IO.Ports;
 
 namespace PeldedorLegacy.Castiddana
 {
-    public class COMMSettings
+    public class COMMSettings : ZabutLegacy.Castiddana.COMMSettings
     {
-        public COMMSettings(int baudRate, int dataBits, Parity parity, StopBits stopBits)
-        {
-            BaudRate = baudRate; DataBits = dataBits; Parity = parity; StopBits = stopBits;
-        }
-        public int BaudRate { get; set; }
-        public int DataBits { get; set; }
-        public Parity Parity { get; set; }
-        public StopBits StopBits { get; set; }
-
-        public override string ToString()
-        {
-            string stop = StopBits == StopBits.Two ? "2" : StopBits == StopBits.OnePointFive ? "1.5" : "1";
-            return BaudRate + ", " + DataBits + ", " + Parity.ToString().Substring(0, 1) + ", " + stop;
-        }
+        public COMMSettings(int baudRate, int dataBits, Parity parity, StopBits stopBits) : base(baudRate, dataBits, parity, stopBits) { }
     }
 
     public class CommSerial
