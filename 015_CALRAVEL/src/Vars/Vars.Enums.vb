@@ -23,7 +23,6 @@ Public Enum VAR_MON As Short
     DEVICE_ONLY = VM_CHANGED
     VAR_MON_ON = VM_CHANGED
     VAR_MON_NOIDLE = VM_CHANGED
-    ''' <summary>Smart1 Wired (011): polled at its interval</summary>
     ''' <summary>Smart1 Wired (011): connection var whose reads wait for the device to be connected</summary>
     VARMON_RESET = VM_INT + 1
 End Enum
