@@ -1,13 +1,9 @@
 using CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls;
-using CALRAVEL.UI.UIUtils;
 using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using ZabutLegacy.Adranon;
 
-using CALRAVEL.Nodes.Operations;
-using CALRAVEL.Nodes.General;
-using CALRAVEL.Nodes.Devices.Targets.Services;
 using CALRAVEL.Nodes.Devices;
 
 namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib

@@ -1,8 +1,5 @@
 using CALRAVEL.Nodes.Devices;
-using CALRAVEL.Nodes.System;
-using CALRAVEL.Services;
 using CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls;
-using Smart1;
 using System;
 using System.Collections.Generic;
 using System.Threading;

@@ -49,7 +49,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 		private CALRAVEL.Exceptions.CALRAVEL_ERR CalraVelProtocolMessError = 0;
 		
 		private bool _fromNetScan = false;
-		private short _RetryCounter = 0;
+		private int _RetryCounter = 0;
         private short _netScanRetry = 0;
 
 		private bool VAR_LOOP1_TYPE   = false;

@@ -2,7 +2,6 @@
 
 using System;
 using System.Windows.Forms;
-using CALRAVEL.Base;
 using CALRAVEL.Nodes.Devices;
 
 #endregion

@@ -4,12 +4,8 @@ using CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls;
 using System;
 using System.Windows.Forms;
 using System.Linq;
-using PeldedorLegacy.NumericTextBoxNS;
 using System.Configuration;
 using System.Drawing;
-using PeldedorLegacy.Adranon;
-using CALRAVEL.UI.Controls;
-using CALRAVEL.UI;
 using System.Runtime.Remoting.Lifetime;
 
 namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib

@@ -4,11 +4,6 @@ using CALRAVEL.Nodes.Devices;
 using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
-using ZabutLegacy.Devices.Modbus;
-using CALRAVEL.ExtComponents;
-using CALRAVEL.Nodes.Datas;
-using CALRAVEL.Nodes.Administration;
-using CALRAVEL.Services;
 
 #endregion [ - Using - ]
 

@@ -3,12 +3,8 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using System.Xml.Serialization;
 using CALRAVEL;
-using CALRAVEL.Comms;
-using CALRAVEL.Factory;
 using CALRAVEL.Nodes;
 using CALRAVEL.Nodes.Devices;
-using CALRAVEL.Smart1.Modbus.Wrapper;
-using CALRAVEL.UI;
 using ZabutLegacy.Adranon;
 
 namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
@@ -51,7 +47,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				// The device value is compared as an integer, so the digits typed by the user must
 				// parse with Convert.ToInt32. A mismatch silently returns and leaves the action
 				// unchanged.
-				PWD_Manufactorer_Reading = Convert.ToInt32(TypeExtensions.GetVarProp(_service, _address, "VAR_PASSWORD_SET", "Value"));
+				PWD_Manufactorer_Reading = Convert.ToInt32(_service.GetVarProp(_address, "VAR_PASSWORD_SET", "Value"));
 				if (!PWD_Manufactorer_Reading.Equals(Convert.ToInt32(PWD_Manufactorer_Digit)))
 				{
 					return;
@@ -67,8 +63,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					ResettaCampi(ucManufacturer.Name);
 					ucManufLogOn.txtPwdURTBB.Text = string.Empty;
 					Application.DoEvents();
-					SetUpdating(enabled: false, 3);
-					EnableCtls(enabled: true, 3);
+					SetUpdating(false, 3);
+					EnableCtls(true, 3);
 					Application.DoEvents();
 					((Control)(object)this).Enabled = true;
 					_dws.MonitorEnabled = false;
@@ -95,7 +91,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					NewTimer();
 					timerUrtBB.Enabled = true;
 					timerUrtBB.Start();
-					SetWriting(running: false);
+					SetWriting(false);
 					break;
 				// For calibration actions the password only gates the write. The variable set is
 				// chosen by the sensor type text, and a type outside the three known names writes
@@ -128,7 +124,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 						((Control)(object)ucCalPT100).Enabled = true;
 					}
 					_dws.MonitorEnabled = false;
-					SetWriting(running: false);
+					SetWriting(false);
 					break;
 				case Action.RealTime:
 					break;
@@ -154,7 +150,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVarBase)(object)monitoredVar).ValueIsInUI = true;
+				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
 				// The value is shown for every read, but the success or error check runs only
 				// right after a terminating-resistor write.
 				if (ActionNow != Action.SettingsWritingTermRes)
@@ -165,7 +161,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				// does not report again.
 				ActionNow = Action.Settings;
 				bool flag = false;
-				_TerminalResistor = Convert.ToInt32(((object)TypeExtensions.GetVarProp(_service, _address, "VAR_RS485_TERM_EN", "Value")).ToString());
+				_TerminalResistor = Convert.ToInt32(((object)_service.GetVarProp(_address, "VAR_RS485_TERM_EN", "Value")).ToString());
 				flag = _TerminalResistor > 0;
 				// Any nonzero register value counts as enabled. The write is judged by comparing
 				// that with the checkbox the user set.
@@ -183,8 +179,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					chbTerminalResistorChecked = ucSettings.chbTerminalResistor.Checked;
 				}
 				Application.DoEvents();
-				SetUpdating(enabled: false, 1);
-				EnableCtls(enabled: true, 1);
+				SetUpdating(false, 1);
+				EnableCtls(true, 1);
 				Application.DoEvents();
 				((Control)(object)this).Enabled = true;
 				_dws.MonitorEnabled = false;
@@ -216,8 +212,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				if (ucOverView.Visible)
 				{
 					Application.DoEvents();
-					SetUpdating(enabled: false, 1);
-					EnableCtls(enabled: true, 1);
+					SetUpdating(false, 1);
+					EnableCtls(true, 1);
 					Application.DoEvents();
 					((Control)(object)this).Enabled = true;
 					_dws.MonitorEnabled = false;
@@ -227,7 +223,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				switch (ActionNow)
 				{
 				case Action.CalWizard:
-					ucCalWIZ_Urt.lbUrtReadingValue.Text = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_UR_OUT", "Value")).ToString();
+					ucCalWIZ_Urt.lbUrtReadingValue.Text = ((object)_service.GetVarProp(_address, "VAR_UR_OUT", "Value")).ToString();
 					break;
 				case Action.RealTime:
 					AggiornaRealTime();
@@ -262,8 +258,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					if (ucOverView.Visible)
 					{
 						Application.DoEvents();
-						SetUpdating(enabled: false, 1);
-						EnableCtls(enabled: true, 1);
+						SetUpdating(false, 1);
+						EnableCtls(true, 1);
 						Application.DoEvents();
 						((Control)(object)this).Enabled = true;
 						_dws.MonitorEnabled = false;
@@ -273,13 +269,13 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					switch (ActionNow)
 					{
 					case Action.CalWizard:
-						ucCalWIZ_PT100.lbTempReadingValue.Text = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_PT100_OUT", "Value")).ToString();
+						ucCalWIZ_PT100.lbTempReadingValue.Text = ((object)_service.GetVarProp(_address, "VAR_PT100_OUT", "Value")).ToString();
 						break;
 					case Action.RealTime:
 						AggiornaRealTime();
 						Application.DoEvents();
-						SetUpdating(enabled: false, 3);
-						EnableCtls(enabled: true, 3);
+						SetUpdating(false, 3);
+						EnableCtls(true, 3);
 						Application.DoEvents();
 						((Control)(object)this).Enabled = true;
 						_dws.MonitorEnabled = false;
@@ -328,13 +324,13 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				case Action.CalWizard:
 					// Temperature is shown in the humidity reading label of the wizard, the same
 					// label used for the humidity value.
-					ucCalWIZ_Urt.lbUrtReadingValue.Text = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_T_OUT", "Value")).ToString();
+					ucCalWIZ_Urt.lbUrtReadingValue.Text = ((object)_service.GetVarProp(_address, "VAR_T_OUT", "Value")).ToString();
 					break;
 				case Action.RealTime:
 					AggiornaRealTime();
 					Application.DoEvents();
-					SetUpdating(enabled: false, 3);
-					EnableCtls(enabled: true, 3);
+					SetUpdating(false, 3);
+					EnableCtls(true, 3);
 					Application.DoEvents();
 					((Control)(object)this).Enabled = true;
 					_dws.MonitorEnabled = false;
@@ -361,10 +357,10 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVarBase)(object)monitoredVar).ValueIsInUI = true;
+				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
 				// The raw value is stored twice. _SensorType keeps the device code, while
 				// SensorType may be overwritten below with the display name.
-				string sensorType = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_SENSOR_TYPE", "Value")).ToString();
+				string sensorType = ((object)_service.GetVarProp(_address, "VAR_SENSOR_TYPE", "Value")).ToString();
 				_SensorType = sensorType;
 				SensorType = sensorType;
 				// Device codes map to display names: "0" becomes "Urt Singola", "1" becomes "Urt
@@ -411,13 +407,13 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 						SensorTypeManu = SensorType;
 						previousSensorType = SensorType;
 						Application.DoEvents();
-						SetWriting(running: false);
+						SetWriting(false);
 						Application.DoEvents();
 						ViewManuLogin();
 						Application.DoEvents();
 						((Control)(object)this).Enabled = true;
 						Application.DoEvents();
-						PulsantiManufactorer(enabled: true);
+						PulsantiManufactorer(true);
 						ActionNow = Action.ManufLogin;
 						// Focus moves back to the password box after the dialog. Any failure of
 						// SendKeys here is ignored on purpose, since it only affects focus.
@@ -441,8 +437,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 						AddSecWriting = (DateTime.Now - DateTime.Now).Seconds;
 						((Control)(object)this).Enabled = true;
 						ActionNow = Action.ManufLogin;
-						PulsantiManufactorer(enabled: true);
-						SetWriting(running: false);
+						PulsantiManufactorer(true);
+						SetWriting(false);
 					}
 				}
 				else
@@ -485,8 +481,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				{
 					_dws.MonitorEnabled = false;
 					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
-					((MonitoredVarBase)(object)monitoredVar).ValueIsInUI = true;
-					_LoopEnabled = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_LOOP_ENABLED", "Value")).ToString();
+					((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
+					_LoopEnabled = ((object)_service.GetVarProp(_address, "VAR_LOOP_ENABLED", "Value")).ToString();
 					LoopEnabled = _LoopEnabled;
 					DatiSetupLoaded = false;
 					// Only the exact text "Attiva" enables the loop. Empty or unknown text is
@@ -504,12 +500,12 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					AddSecWriting = (DateTime.Now - DateTime.Now).Seconds;
 					Warning_Error_Messages(((Control)(object)ucManufacturer).Name, "LOOP_ENABLED", false);
 					ActionNow = Action.ManufLogin;
-					PulsantiManufactorer(enabled: true);
+					PulsantiManufactorer(true);
 				}
 				else
 				{
-					((MonitoredVarBase)(object)monitoredVar).ValueIsInUI = true;
-					_LoopEnabled = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_LOOP_ENABLED", "Value")).ToString();
+					((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
+					_LoopEnabled = ((object)_service.GetVarProp(_address, "VAR_LOOP_ENABLED", "Value")).ToString();
 					bool_chbLoopEnabled = _LoopEnabled == "Attiva";
 					_dws.MonitorEnabled = false;
 					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
@@ -538,10 +534,10 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVarBase)(object)monitoredVar).ValueIsInUI = true;
+				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
 				string revision = string.Empty;
-				ucOverView.lModuloNameValue.Text = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_HW_MODEL", "Value")).ToString();
-				revision = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_FW_REVISION", "Value")).ToString();
+				ucOverView.lModuloNameValue.Text = ((object)_service.GetVarProp(_address, "VAR_HW_MODEL", "Value")).ToString();
+				revision = ((object)_service.GetVarProp(_address, "VAR_FW_REVISION", "Value")).ToString();
 				ucOverView.lFirmwareRevisionValue.Text = revision;
 				// Revision digits become a version string. A three-digit "105" shows as "01.05", a
 				// four-digit "1203" as "12.03", and other lengths stay raw.
@@ -553,7 +549,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				{
 					ucOverView.lFirmwareRevisionValue.Text = revision.Substring(0, 2) + "." + revision.Substring(2);
 				}
-				revision = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_HW_REVISION", "Value")).ToString();
+				revision = ((object)_service.GetVarProp(_address, "VAR_HW_REVISION", "Value")).ToString();
 				ucOverView.lHardwareRevisionValue.Text = revision;
 				if (revision.Trim().Length == 3)
 				{
@@ -607,13 +603,13 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVarBase)(object)monitoredVar).ValueIsInUI = true;
-				ucOverView.lUniqueID_Value.Text = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_HW_UUID", "Value")).ToString();
+				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
+				ucOverView.lUniqueID_Value.Text = ((object)_service.GetVarProp(_address, "VAR_HW_UUID", "Value")).ToString();
 				_dws.MonitorEnabled = false;
 				((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
 				// The busy indicator for group 3 is turned on here and is turned off by a later
 				// step of the overview chain.
-				SetUpdating(enabled: true, 3);
+				SetUpdating(true, 3);
 				_dws.MonitorEnabled = false;
 				((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
 				((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Add("VAR_SENSOR_SN", new MonitoredVar("VAR_SENSOR_SN", _address, _service));
@@ -640,16 +636,16 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVarBase)(object)monitoredVar).ValueIsInUI = true;
+				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
 				if (SensorType == "Urt Singola" || SensorType == "Urt Doppia")
 				{
-					ucRealTime.lTempValue.Text = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_T_OUT", "Value")).ToString();
-					ucRealTime.lURValue.Text = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_UR_OUT", "Value")).ToString();
-					ucRealTime.lDewPoint_Value.Text = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_DP_OUT", "Value")).ToString();
+					ucRealTime.lTempValue.Text = ((object)_service.GetVarProp(_address, "VAR_T_OUT", "Value")).ToString();
+					ucRealTime.lURValue.Text = ((object)_service.GetVarProp(_address, "VAR_UR_OUT", "Value")).ToString();
+					ucRealTime.lDewPoint_Value.Text = ((object)_service.GetVarProp(_address, "VAR_DP_OUT", "Value")).ToString();
 				}
 				if (SensorType == "PT100")
 				{
-					ucRealTime.lTempValue.Text = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_PT100_OUT", "Value")).ToString();
+					ucRealTime.lTempValue.Text = ((object)_service.GetVarProp(_address, "VAR_PT100_OUT", "Value")).ToString();
 				}
 				// The loop state picks the follow-up block. "Disattiva" reads the digital output
 				// types, "Attiva" reads the loop types, and other text either repeats this block
@@ -665,7 +661,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					}
 					else
 					{
-						ucRealTime.lDo1StatusValue.Text = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_DO1_STATUS", "Value")).ToString();
+						ucRealTime.lDo1StatusValue.Text = ((object)_service.GetVarProp(_address, "VAR_DO1_STATUS", "Value")).ToString();
 					}
 					if (ucRealTime.lDo2TypeValue.Text == "DISABLED")
 					{
@@ -673,7 +669,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					}
 					else
 					{
-						ucRealTime.lDo2StatusValue.Text = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_DO2_STATUS", "Value")).ToString();
+						ucRealTime.lDo2StatusValue.Text = ((object)_service.GetVarProp(_address, "VAR_DO2_STATUS", "Value")).ToString();
 					}
 					_dws.MonitorEnabled = false;
 					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
@@ -703,8 +699,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				else
 				{
 					Application.DoEvents();
-					SetUpdating(enabled: false, 1);
-					EnableCtls(enabled: true, 1);
+					SetUpdating(false, 1);
+					EnableCtls(true, 1);
 					Application.DoEvents();
 					((Control)(object)this).Enabled = true;
 					_dws.MonitorEnabled = false;
@@ -731,9 +727,9 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVarBase)(object)monitoredVar).ValueIsInUI = true;
-				ucRealTime.lDo1TypeValue.Text = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_DO1_TYPE", "Value")).ToString();
-				ucRealTime.lDo2TypeValue.Text = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_DO2_TYPE", "Value")).ToString();
+				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
+				ucRealTime.lDo1TypeValue.Text = ((object)_service.GetVarProp(_address, "VAR_DO1_TYPE", "Value")).ToString();
+				ucRealTime.lDo2TypeValue.Text = ((object)_service.GetVarProp(_address, "VAR_DO2_TYPE", "Value")).ToString();
 				if (ucRealTime.lDo1TypeValue.Text == "DISABLED")
 				{
 					ucRealTime.lDo1StatusValue.Text = " - ";
@@ -743,8 +739,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					ucRealTime.lDo2StatusValue.Text = " - ";
 				}
 				Application.DoEvents();
-				SetUpdating(enabled: false, 1);
-				EnableCtls(enabled: true, 1);
+				SetUpdating(false, 1);
+				EnableCtls(true, 1);
 				Application.DoEvents();
 				// While polling, the cycle goes back to REALTIME1 and monitoring never ends here.
 				// Without polling the window is unlocked and the variable list is emptied.
@@ -781,11 +777,11 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVarBase)(object)monitoredVar).ValueIsInUI = true;
+				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
 				// With the loop active, the DO labels are reused to show the loop types, and
 				// REALTIME4 fills the status labels with loop currents.
-				ucRealTime.lDo1TypeValue.Text = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_LOOP1_TYPE", "Value")).ToString();
-				ucRealTime.lDo2TypeValue.Text = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_LOOP2_TYPE", "Value")).ToString();
+				ucRealTime.lDo1TypeValue.Text = ((object)_service.GetVarProp(_address, "VAR_LOOP1_TYPE", "Value")).ToString();
+				ucRealTime.lDo2TypeValue.Text = ((object)_service.GetVarProp(_address, "VAR_LOOP2_TYPE", "Value")).ToString();
 				_dws.MonitorEnabled = false;
 				((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
 				((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Add("VARS_FD_REALTIME4", new MonitoredVar("VARS_FD_REALTIME4", _address, _service));
@@ -813,7 +809,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVarBase)(object)monitoredVar).ValueIsInUI = true;
+				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
 				// The "DISABLED" test relies on the type text set by REALTIME3 just before.
 				if (ucRealTime.lDo1TypeValue.Text == "DISABLED")
 				{
@@ -821,7 +817,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				}
 				else
 				{
-					ucRealTime.lDo1StatusValue.Text = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_LOOP1_MA", "Value")).ToString();
+					ucRealTime.lDo1StatusValue.Text = ((object)_service.GetVarProp(_address, "VAR_LOOP1_MA", "Value")).ToString();
 				}
 				if (ucRealTime.lDo2TypeValue.Text == "DISABLED")
 				{
@@ -829,7 +825,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				}
 				else
 				{
-					ucRealTime.lDo2StatusValue.Text = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_LOOP2_MA", "Value")).ToString();
+					ucRealTime.lDo2StatusValue.Text = ((object)_service.GetVarProp(_address, "VAR_LOOP2_MA", "Value")).ToString();
 				}
 				if (_polling)
 				{
@@ -842,8 +838,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				Application.DoEvents();
-				SetUpdating(enabled: false, 1);
-				EnableCtls(enabled: true, 1);
+				SetUpdating(false, 1);
+				EnableCtls(true, 1);
 				Application.DoEvents();
 				((Control)(object)this).Enabled = true;
 				_dws.MonitorEnabled = false;
@@ -869,16 +865,16 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVarBase)(object)monitoredVar).ValueIsInUI = true;
-				ucSettings.nuUpSetDevID.Value = Convert.ToInt32(TypeExtensions.GetVarProp(_service, _address, "VAR_RS485_SLAVE_ADDR", "Value"));
+				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
+				ucSettings.nuUpSetDevID.Value = Convert.ToInt32(_service.GetVarProp(_address, "VAR_RS485_SLAVE_ADDR", "Value"));
 				// The cached serial settings are taken back from the controls, so a device value
 				// missing from a combo box leaves the cache null or makes the parse fail.
 				_DeviceID = int.Parse(ucSettings.nuUpSetDevID.Value.ToString());
-				ucSettings.cbBuadrate.SelectedItem = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_RS485_BAUDRATE", "Value")).ToString();
+				ucSettings.cbBuadrate.SelectedItem = ((object)_service.GetVarProp(_address, "VAR_RS485_BAUDRATE", "Value")).ToString();
 				_BaudRate = (string)ucSettings.cbBuadrate.SelectedItem;
-				ucSettings.cbDataBIT.SelectedItem = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_RS485_DATABITS", "Value")).ToString();
+				ucSettings.cbDataBIT.SelectedItem = ((object)_service.GetVarProp(_address, "VAR_RS485_DATABITS", "Value")).ToString();
 				_DataBits = int.Parse((string)ucSettings.cbDataBIT.SelectedItem);
-				string parity = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_RS485_PARITY", "Value")).ToString();
+				string parity = ((object)_service.GetVarProp(_address, "VAR_RS485_PARITY", "Value")).ToString();
 				// Device parity words are mapped to combo box items: "NO PARITY" to NONE,
 				// "DISPARI" to ODD, "PARI" to EVEN. Any other word leaves the previous selection
 				// in place.
@@ -895,14 +891,14 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					break;
 				}
 				_Parity = (string)ucSettings.cbParity.SelectedItem;
-				ucSettings.cbStopBit.SelectedItem = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_RS485_STOPBIT", "Value")).ToString();
+				ucSettings.cbStopBit.SelectedItem = ((object)_service.GetVarProp(_address, "VAR_RS485_STOPBIT", "Value")).ToString();
 				_StopBit = ucSettings.cbStopBit.SelectedItem.ToString();
-				_TerminalResistor = Convert.ToInt32(((object)TypeExtensions.GetVarProp(_service, _address, "VAR_RS485_TERM_EN", "Value")).ToString());
+				_TerminalResistor = Convert.ToInt32(((object)_service.GetVarProp(_address, "VAR_RS485_TERM_EN", "Value")).ToString());
 				ucSettings.chbTerminalResistor.Checked = _TerminalResistor > 0;
 				chbTerminalResistorChecked = ucSettings.chbTerminalResistor.Checked;
 				Application.DoEvents();
-				SetUpdating(enabled: false, 1);
-				EnableCtls(enabled: true, 1);
+				SetUpdating(false, 1);
+				EnableCtls(true, 1);
 				Application.DoEvents();
 				((Control)(object)this).Enabled = true;
 				_dws.MonitorEnabled = false;
@@ -929,8 +925,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVarBase)(object)monitoredVar).ValueIsInUI = true;
-				string loopType = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_LOOP1_TYPE", "Value")).ToString();
+				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
+				string loopType = ((object)_service.GetVarProp(_address, "VAR_LOOP1_TYPE", "Value")).ToString();
 				// Several device names map to one combo box item. "T_OUT", "PT100_OUT" and "TEMP"
 				// all become TEMP, and "DP_OUT" and "DEW POINT" both become DEW POINT. An unknown
 				// name keeps the previous selection.
@@ -953,7 +949,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					break;
 				}
 				LOOP1_TYPE_Value = ucLoop.cbTypeLoop1.Text;
-				loopType = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_LOOP2_TYPE", "Value")).ToString();
+				loopType = ((object)_service.GetVarProp(_address, "VAR_LOOP2_TYPE", "Value")).ToString();
 				switch (loopType)
 				{
 				case "DISABLED":
@@ -973,7 +969,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					break;
 				}
 				LOOP2_TYPE_Value = ucLoop.cbTypeLoop2.Text;
-				string lowValue = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_LOOP1_LOW", "Value")).ToString();
+				string lowValue = ((object)_service.GetVarProp(_address, "VAR_LOOP1_LOW", "Value")).ToString();
 				// For a disabled loop the numeric control keeps its old value, and a dash label is
 				// brought in front of it.
 				if (LOOP1_TYPE_Value == "DISABLED")
@@ -993,7 +989,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					ucLoop.valorePrec_nuUpDown4mA_Loop1 = Convert.ToDecimal(ConvertWord2Short((ushort)Convert.ToSingle(lowValue))) / 10m;
 				}
 				LOOP1_LOW_Value = ucLoop.nuUpDown4mA_Loop1.Value;
-				lowValue = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_LOOP2_LOW", "Value")).ToString();
+				lowValue = ((object)_service.GetVarProp(_address, "VAR_LOOP2_LOW", "Value")).ToString();
 				if (LOOP2_TYPE_Value == "DISABLED")
 				{
 					ucLoop.lbMenoIn_nuUpDown4mA_Loop2.Visible = true;
@@ -1006,7 +1002,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					ucLoop.valorePrec_nuUpDown4mA_Loop2 = Convert.ToDecimal(ConvertWord2Short((ushort)Convert.ToSingle(lowValue))) / 10m;
 				}
 				LOOP2_LOW_Value = ucLoop.nuUpDown4mA_Loop2.Value;
-				string highValue = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_LOOP1_HIGH", "Value")).ToString();
+				string highValue = ((object)_service.GetVarProp(_address, "VAR_LOOP1_HIGH", "Value")).ToString();
 				if (LOOP1_TYPE_Value == "DISABLED")
 				{
 					ucLoop.lbMenoIn_nuUpDown20mA_Loop1.Visible = true;
@@ -1021,7 +1017,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					ucLoop.cbAlarmLoop1.Enabled = true;
 				}
 				LOOP1_HIGH_Value = ucLoop.nuUpDown20mA_Loop1.Value;
-				highValue = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_LOOP2_HIGH", "Value")).ToString();
+				highValue = ((object)_service.GetVarProp(_address, "VAR_LOOP2_HIGH", "Value")).ToString();
 				if (LOOP2_TYPE_Value == "DISABLED")
 				{
 					ucLoop.lbMenoIn_nuUpDown20mA_Loop2.Visible = true;
@@ -1045,7 +1041,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					ucLoop.lbMenoIn_cbAlarmLoop1.Visible = false;
 					ucLoop.cbAlarmLoop1.Enabled = true;
 				}
-				ucLoop.cbAlarmLoop1.SelectedItem = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_LOOP1_BREAK", "Value")).ToString();
+				ucLoop.cbAlarmLoop1.SelectedItem = ((object)_service.GetVarProp(_address, "VAR_LOOP1_BREAK", "Value")).ToString();
 				LOOP1_BREAK_Value = ucLoop.cbAlarmLoop1.Text;
 				if (LOOP2_TYPE_Value == "DISABLED")
 				{
@@ -1058,11 +1054,11 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					ucLoop.lbMenoIn_cbAlarmLoop2.Visible = false;
 					ucLoop.cbAlarmLoop2.Enabled = true;
 				}
-				ucLoop.cbAlarmLoop2.SelectedItem = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_LOOP2_BREAK", "Value")).ToString();
+				ucLoop.cbAlarmLoop2.SelectedItem = ((object)_service.GetVarProp(_address, "VAR_LOOP2_BREAK", "Value")).ToString();
 				LOOP2_BREAK_Value = ucLoop.cbAlarmLoop2.Text;
 				Application.DoEvents();
-				SetUpdating(enabled: false, 1);
-				EnableCtls(enabled: true, 1);
+				SetUpdating(false, 1);
+				EnableCtls(true, 1);
 				Application.DoEvents();
 				((Control)(object)this).Enabled = true;
 				_dws.MonitorEnabled = false;
@@ -1115,24 +1111,24 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVarBase)(object)monitoredVar).ValueIsInUI = true;
+				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
 				// In plain Setup both outputs are reloaded. After a write only the written output
 				// is refreshed, so unsaved edits to the other output survive.
 				bool output1 = ActionNow == Action.Setup1Writing || ActionNow == Action.Setup;
 				bool output2 = ActionNow == Action.Setup2Writing || ActionNow == Action.Setup;
 				if (output1)
 				{
-					ucOutput.cbTypeOutput1.SelectedItem = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_DO1_TYPE", "Value")).ToString();
+					ucOutput.cbTypeOutput1.SelectedItem = ((object)_service.GetVarProp(_address, "VAR_DO1_TYPE", "Value")).ToString();
 					DO1_TYPE_Value = ucOutput.cbTypeOutput1.Text;
 				}
 				if (output2)
 				{
-					ucOutput.cbTypeOutput2.SelectedItem = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_DO2_TYPE", "Value")).ToString();
+					ucOutput.cbTypeOutput2.SelectedItem = ((object)_service.GetVarProp(_address, "VAR_DO2_TYPE", "Value")).ToString();
 					DO2_TYPE_Value = ucOutput.cbTypeOutput2.Text;
 				}
 				// The DO1 threshold and hysteresis are read even when only output 2 is refreshed.
 				// They are used only inside the output1 branches.
-				string threshold = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_DO1_THRESHOLD", "Value")).ToString();
+				string threshold = ((object)_service.GetVarProp(_address, "VAR_DO1_THRESHOLD", "Value")).ToString();
 				if (output1)
 				{
 					ucOutput.nuUpDownThreshold_Output1.Value = Convert.ToDecimal(ConvertWord2Short((ushort)Convert.ToSingle(threshold))) / 10m;
@@ -1141,12 +1137,12 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				}
 				if (output2)
 				{
-					threshold = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_DO2_THRESHOLD", "Value")).ToString();
+					threshold = ((object)_service.GetVarProp(_address, "VAR_DO2_THRESHOLD", "Value")).ToString();
 					ucOutput.nuUpDownThreshold_Output2.Value = Convert.ToDecimal(ConvertWord2Short((ushort)Convert.ToSingle(threshold))) / 10m;
 					DO2_THRESHOLD_Value = ucOutput.nuUpDownThreshold_Output2.Value;
 					ucOutput.valorePrec_nuUpDownThreshold_Output2 = Convert.ToDecimal(ConvertWord2Short((ushort)Convert.ToSingle(threshold))) / 10m;
 				}
-				string hysteresis = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_DO1_HYSTERESIS", "Value")).ToString();
+				string hysteresis = ((object)_service.GetVarProp(_address, "VAR_DO1_HYSTERESIS", "Value")).ToString();
 				if (output1)
 				{
 					ucOutput.nuUpDownHysteresis_Output1.Value = Convert.ToDecimal(ConvertWord2Short((ushort)Convert.ToSingle(hysteresis))) / 10m;
@@ -1155,7 +1151,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				}
 				if (output2)
 				{
-					hysteresis = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_DO2_HYSTERESIS", "Value")).ToString();
+					hysteresis = ((object)_service.GetVarProp(_address, "VAR_DO2_HYSTERESIS", "Value")).ToString();
 					ucOutput.nuUpDownHysteresis_Output2.Value = Convert.ToDecimal(ConvertWord2Short((ushort)Convert.ToSingle(hysteresis))) / 10m;
 					DO2_HYSTERESIS_Value = ucOutput.nuUpDownHysteresis_Output2.Value;
 					ucOutput.valorePrec_nuUpDownHysteresis_Output2 = Convert.ToDecimal(ConvertWord2Short((ushort)Convert.ToSingle(hysteresis))) / 10m;
@@ -1193,8 +1189,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					ucOutput.nuUpDownHysteresis_Output2.Enabled = !disabled2;
 				}
 				Application.DoEvents();
-				SetUpdating(enabled: false, 1);
-				EnableCtls(enabled: true, 1);
+				SetUpdating(false, 1);
+				EnableCtls(true, 1);
 				Application.DoEvents();
 				((Control)(object)this).Enabled = true;
 				_dws.MonitorEnabled = false;
@@ -1247,7 +1243,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVarBase)(object)monitoredVar).ValueIsInUI = true;
+				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
 				// The check runs before the gain and offset are reread below. It compares the text
 				// the user wrote with the values cached from the previous read.
 				if (ActionNow == Action.SetCalParams_PT100)
@@ -1271,13 +1267,13 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				}
 				// The device value is unboxed straight to float, so the property must hold a boxed
 				// float or the cast throws.
-				PT100_GAIN_Value = (float)(object)TypeExtensions.GetVarProp(_service, _address, "VAR_PT100_GAIN", "Value");
+				PT100_GAIN_Value = (float)(object)_service.GetVarProp(_address, "VAR_PT100_GAIN", "Value");
 				ucCalPT100.tbGain_PT100.Text = PT100_GAIN_Value.ToString();
-				PT100_OFFSET_Value = (float)(object)TypeExtensions.GetVarProp(_service, _address, "VAR_PT100_OFFSET", "Value");
+				PT100_OFFSET_Value = (float)(object)_service.GetVarProp(_address, "VAR_PT100_OFFSET", "Value");
 				ucCalPT100.tbOffset_PT100.Text = PT100_OFFSET_Value.ToString();
 				Application.DoEvents();
-				SetUpdating(enabled: false, 1);
-				EnableCtls(enabled: true, 1);
+				SetUpdating(false, 1);
+				EnableCtls(true, 1);
 				Application.DoEvents();
 				((Control)(object)this).Enabled = true;
 				_dws.MonitorEnabled = false;
@@ -1303,7 +1299,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVarBase)(object)monitoredVar).ValueIsInUI = true;
+				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
 				// The three URT actions are tested one after another. Each resets ActionNow to
 				// Calibration, so only the first matching block runs.
 				if (ActionNow == Action.SetCalUrt_Full)
@@ -1361,17 +1357,17 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				}
 				// The cached gains and offsets are refreshed after the check, so the next write is
 				// compared with these values.
-				URT_UR_GAIN_Value = (float)(object)TypeExtensions.GetVarProp(_service, _address, "VAR_UR_GAIN", "Value");
+				URT_UR_GAIN_Value = (float)(object)_service.GetVarProp(_address, "VAR_UR_GAIN", "Value");
 				ucCalURT.tbUrGain.Text = URT_UR_GAIN_Value.ToString();
-				URT_UR_OFFSET_Value = (float)(object)TypeExtensions.GetVarProp(_service, _address, "VAR_UR_OFFSET", "Value");
+				URT_UR_OFFSET_Value = (float)(object)_service.GetVarProp(_address, "VAR_UR_OFFSET", "Value");
 				ucCalURT.tbOffsetUR.Text = URT_UR_OFFSET_Value.ToString();
-				URT_T_GAIN_Value = (float)(object)TypeExtensions.GetVarProp(_service, _address, "VAR_T_GAIN", "Value");
+				URT_T_GAIN_Value = (float)(object)_service.GetVarProp(_address, "VAR_T_GAIN", "Value");
 				ucCalURT.tbTempGain.Text = URT_T_GAIN_Value.ToString();
-				URT_T_OFFSET_Value = (float)(object)TypeExtensions.GetVarProp(_service, _address, "VAR_T_OFFSET", "Value");
+				URT_T_OFFSET_Value = (float)(object)_service.GetVarProp(_address, "VAR_T_OFFSET", "Value");
 				ucCalURT.tbTempOffset.Text = URT_T_OFFSET_Value.ToString();
 				Application.DoEvents();
-				SetUpdating(enabled: false, 1);
-				EnableCtls(enabled: true, 1);
+				SetUpdating(false, 1);
+				EnableCtls(true, 1);
 				Application.DoEvents();
 				((Control)(object)this).Enabled = true;
 				_dws.MonitorEnabled = false;
@@ -1395,7 +1391,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				if (monitoredVar.ValueIsAcquired && monitoredVar.ValueIsValid)
 				{
 					_RetryCounter = 0;
-					((MonitoredVarBase)(object)monitoredVar).ValueIsInUI = true;
+					((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
 					switch (ActionNow)
 					{
 					// In the factory flow this read verifies a serial number write. The texts are
@@ -1403,8 +1399,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					// padding.
 					case Action.Manufactorer:
 					{
-						string value = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_SENSOR_SN", "Value")).ToString();
-						SetWriting(running: false);
+						string value = ((object)_service.GetVarProp(_address, "VAR_SENSOR_SN", "Value")).ToString();
+						SetWriting(false);
 						if (value.TrimStart(new char[0]).TrimEnd(new char[0]).Trim() == ucManufacturer.tbSensorSN.Text.TrimStart(new char[0]).TrimEnd(new char[0]).Trim())
 						{
 							MessageBox.Show("Scrittura SENSOR_SN avvenuta correttamente.", string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
@@ -1422,13 +1418,13 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 						_dws.MonitorEnabled = false;
 						((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
 						ActionNow = Action.ManufLogin;
-						PulsantiManufactorer(enabled: true);
+						PulsantiManufactorer(true);
 						break;
 					}
 					// In every other action this is an overview chain step. It caches the serial
 					// and queues the slave address read.
 					default:
-						ucOverView.lSensorSN_Value.Text = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_SENSOR_SN", "Value")).ToString();
+						ucOverView.lSensorSN_Value.Text = ((object)_service.GetVarProp(_address, "VAR_SENSOR_SN", "Value")).ToString();
 						_SensorSN = ucOverView.lSensorSN_Value.Text;
 						_dws.MonitorEnabled = false;
 						((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
@@ -1463,15 +1459,15 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				if (monitoredVar.ValueIsAcquired && monitoredVar.ValueIsValid)
 				{
 					_RetryCounter = 0;
-					((MonitoredVarBase)(object)monitoredVar).ValueIsInUI = true;
+					((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
 					// The overview and settings pages are handled independently. If both were
 					// visible, both would be updated from the same read.
 					if (ucOverView.Visible)
 					{
-						ucOverView.lDeviceID_Value.Text = ((object)TypeExtensions.GetVarProp(_service, _address, "VAR_RS485_SLAVE_ADDR", "Value")).ToString();
+						ucOverView.lDeviceID_Value.Text = ((object)_service.GetVarProp(_address, "VAR_RS485_SLAVE_ADDR", "Value")).ToString();
 						Application.DoEvents();
-						SetUpdating(enabled: false, 1);
-						EnableCtls(enabled: true, 1);
+						SetUpdating(false, 1);
+						EnableCtls(true, 1);
 						Application.DoEvents();
 						((Control)(object)this).Enabled = true;
 						_dws.MonitorEnabled = false;
@@ -1480,7 +1476,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					if (ucSettings.Visible)
 					{
 						devID_Settings = true;
-						_DeviceID = Convert.ToInt32(((object)TypeExtensions.GetVarProp(_service, _address, "VAR_RS485_SLAVE_ADDR", "Value")).ToString());
+						_DeviceID = Convert.ToInt32(((object)_service.GetVarProp(_address, "VAR_RS485_SLAVE_ADDR", "Value")).ToString());
 						ucSettings.nuUpSetDevID.Value = _DeviceID;
 					}
 					// The model title is rebuilt on every valid address read.

@@ -4,20 +4,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
     using System.Windows.Forms;
     using CALRAVEL.Nodes;
     using CALRAVEL;
-    using CALRAVEL.UI;
-    using CALRAVEL.Nodes.Mag_VIEW;
-    using CALRAVEL.Nodes.Mag_VIEW.WantLib;
     using CALRAVEL.Nodes.Devices;
-    using CALRAVEL.Nodes.Devices.Operazioni;
-    using CALRAVEL.UI.WantLib;
-    using CALRAVEL.UI.Common;
-    using CALRAVEL.UI.Common.ucSched;
-    using CALRAVEL.UI.Wdg;
-    using ZabutLegacy.Specialized;
-    using ZabutLegacy.Forms;
-    using ZabutLegacy.Visualizers;
-    using CALRAVEL.Nodes.Mag_VIEW.Couplers;
-    using CALRAVEL.UI.Layouts;
     using System.Runtime.CompilerServices;
     using CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls;
 

@@ -3,16 +3,12 @@ using CALRAVEL;
 using CALRAVEL.Nodes;
 using CALRAVEL.Nodes.Devices;
 using CALRAVEL.Exceptions;
-using CALRAVEL.UI;
 using System.Windows.Forms;
 using System.Threading;
-using CALRAVEL.Utils;
-using CALRAVEL.UI.res;
 using System.Drawing;
 using System.Security.Cryptography;
 using CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls;
 using System.ComponentModel;
-using CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls.Standard;
 
 namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 {

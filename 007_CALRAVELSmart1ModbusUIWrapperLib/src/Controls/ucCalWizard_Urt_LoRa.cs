@@ -1,7 +1,5 @@
 using System;
 using System.Windows.Forms;
-using CALRAVEL.UI;
-using Zabut;
 
 namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 {

@@ -2,12 +2,8 @@
 using System;
 using System.Globalization;
 using System.Windows.Forms;
-using CALRAVEL.Smart1.Modbus.UI.WrapperLib.My;
-using Brinovia.Smart1.LoRaWan;
 
-using CALRAVEL.Smart1.Modbus.UI.WrapperLib.Manager;
 using System.Diagnostics.CodeAnalysis;
-using CALRAVEL.Smart1.Modbus.UI.WrapperLib.Common;
 
 namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls;
 

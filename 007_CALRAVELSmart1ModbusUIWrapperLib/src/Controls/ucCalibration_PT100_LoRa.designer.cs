@@ -1,4 +1,3 @@
-using CALRAVEL.Smart1.Modbus.UI.WrapperLib.My;
 using System.Diagnostics.CodeAnalysis;
 
 namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls;

@@ -154,7 +154,7 @@ Public MustInherit Class Device
 
     Public MustOverride ReadOnly Property DeviceType() As DEVICE_TYPE
 
-    Public MustOverride ReadOnly Property DeviceModel() As String
+    Public MustOverride ReadOnly Property DeviceModel() As String Implements IDeviceService.DeviceModel
 
     Public MustOverride ReadOnly Property EnumDeviceModel As Short
 
@@ -476,8 +476,8 @@ Public MustInherit Class Device
 
 
     'proprieta' Device scaricate dal file appoggio da server
-    Public Property IsNetScan As Boolean = False
-    Public Property NetScanRetry As Short
+    Public Property IsNetScan As Boolean = False Implements IDeviceService.IsNetScan
+    Public Property NetScanRetry As Short Implements IDeviceService.NetScanRetry
     Public Property Log As Boolean = False
     Public Property Authentication As AUTH_DEVICE = AUTH_DEVICE.AD_NO
     Public Property Username As String = ""

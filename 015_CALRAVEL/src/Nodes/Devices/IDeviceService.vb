@@ -6,6 +6,10 @@ Namespace Nodes.Devices
 ''' </summary>
 <ServiceContract(SessionMode:=SessionMode.Required)>
 Public Interface IDeviceService
+    ''' <summary>The device's model, and whether a network scan opened it with how many retries (used by the device windows).</summary>
+    ReadOnly Property DeviceModel As String
+    Property IsNetScan As Boolean
+    Property NetScanRetry As Short
     <OperationContract()>
     Function GetLogVar(Address As String, Name As String) As Object
     <OperationContract()>

@@ -1,0 +1,331 @@
+namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
+{
+    using System;
+    using System.Windows.Forms;
+    using CALRAVEL.Nodes.Devices;
+
+    public partial class fLoRaWAN : DeviceWindow2
+    {
+        /// <summary>
+        /// The job in progress. The read and write handlers decide on it what a result means.
+        /// </summary>
+        public enum Action
+        {
+            ManufLogin,
+            CalWizard,
+            Setup,
+            RealTime,
+            Calibration,
+            SetCalUrt_T,
+            SetCalUrt_UR,
+            SetCalUrt_Full,
+            Manufactorer,
+            Setup1Writing,
+            Setup2Writing,
+            SetCalParams,
+            SetCalParams_PT100,
+            Settings,
+            SettingsWriting,
+            SettingsWritingTermRes,
+            Overview,
+            InitLogin,
+        }
+
+        public enum URTBB_TYPE
+        {
+            UrtSingola,
+            PT100,
+        }
+
+        public enum MenuSelection
+        {
+            None,
+        }
+
+        /// <summary>The page numbers that SetUpdating and EnableCtls take, as fURTBB numbers them.</summary>
+        public static class Types
+        {
+            public const int Overview = 1;
+            public const int RealTime = 2;
+            public const int Manufacturer = 5;
+        }
+
+        public bool IsNumeric(string text)
+        {
+            return Microsoft.VisualBasic.Information.IsNumeric(text);
+        }
+
+        public bool CalcolaGainEOffset(ref float gain, ref float offset, float read1, float want1, float read2, float want2, ref string msg)
+        {
+            return fURTBB.GainEOffset(ref gain, ref offset, read1, want1, read2, want2, ref msg);
+        }
+
+        public short ConvertWord2Short(ushort word)
+        {
+            return unchecked((short)word);
+        }
+
+        public void GetCalibrationValues(URTBB_TYPE type)
+        {
+            Monitor(type == URTBB_TYPE.PT100 ? "VARS_FD_CAL_PT100" : "VARS_FD_CAL_URT");
+        }
+
+        public void LeggiValoreRegistro_PT100_RAW()
+        {
+            _service.ExecuteVarRead(_address, "VAR_PT100_RAW");
+        }
+
+        private void Monitor(string varId)
+        {
+            _dws.MonitorEnabled = false;
+            _dws.Vars.Clear();
+            base.Enabled = false;
+            SetUpdating(true, Types.Overview);
+            _dws.Vars.Add(varId, new MonitoredVar(varId, _address, _service));
+            _initTime = DateTime.Now;
+            _dws.MonitorEnabled = true;
+        }
+
+        public void WriteVARS(string varId)
+        {
+            object arg;
+            switch (varId)
+            {
+                case "VAR_RS485_SLAVE_ADDR": arg = (float)DeviceID; break;
+                case "VAR_RS485_BAUDRATE": arg = (float)fURTBB.Code(fURTBB.BaudRates, BaudRate); break;
+                case "VAR_RS485_DATABITS": arg = (float)DataBits; break;
+                case "VAR_RS485_PARITY": arg = (float)fURTBB.ParityCode(Parity); break;
+                case "VAR_RS485_STOPBIT": arg = float.Parse(StopBit); break;
+                case "VAR_RS485_TERM_EN": arg = (float)TerminalResistor; break;
+                case "VAR_SENSOR_TYPE": arg = (float)fURTBB.Code(fURTBB.SensorTypes, SensorTypeManu); break;
+                case "VAR_LOOP_ENABLED": arg = bool_chbLoopEnabled ? 1f : 0f; break;
+                case "VAR_PASSWORD_SET": arg = (float)PASSWORD_SET_Value; break;
+                case "VAR_SENSOR_SN": arg = SensorSN; break;
+                case "VARS_FD_CAL_PT100_WRITE": arg = new float[] { PT100_GAIN_Value, PT100_OFFSET_Value }; break;
+                case "VARS_FD_CAL_URT_WRITE": arg = new float[] { URT_UR_GAIN_Value, URT_UR_OFFSET_Value, URT_T_GAIN_Value, URT_T_OFFSET_Value }; break;
+                default: return;
+            }
+            WriteInit(varId, arg);
+        }
+
+        public void WriteSettings()
+        {
+            WriteInit("VARS_FD_SETTINGS_WRITE", new ushort[] { (ushort)DeviceID, fURTBB.Code(fURTBB.BaudRates, BaudRate), (ushort)DataBits, (ushort)fURTBB.ParityCode(Parity), ushort.Parse(StopBit), (ushort)TerminalResistor });
+        }
+
+        /// <summary>One output (type, threshold, hysteresis: registers 300 or 304), values in tenths.</summary>
+        public void WriteOutput1_2(string varId)
+        {
+            ushort[] data;
+            switch (varId)
+            {
+                case "VARS_FD_SETUP_OUTPUT1_WRITE": data = new[] { fURTBB.Code(fURTBB.DoTypes, DO1_TYPE_Value), fURTBB.Word(DO1_THRESHOLD_Value), fURTBB.Word(DO1_HYSTERESIS_Value) }; break;
+                case "VARS_FD_SETUP_OUTPUT2_WRITE": data = new[] { fURTBB.Code(fURTBB.DoTypes, DO2_TYPE_Value), fURTBB.Word(DO2_THRESHOLD_Value), fURTBB.Word(DO2_HYSTERESIS_Value) }; break;
+                default: return;
+            }
+            WriteInit(varId, data);
+        }
+
+        public void PulsantiManufactorer(bool enabled)
+        {
+            foreach (Control c in ucManufacturer_Lora.Controls)
+            {
+                if (c is Button) c.Enabled = enabled;
+            }
+        }
+
+        public void ValoriNonCambiati(bool RegistroSingolo = false)
+        {
+            MessageBox.Show(RegistroSingolo ? "Valore già salvato." : "Valori già salvati.", "Attenzione!", MessageBoxButtons.OK, MessageBoxIcon.Warning);
+        }
+
+        /// <summary>
+        /// As fURTBB's: a field not read yet, or a completed write whose page is read back.
+        /// </summary>
+        public void Warning_Error_Messages(string page, string field, bool warning)
+        {
+            if (warning && field != string.Empty)
+            {
+                MessageBox.Show(field + " non ancora letto: aprire prima la pagina Overview.", "Attenzione!", MessageBoxButtons.OK, MessageBoxIcon.Warning);
+                return;
+            }
+            string readBack = fURTBB.ReadBackVar(page, field);
+            if (page.EndsWith("_Digit_I_O")) { Lora_Digit_I_O_AfterW = true; readBack = "VARS_FD_DIGITAL_INPUT_OUTPUT"; }
+            else if (page.EndsWith("_SamplTrans")) { Lora_SamplTrans_AfterW = true; readBack = "VARS_FD_SAMPLING_TRANSMISSION"; }
+            else if (page.EndsWith("_Module")) readBack = "VARS_FD_LORA_MODULE";
+            else if (page.EndsWith("_AdvSettings")) readBack = "VAR_LORA_ACK";
+            if (readBack == null || page.StartsWith("ucManufactorerAdv") || page.StartsWith("ucLoRaTx_Adv") || page.StartsWith("ucSettingsAdv"))
+            {
+                if (readBack == null || readBack.StartsWith("VAR_LORA_ACK") == false)
+                {
+                    MessageBox.Show("Scrittura avvenuta correttamente.", string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+                    return;
+                }
+            }
+            if (readBack == "VARS_FD_SETTINGS")
+            {
+                DatiSettingsLoaded = false;
+                ActionNow = Action.Settings;
+            }
+            Monitor(readBack);
+        }
+
+        /// <summary>The device clock set to the PC clock: seconds since 1970 (UTC), low word first.</summary>
+        public void Write_TimeSyncro()
+        {
+            uint seconds = (uint)(DateTime.UtcNow - new DateTime(1970, 1, 1, 0, 0, 0, DateTimeKind.Utc)).TotalSeconds;
+            WriteInit("VAR_LORA_RTC_WRITE", new ushort[] { (ushort)(seconds & 0xFFFF), (ushort)(seconds >> 16) });
+        }
+
+        /// <summary>The transmit, rising and falling edge flags of DI1, DI2, DO1 and DO2 (registers 379-390).</summary>
+        public void Write_Digital_I_O()
+        {
+            var t = ucLoRaTx_Lora;
+            CheckBox[] flags = { t.cb_DI1_TX_ENABLE, t.cb_DI1_RISE_EDGE, t.cb_DI1_FALLING_EDGE, t.cb_DI2_TX_ENABLE, t.cb_DI2_RISE_EDGE, t.cb_DI2_FALLING_EDGE,
+                                 t.cb_DO1_TX_ENABLE, t.cb_DO1_RISE_EDGE, t.cb_DO1_FALLING_EDGE, t.cb_DO2_TX_ENABLE, t.cb_DO2_RISE_EDGE, t.cb_DO2_FALLING_EDGE };
+            WriteInit("VARS_FD_DIGITAL_INPUT_OUTPUT_WRITE", Array.ConvertAll(flags, c => (ushort)(c.Checked ? 1 : 0)));
+        }
+
+        /// <summary>The ACK flag; its completion writes the retries next.</summary>
+        public void Write_LORA_ACK()
+        {
+            WriteInit("VAR_LORA_ACK", ucLoRaTx_Adv_Lora.cb_LORA_ACK.Checked ? 1f : 0f);
+        }
+
+        public void Write_LORA_SEND_DATA()
+        {
+            WriteInit("VAR_LORA_SEND_DATA", 1f);
+        }
+
+        public void Write_LORA_RESET()
+        {
+            WriteInit("VAR_LORA_RESET", 1f);
+        }
+
+        public void Write_LORA_FACTORY_RESET()
+        {
+            WriteInit("VAR_LORA_FACTORY_RESET", 1f);
+        }
+
+        /// <summary>The last step of the LoRa module write: auto-join and adaptive rate (registers 416-417).</summary>
+        public void Write_ModuleTransmission3()
+        {
+            WriteInit("VARS_FD_LORA_MODULE_WRITE3", new ushort[] { (ushort)(ucLoRaModule_Lora.cbAutoJoin.Checked ? 1 : 0), (ushort)(ucLoRaModule_Lora.cbAdaptiveRate.Checked ? 1 : 0) });
+        }
+
+        public void ViewManufactorerAdvanced()
+        {
+            ManageUserControls(ucManufactorerAdv_Lora);
+        }
+
+        /// <summary>
+        /// Pages by menu node, as fURTBB.MenuSelect: the Overview reads the sensor type; the
+        /// manufacturer pages need the login; every other page is handed to MenuSelectElse.
+        /// </summary>
+        protected override void MenuSelect(string node)
+        {
+            _model = "Smart1 Modbus " + varModelTitle;
+            if (_dws.Vars.ContainsKey("VAR_LOOP_ENABLED"))
+            {
+                _LoopEnabled = _dws.Vars["VAR_LOOP_ENABLED"].Value.ToString();
+            }
+            MenuSelectInit(node);
+            StopPolling();
+            bTimeOutErrShown = false;
+            _dws.MonitorEnabled = false;
+            _dws.Vars.Clear();
+            TreeNode parent = tvMenu.SelectedNode == null ? null : tvMenu.SelectedNode.Parent;
+            switch (node)
+            {
+                case "Login":
+                    ActionNow = Action.InitLogin;
+                    _SensorType = string.Empty;
+                    _LoopEnabled = string.Empty;
+                    ResettaCampi("ucGeneric_Overview");
+                    ManageUserControls(ucLog);
+                    break;
+                case "Overview":
+                    ActionNow = Action.Overview;
+                    ManageUserControls(ucOverView_Lora);
+                    if (_SensorType == string.Empty) Monitor("VAR_SENSOR_TYPE");
+                    break;
+                case "Manufacturer":
+                    if (!SensorTypeKnown()) break;
+                    if (LoginOkManufactorer)
+                    {
+                        ActionNow = Action.Manufactorer;
+                        ManageUserControls(ucManufacturer_Lora);
+                        ucManufacturer_Lora.cbSensorType.SelectedItem = SensorType;
+                        SensorTypeManu = ucManufacturer_Lora.cbSensorType.Text;
+                        ucManufacturer_Lora.chbLoopEnabled.Checked = _LoopEnabled == "Attiva";
+                        ucManufacturer_Lora.nuUpPwdRegister.Value = PWD_Manufactorer_Reading;
+                    }
+                    else
+                    {
+                        ActionNow = Action.ManufLogin;
+                        SetUcVisible("ucManufLogin");
+                        ManageUserControls(ucManufLogOn_Lora);
+                        ucManufLogOn_Lora.txtPwdURTBB.Focus();
+                    }
+                    break;
+                case "Advanced":
+                    string under = parent == null ? string.Empty : parent.Text;
+                    if (under == "Overview") { ManageUserControls(ucOvervAdvSet_Lora); ResettaCampi("ucOvervAdvSet_LoRa"); Monitor("VARS_LORA_INFORMATION"); }
+                    else if (under == "LoRa Tx") { ManageUserControls(ucLoRaTx_Adv_Lora); Monitor("VAR_LORA_ACK"); }
+                    else if (under == "Settings") ViewAdvancedSettings();
+                    else if (under == "Manufacturer" && LoginOkManufactorer) ViewManufactorerAdvanced();
+                    break;
+                default:
+                    MenuSelectElse(node);
+                    break;
+            }
+        }
+
+        private bool SensorTypeKnown()
+        {
+            if ((_SensorType == "Urt Singola" || _SensorType == "Urt Doppia" || _SensorType == "PT100") && (_LoopEnabled == "Attiva" || _LoopEnabled == "Disattiva"))
+                return true;
+            Warning_Error_Messages(ucRealTime_Lora_LoopEnabled0.Name, "Sensor Type", true);
+            return false;
+        }
+
+        protected override void MenuSelectElse(string node)
+        {
+            if (!SensorTypeKnown()) return;
+            switch (node)
+            {
+                case "Real Time":
+                    ActionNow = Action.RealTime;
+                    ManageUserControls(_LoopEnabled == "Attiva" ? (UserControl)ucRealTime_Lora_LoopEnabled1 : ucRealTime_Lora_LoopEnabled0);
+                    break;
+                case "Setup":
+                    ActionNow = Action.Setup;
+                    if (_LoopEnabled == "Attiva")
+                    {
+                        ManageUserControls(ucLoop_Lora);
+                        Monitor("VARS_FD_SETUP_LOOP");
+                    }
+                    else
+                    {
+                        ManageUserControls(ucOutput_Lora);
+                        ucOutput_Lora.LoadAfterReading(this);
+                        Monitor("VARS_FD_SETUP_OUTPUT");
+                    }
+                    break;
+                case "Settings":
+                    ActionNow = Action.Settings;
+                    ManageUserControls(ucSettings_Lora);
+                    Monitor("VARS_FD_SETTINGS");
+                    break;
+                case "LoRa Tx":
+                    ManageUserControls(ucLoRaTx_Lora);
+                    Monitor("VARS_FD_SAMPLING_TRANSMISSION");
+                    break;
+                case "LoRa Module":
+                    ManageUserControls(ucLoRaModule_Lora);
+                    Monitor("VARS_FD_LORA_MODULE");
+                    break;
+            }
+        }
+    }
+}
