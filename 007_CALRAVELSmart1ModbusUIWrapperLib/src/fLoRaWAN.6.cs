@@ -3,6 +3,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
     using System;
     using System.Windows.Forms;
     using CALRAVEL.Nodes.Devices;
+    using ZabutLegacy.Adranon;
 
     public partial class fLoRaWAN : DeviceWindow2
     {
@@ -101,8 +102,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                 case "VAR_LOOP_ENABLED": arg = bool_chbLoopEnabled ? 1f : 0f; break;
                 case "VAR_PASSWORD_SET": arg = (float)PASSWORD_SET_Value; break;
                 case "VAR_SENSOR_SN": arg = SensorSN; break;
-                case "VARS_FD_CAL_PT100_WRITE": arg = new float[] { PT100_GAIN_Value, PT100_OFFSET_Value }; break;
-                case "VARS_FD_CAL_URT_WRITE": arg = new float[] { URT_UR_GAIN_Value, URT_UR_OFFSET_Value, URT_T_GAIN_Value, URT_T_OFFSET_Value }; break;
+                case "VARS_FD_CAL_PT100_WRITE": arg = BinSerializeEx.ObjectToBytes(new float[] { PT100_GAIN_Value, PT100_OFFSET_Value }); break;
+                case "VARS_FD_CAL_URT_WRITE": arg = BinSerializeEx.ObjectToBytes(new float[] { URT_UR_GAIN_Value, URT_UR_OFFSET_Value, URT_T_GAIN_Value, URT_T_OFFSET_Value }); break;
                 default: return;
             }
             WriteInit(varId, arg);
@@ -110,7 +111,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 
         public void WriteSettings()
         {
-            WriteInit("VARS_FD_SETTINGS_WRITE", new ushort[] { (ushort)DeviceID, fURTBB.Code(fURTBB.BaudRates, BaudRate), (ushort)DataBits, (ushort)fURTBB.ParityCode(Parity), ushort.Parse(StopBit), (ushort)TerminalResistor });
+            WriteInit("VARS_FD_SETTINGS_WRITE", BinSerializeEx.ObjectToBytes(new ushort[] { (ushort)DeviceID, fURTBB.Code(fURTBB.BaudRates, BaudRate), (ushort)DataBits, (ushort)fURTBB.ParityCode(Parity), ushort.Parse(StopBit), (ushort)TerminalResistor }));
         }
 
         /// <summary>One output (type, threshold, hysteresis: registers 300 or 304), values in tenths.</summary>
@@ -123,7 +124,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                 case "VARS_FD_SETUP_OUTPUT2_WRITE": data = new[] { fURTBB.Code(fURTBB.DoTypes, DO2_TYPE_Value), fURTBB.Word(DO2_THRESHOLD_Value), fURTBB.Word(DO2_HYSTERESIS_Value) }; break;
                 default: return;
             }
-            WriteInit(varId, data);
+            WriteInit(varId, BinSerializeEx.ObjectToBytes(data));
         }
 
         public void PulsantiManufactorer(bool enabled)
@@ -174,7 +175,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
         public void Write_TimeSyncro()
         {
             uint seconds = (uint)(DateTime.UtcNow - new DateTime(1970, 1, 1, 0, 0, 0, DateTimeKind.Utc)).TotalSeconds;
-            WriteInit("VAR_LORA_RTC_WRITE", new ushort[] { (ushort)(seconds & 0xFFFF), (ushort)(seconds >> 16) });
+            WriteInit("VAR_LORA_RTC_WRITE", BinSerializeEx.ObjectToBytes(new ushort[] { (ushort)(seconds & 0xFFFF), (ushort)(seconds >> 16) }));
         }
 
         /// <summary>The transmit, rising and falling edge flags of DI1, DI2, DO1 and DO2 (registers 379-390).</summary>
@@ -183,7 +184,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
             var t = ucLoRaTx_Lora;
             CheckBox[] flags = { t.cb_DI1_TX_ENABLE, t.cb_DI1_RISE_EDGE, t.cb_DI1_FALLING_EDGE, t.cb_DI2_TX_ENABLE, t.cb_DI2_RISE_EDGE, t.cb_DI2_FALLING_EDGE,
                                  t.cb_DO1_TX_ENABLE, t.cb_DO1_RISE_EDGE, t.cb_DO1_FALLING_EDGE, t.cb_DO2_TX_ENABLE, t.cb_DO2_RISE_EDGE, t.cb_DO2_FALLING_EDGE };
-            WriteInit("VARS_FD_DIGITAL_INPUT_OUTPUT_WRITE", Array.ConvertAll(flags, c => (ushort)(c.Checked ? 1 : 0)));
+            WriteInit("VARS_FD_DIGITAL_INPUT_OUTPUT_WRITE", BinSerializeEx.ObjectToBytes(Array.ConvertAll(flags, c => (ushort)(c.Checked ? 1 : 0))));
         }
 
         /// <summary>The ACK flag; its completion writes the retries next.</summary>
@@ -210,7 +211,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
         /// <summary>The last step of the LoRa module write: auto-join and adaptive rate (registers 416-417).</summary>
         public void Write_ModuleTransmission3()
         {
-            WriteInit("VARS_FD_LORA_MODULE_WRITE3", new ushort[] { (ushort)(ucLoRaModule_Lora.cbAutoJoin.Checked ? 1 : 0), (ushort)(ucLoRaModule_Lora.cbAdaptiveRate.Checked ? 1 : 0) });
+            WriteInit("VARS_FD_LORA_MODULE_WRITE3", BinSerializeEx.ObjectToBytes(new ushort[] { (ushort)(ucLoRaModule_Lora.cbAutoJoin.Checked ? 1 : 0), (ushort)(ucLoRaModule_Lora.cbAdaptiveRate.Checked ? 1 : 0) }));
         }
 
         public void ViewManufactorerAdvanced()

@@ -3,6 +3,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
     using System;
     using System.Windows.Forms;
     using CALRAVEL.Nodes.Devices;
+    using ZabutLegacy.Adranon;
 
     public partial class fURTBB : DeviceWindow2
     {
@@ -129,8 +130,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                 case "VAR_LOOP_ENABLED": arg = bool_chbLoopEnabled ? 1f : 0f; break;
                 case "VAR_PASSWORD_SET": arg = (float)PASSWORD_SET_Value; break;
                 case "VAR_SENSOR_SN": arg = SensorSN; break;
-                case "VARS_FD_CAL_PT100_WRITE": arg = new float[] { PT100_GAIN_Value, PT100_OFFSET_Value }; break;
-                case "VARS_FD_CAL_URT_WRITE": arg = new float[] { URT_UR_GAIN_Value, URT_UR_OFFSET_Value, URT_T_GAIN_Value, URT_T_OFFSET_Value }; break;
+                case "VARS_FD_CAL_PT100_WRITE": arg = BinSerializeEx.ObjectToBytes(new float[] { PT100_GAIN_Value, PT100_OFFSET_Value }); break;
+                case "VARS_FD_CAL_URT_WRITE": arg = BinSerializeEx.ObjectToBytes(new float[] { URT_UR_GAIN_Value, URT_UR_OFFSET_Value, URT_T_GAIN_Value, URT_T_OFFSET_Value }); break;
                 default: return;
             }
             WriteInit(varId, arg);
@@ -145,7 +146,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
         /// <summary>The RS485 settings as one block (registers 100-105).</summary>
         public void WriteSettings()
         {
-            WriteInit("VARS_FD_SETTINGS_WRITE", new ushort[] { (ushort)DeviceID, Code(BaudRates, BaudRate), (ushort)DataBits, (ushort)ParityCode(Parity), ushort.Parse(StopBit), (ushort)TerminalResistor });
+            WriteInit("VARS_FD_SETTINGS_WRITE", BinSerializeEx.ObjectToBytes(new ushort[] { (ushort)DeviceID, Code(BaudRates, BaudRate), (ushort)DataBits, (ushort)ParityCode(Parity), ushort.Parse(StopBit), (ushort)TerminalResistor }));
         }
 
         /// <summary>
@@ -163,7 +164,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                 case "VARS_FD_SETUP_LOOP2_WRITE": data = new[] { Code(LoopTypes, LOOP2_TYPE_Value), Word(LOOP2_LOW_Value), Word(LOOP2_HIGH_Value), Code(LoopBreaks, LOOP2_BREAK_Value) }; break;
                 default: return;
             }
-            WriteInit(varId, data);
+            WriteInit(varId, BinSerializeEx.ObjectToBytes(data));
         }
 
         internal static ushort Word(decimal value)
