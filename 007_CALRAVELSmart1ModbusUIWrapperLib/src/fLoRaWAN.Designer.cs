@@ -2,6 +2,15 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 {
     partial class fLoRaWAN
     {
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing && (components != null))
+            {
+                components.Dispose();
+            }
+            base.Dispose(disposing);
+        }
+
         private void InitializeComponent()
         {
             this.components = new System.ComponentModel.Container();

@@ -105,7 +105,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
             _dws.MonitorEnabled = false;
             _dws.Vars.Clear();
             base.Enabled = false;
-            SetUpdating(true, 1);
+            SetUpdating(true);
             _dws.Vars.Add(varId, new MonitoredVar(varId, _address, _service));
             _initTime = DateTime.Now;
             _dws.MonitorEnabled = true;
