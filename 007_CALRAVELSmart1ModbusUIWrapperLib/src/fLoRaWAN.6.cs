@@ -76,6 +76,14 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
             _service.ExecuteVarRead(_address, "VAR_PT100_RAW");
         }
 
+        /// <summary>As WriteManuPWD: the monitored set is emptied first, so the write's result is what the window waits for.</summary>
+        private void Write(string varId, object arg)
+        {
+            _dws.MonitorEnabled = false;
+            _dws.Vars.Clear();
+            WriteInit(varId, arg);
+        }
+
         private void Monitor(string varId)
         {
             _dws.MonitorEnabled = false;
@@ -106,12 +114,12 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                 case "VARS_FD_CAL_URT_WRITE": arg = BinSerializeEx.ObjectToBytes(new float[] { URT_UR_GAIN_Value, URT_UR_OFFSET_Value, URT_T_GAIN_Value, URT_T_OFFSET_Value }); break;
                 default: return;
             }
-            WriteInit(varId, arg);
+            Write(varId, arg);
         }
 
         public void WriteSettings()
         {
-            WriteInit("VARS_FD_SETTINGS_WRITE", BinSerializeEx.ObjectToBytes(new ushort[] { (ushort)DeviceID, fURTBB.Code(fURTBB.BaudRates, BaudRate), (ushort)DataBits, (ushort)fURTBB.ParityCode(Parity), ushort.Parse(StopBit), (ushort)TerminalResistor }));
+            Write("VARS_FD_SETTINGS_WRITE", BinSerializeEx.ObjectToBytes(new ushort[] { (ushort)DeviceID, fURTBB.Code(fURTBB.BaudRates, BaudRate), (ushort)DataBits, (ushort)fURTBB.ParityCode(Parity), ushort.Parse(StopBit), (ushort)TerminalResistor }));
         }
 
         /// <summary>One output (type, threshold, hysteresis: registers 300 or 304), values in tenths.</summary>
@@ -124,7 +132,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                 case "VARS_FD_SETUP_OUTPUT2_WRITE": data = new[] { fURTBB.Code(fURTBB.DoTypes, DO2_TYPE_Value), fURTBB.Word(DO2_THRESHOLD_Value), fURTBB.Word(DO2_HYSTERESIS_Value) }; break;
                 default: return;
             }
-            WriteInit(varId, BinSerializeEx.ObjectToBytes(data));
+            Write(varId, BinSerializeEx.ObjectToBytes(data));
         }
 
         public void PulsantiManufactorer(bool enabled)
@@ -175,7 +183,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
         public void Write_TimeSyncro()
         {
             uint seconds = (uint)(DateTime.UtcNow - new DateTime(1970, 1, 1, 0, 0, 0, DateTimeKind.Utc)).TotalSeconds;
-            WriteInit("VAR_LORA_RTC_WRITE", BinSerializeEx.ObjectToBytes(new ushort[] { (ushort)(seconds & 0xFFFF), (ushort)(seconds >> 16) }));
+            Write("VAR_LORA_RTC_WRITE", BinSerializeEx.ObjectToBytes(new ushort[] { (ushort)(seconds & 0xFFFF), (ushort)(seconds >> 16) }));
         }
 
         /// <summary>The transmit, rising and falling edge flags of DI1, DI2, DO1 and DO2 (registers 379-390).</summary>
@@ -184,34 +192,34 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
             var t = ucLoRaTx_Lora;
             CheckBox[] flags = { t.cb_DI1_TX_ENABLE, t.cb_DI1_RISE_EDGE, t.cb_DI1_FALLING_EDGE, t.cb_DI2_TX_ENABLE, t.cb_DI2_RISE_EDGE, t.cb_DI2_FALLING_EDGE,
                                  t.cb_DO1_TX_ENABLE, t.cb_DO1_RISE_EDGE, t.cb_DO1_FALLING_EDGE, t.cb_DO2_TX_ENABLE, t.cb_DO2_RISE_EDGE, t.cb_DO2_FALLING_EDGE };
-            WriteInit("VARS_FD_DIGITAL_INPUT_OUTPUT_WRITE", BinSerializeEx.ObjectToBytes(Array.ConvertAll(flags, c => (ushort)(c.Checked ? 1 : 0))));
+            Write("VARS_FD_DIGITAL_INPUT_OUTPUT_WRITE", BinSerializeEx.ObjectToBytes(Array.ConvertAll(flags, c => (ushort)(c.Checked ? 1 : 0))));
         }
 
         /// <summary>The ACK flag; its completion writes the retries next.</summary>
         public void Write_LORA_ACK()
         {
-            WriteInit("VAR_LORA_ACK", ucLoRaTx_Adv_Lora.cb_LORA_ACK.Checked ? 1f : 0f);
+            Write("VAR_LORA_ACK", ucLoRaTx_Adv_Lora.cb_LORA_ACK.Checked ? 1f : 0f);
         }
 
         public void Write_LORA_SEND_DATA()
         {
-            WriteInit("VAR_LORA_SEND_DATA", 1f);
+            Write("VAR_LORA_SEND_DATA", 1f);
         }
 
         public void Write_LORA_RESET()
         {
-            WriteInit("VAR_LORA_RESET", 1f);
+            Write("VAR_LORA_RESET", 1f);
         }
 
         public void Write_LORA_FACTORY_RESET()
         {
-            WriteInit("VAR_LORA_FACTORY_RESET", 1f);
+            Write("VAR_LORA_FACTORY_RESET", 1f);
         }
 
         /// <summary>The last step of the LoRa module write: auto-join and adaptive rate (registers 416-417).</summary>
         public void Write_ModuleTransmission3()
         {
-            WriteInit("VARS_FD_LORA_MODULE_WRITE3", BinSerializeEx.ObjectToBytes(new ushort[] { (ushort)(ucLoRaModule_Lora.cbAutoJoin.Checked ? 1 : 0), (ushort)(ucLoRaModule_Lora.cbAdaptiveRate.Checked ? 1 : 0) }));
+            Write("VARS_FD_LORA_MODULE_WRITE3", BinSerializeEx.ObjectToBytes(new ushort[] { (ushort)(ucLoRaModule_Lora.cbAutoJoin.Checked ? 1 : 0), (ushort)(ucLoRaModule_Lora.cbAdaptiveRate.Checked ? 1 : 0) }));
         }
 
         public void ViewManufactorerAdvanced()

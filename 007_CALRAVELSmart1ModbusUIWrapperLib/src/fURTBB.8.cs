@@ -100,6 +100,14 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
         }
 
         /// <summary>Reads one var or block through the window state, the window disabled meanwhile.</summary>
+        /// <summary>As WriteManuPWD: the monitored set is emptied first, so the write's result is what the window waits for.</summary>
+        private void Write(string varId, object arg)
+        {
+            _dws.MonitorEnabled = false;
+            _dws.Vars.Clear();
+            WriteInit(varId, arg);
+        }
+
         private void Monitor(string varId)
         {
             _dws.MonitorEnabled = false;
@@ -134,7 +142,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                 case "VARS_FD_CAL_URT_WRITE": arg = BinSerializeEx.ObjectToBytes(new float[] { URT_UR_GAIN_Value, URT_UR_OFFSET_Value, URT_T_GAIN_Value, URT_T_OFFSET_Value }); break;
                 default: return;
             }
-            WriteInit(varId, arg);
+            Write(varId, arg);
         }
 
         internal static int ParityCode(string parity)
@@ -146,7 +154,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
         /// <summary>The RS485 settings as one block (registers 100-105).</summary>
         public void WriteSettings()
         {
-            WriteInit("VARS_FD_SETTINGS_WRITE", BinSerializeEx.ObjectToBytes(new ushort[] { (ushort)DeviceID, Code(BaudRates, BaudRate), (ushort)DataBits, (ushort)ParityCode(Parity), ushort.Parse(StopBit), (ushort)TerminalResistor }));
+            Write("VARS_FD_SETTINGS_WRITE", BinSerializeEx.ObjectToBytes(new ushort[] { (ushort)DeviceID, Code(BaudRates, BaudRate), (ushort)DataBits, (ushort)ParityCode(Parity), ushort.Parse(StopBit), (ushort)TerminalResistor }));
         }
 
         /// <summary>
@@ -164,7 +172,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                 case "VARS_FD_SETUP_LOOP2_WRITE": data = new[] { Code(LoopTypes, LOOP2_TYPE_Value), Word(LOOP2_LOW_Value), Word(LOOP2_HIGH_Value), Code(LoopBreaks, LOOP2_BREAK_Value) }; break;
                 default: return;
             }
-            WriteInit(varId, BinSerializeEx.ObjectToBytes(data));
+            Write(varId, BinSerializeEx.ObjectToBytes(data));
         }
 
         internal static ushort Word(decimal value)
