@@ -177,7 +177,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                 // the new values, because the catch is empty.
                 this.ucRealTime_Lora_LoopEnabled0.lURValue.Text = this._service.GetVarProp(this._address, "VAR_UR_OUT_URT", "Value").ToString();
                 this.ucRealTime_Lora_LoopEnabled0.lDewPoint_Value.Text = this._service.GetVarProp(this._address, "VAR_DP_OUT_URT", "Value").ToString();
-                this.ucRealTime_Lora_LoopEnabled0.lDo1TypeValue.Text = this._service.GetVarProp(this._address, "VAR_LOOP1_TYPE", "Value").ToString();
+                this.ucRealTime_Lora_LoopEnabled0.lDo1TypeValue.Text = this._service.GetVarProp(this._address, "VAR_LOOP_TYPE", "Value").ToString();
                 this.ucRealTime_Lora_LoopEnabled0.lDo1StatusValue.Text = this._service.GetVarProp(this._address, "VAR_LOOP1_MA", "Value").ToString();
                 this.ucRealTime_Lora_LoopEnabled0.lDo2TypeValue.Text = this._service.GetVarProp(this._address, "VAR_LOOP2_TYPE", "Value").ToString();
             }

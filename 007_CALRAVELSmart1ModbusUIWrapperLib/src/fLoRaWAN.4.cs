@@ -208,7 +208,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 
                         break;
 
-                    case "VAR_LOOP1_TYPE":
+                    case "VAR_LOOP_TYPE":
                         #region VAR_LOOP1_TYPE
 
                         // For the loop panel, the flag is set only when the panel is visible. A
@@ -217,7 +217,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                         if (VAR_LOOP1_TYPE == false)
                         {
 
-                            mVar = _dws.Vars["VAR_LOOP1_TYPE"] as MonitoredVar;
+                            mVar = _dws.Vars["VAR_LOOP_TYPE"] as MonitoredVar;
 
                             if (_fromNetScan)
                             {
@@ -240,7 +240,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 
                                     VAR_LOOP1_TYPE = true;
 
-                                    val = (_service.GetVarProp(_address, "VAR_LOOP1_TYPE", "Value")).ToString();
+                                    val = (_service.GetVarProp(_address, "VAR_LOOP_TYPE", "Value")).ToString();
 
                                     // This maps device codes to combo entries. Both T_OUT and
                                     // PT100_OUT show as TEMP. Any other code leaves the current
@@ -270,12 +270,12 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                         #endregion
                         break;
 
-                    case "VAR_LOOP1_LOW":
+                    case "VAR_LOOP_LOW":
                         #region VAR_LOOP1_LOW
                         if (VAR_LOOP1_LOW == false)
                         {
 
-                            mVar = _dws.Vars["VAR_LOOP1_LOW"] as MonitoredVar;
+                            mVar = _dws.Vars["VAR_LOOP_LOW"] as MonitoredVar;
 
                             if (_fromNetScan)
                             {
@@ -295,7 +295,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                                 if (ucLoop_Lora.Visible)
                                 {
                                     VAR_LOOP1_LOW = true;
-                                    var val = _service.GetVarProp(_address, "VAR_LOOP1_LOW", "Value");
+                                    var val = _service.GetVarProp(_address, "VAR_LOOP_LOW", "Value");
                                     // This depends on VAR_LOOP1_TYPE having been handled earlier,
                                     // in this pass or a previous one. The combo text decides
                                     // whether the 4 mA value is shown or replaced by the label.
@@ -321,12 +321,12 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                         #endregion
                         break;
 
-                    case "VAR_LOOP1_HIGH":
+                    case "VAR_LOOP_HIGH":
                         #region VAR_LOOP1_HIGH
                         if (VAR_LOOP1_HIGH == false)
                         {
 
-                            mVar = _dws.Vars["VAR_LOOP1_HIGH"] as MonitoredVar;
+                            mVar = _dws.Vars["VAR_LOOP_HIGH"] as MonitoredVar;
 
                             if (_fromNetScan)
                             {
@@ -346,7 +346,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                                 if (ucLoop_Lora.Visible)
                                 {
                                     VAR_LOOP1_HIGH = true;
-                                    var val = _service.GetVarProp(_address, "VAR_LOOP1_HIGH", "Value");
+                                    var val = _service.GetVarProp(_address, "VAR_LOOP_HIGH", "Value");
                                     {
                                         ucLoop_Lora.nuUpDown20mA_Loop1.Value = Convert.ToDecimal(val);
                                         ucLoop_Lora.valorePrec_nuUpDown20mA_Loop1 = Convert.ToDecimal(val);
@@ -360,12 +360,12 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                         #endregion
                         break;
 
-                    case "VAR_LOOP1_BREAK":
+                    case "VAR_LOOP_BREAK":
                         #region VAR_LOOP1_BREAK
                         if (VAR_LOOP1_BREAK == false)
                         {
 
-                            mVar = _dws.Vars["VAR_LOOP1_BREAK"] as MonitoredVar;
+                            mVar = _dws.Vars["VAR_LOOP_BREAK"] as MonitoredVar;
 
                             if (_fromNetScan)
                             {
@@ -395,7 +395,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                                     else
                                     {
                                         ucLoop_Lora.lbMenoInNumCtlr3.Visible = false;
-                                        ucLoop_Lora.cbAlarmLoop1.SelectedItem = (_service.GetVarProp(_address, "VAR_LOOP1_BREAK", "Value")).ToString();
+                                        ucLoop_Lora.cbAlarmLoop1.SelectedItem = (_service.GetVarProp(_address, "VAR_LOOP_BREAK", "Value")).ToString();
                                     }
 
                                 }

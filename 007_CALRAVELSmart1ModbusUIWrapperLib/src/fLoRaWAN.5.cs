@@ -22,9 +22,9 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                 KeyValuePair<string, MonitoredVar> v = _dws.Vars[0];
                 switch (v.Key)
                 {
-                    case "VAR_LOOP1_TYPE":
+                    case "VAR_LOOP_TYPE":
                         {
-                            MonitoredVar ml = _dws.Vars["VAR_LOOP1_TYPE"];
+                            MonitoredVar ml = _dws.Vars["VAR_LOOP_TYPE"];
                             // Refreshes the real-time panel only for an acquired, valid value
                             // during a single read; while polling nothing happens for this entry.
                             if ((ml.ValueIsAcquired == true) && (ml.ValueIsValid == true) && (_writeArg == null))

@@ -88,7 +88,6 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
         {
             _dws.MonitorEnabled = false;
             _dws.Vars.Clear();
-            base.Enabled = false;
             SetUpdating(true);
             _dws.Vars.Add(varId, new MonitoredVar(varId, _address, _service));
             _initTime = DateTime.Now;
@@ -163,13 +162,10 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
             else if (page.EndsWith("_SamplTrans")) { Lora_SamplTrans_AfterW = true; readBack = "VARS_FD_SAMPLING_TRANSMISSION"; }
             else if (page.EndsWith("_Module")) readBack = "VARS_FD_LORA_MODULE";
             else if (page.EndsWith("_AdvSettings")) readBack = "VAR_LORA_ACK";
-            if (readBack == null || page.StartsWith("ucManufactorerAdv") || page.StartsWith("ucLoRaTx_Adv") || page.StartsWith("ucSettingsAdv"))
+            if (readBack == null)
             {
-                if (readBack == null || readBack.StartsWith("VAR_LORA_ACK") == false)
-                {
-                    MessageBox.Show("Scrittura avvenuta correttamente.", string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
-                    return;
-                }
+                MessageBox.Show("Scrittura avvenuta correttamente.", string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+                return;
             }
             if (readBack == "VARS_FD_SETTINGS")
             {

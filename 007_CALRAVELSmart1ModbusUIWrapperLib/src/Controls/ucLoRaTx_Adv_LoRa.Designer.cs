@@ -214,7 +214,23 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             this.bSendData.Text = "Send";
             this.bSendData.UseVisualStyleBackColor = false;
             this.bSendData.Click += new System.EventHandler(this.bSendData_Click);
+            // bSet_IO
+            this.bSet_IO = new System.Windows.Forms.Button();
+            this.bSet_IO.Location = new System.Drawing.Point(250, 300);
+            this.bSet_IO.Name = "bSet_IO";
+            this.bSet_IO.Size = new System.Drawing.Size(129, 29);
+            this.bSet_IO.Text = "Set I/O";
+            this.bSet_IO.Click += new System.EventHandler(this.bSet_IO_Click);
+            // cbAdvSetting
+            this.cbAdvSetting = new System.Windows.Forms.CheckBox();
+            this.cbAdvSetting.Location = new System.Drawing.Point(19, 305);
+            this.cbAdvSetting.Name = "cbAdvSetting";
+            this.cbAdvSetting.Size = new System.Drawing.Size(200, 24);
+            this.cbAdvSetting.Text = "Advanced settings";
+            this.cbAdvSetting.CheckedChanged += new System.EventHandler(this.cbAdvSetting_CheckedChanged);
             // ucLoRaTx_Adv_LoRa
+            this.Controls.Add(this.bSet_IO);
+            this.Controls.Add(this.cbAdvSetting);
             this.AutoScaleDimensions = new System.Drawing.SizeF(8F, 16F);
             this.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font;
             this.Controls.Add(this.groupBox1);
@@ -246,5 +262,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
         public System.Windows.Forms.Label label2;
         public System.Windows.Forms.Label label4;
         public System.Windows.Forms.Button bSendData;
+        public System.Windows.Forms.Button bSet_IO;
+        public System.Windows.Forms.CheckBox cbAdvSetting;
     }
 }
