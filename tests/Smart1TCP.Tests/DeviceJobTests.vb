@@ -259,9 +259,11 @@ Public Class PulseCounterTests
         Dim first = CType(Read(dev, "VAR_REALTIME_PARAMS"), RealTimeCountStruct)
         Assert.Equal(2.5F, first.Counters(1).Medio)
         Assert.Equal(1, CInt(first.DigIn(0)))
+        Threading.Thread.Sleep(300) ' a read queued while the last one finishes takes its result
         Dim second = CType(Read(dev, "VAR_REALTIME_PARAMS"), RealTimeCountStruct)
         Assert.True(second.Counters(3).Totale > first.Counters(3).Totale)
         Write(dev, "VAR_RESET", ZabutLegacy.Adranon.BinSerializeEx.ObjectToBytes(New Offsets With {.choice = 15}))
+        Threading.Thread.Sleep(300)
         Dim cleared = CType(Read(dev, "VAR_REALTIME_PARAMS"), RealTimeCountStruct)
         Assert.True(cleared.Counters(3).Totale < second.Counters(3).Totale)
     End Sub

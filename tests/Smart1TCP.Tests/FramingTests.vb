@@ -59,6 +59,7 @@ Public Class FramingTests
                 ar = v.Parent.ExecuteVarRead("VAR_FIRMWARE_VERSION")
                 Assert.True(ar.WaitForComplete(30000))
                 If Not ar.Success Then failures += 1
+                Threading.Thread.Sleep(300) ' a read queued while the last one finishes takes its result
             Loop Until ar.Success OrElse failures > 12
             Assert.InRange(failures, 6, 12)
             Assert.Contains(device.Lines, Function(l) l.StartsWith("UDP-RESET"))
