@@ -7,12 +7,12 @@ Imports CALRAVEL.Smart1.TCP.WrapperLib.Nodes.Devices
 Public Class ChannelDlg
     Inherits Form
 
-    Friend WithEvents CH As New NumericUpDown With {.Minimum = 1, .Maximum = 60, .Location = New Point(120, 12), .Width = 80}
-    Friend WithEvents DV As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Location = New Point(120, 42), .Width = 220}
-    Friend WithEvents AD As New NumericUpDown With {.Minimum = 1, .Maximum = 247, .Location = New Point(120, 72), .Width = 80}
-    Friend WithEvents Sensor As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Location = New Point(120, 102), .Width = 220}
-    Friend WithEvents bOK As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Location = New Point(184, 140)}
-    Friend WithEvents bCancel As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel, .Location = New Point(265, 140)}
+    Friend WithEvents CH As New NumericUpDown With {.Name = "CH", .Minimum = 1, .Maximum = 60, .Location = New Point(120, 12), .Width = 80}
+    Friend WithEvents DV As New ComboBox With {.Name = "DV", .DropDownStyle = ComboBoxStyle.DropDownList, .Location = New Point(120, 42), .Width = 220}
+    Friend WithEvents AD As New NumericUpDown With {.Name = "AD", .Minimum = 1, .Maximum = 247, .Location = New Point(120, 72), .Width = 80}
+    Friend WithEvents Sensor As New ComboBox With {.Name = "Sensor", .DropDownStyle = ComboBoxStyle.DropDownList, .Location = New Point(120, 102), .Width = 220}
+    Friend WithEvents bOK As New Button With {.Name = "bOK", .Text = "OK", .DialogResult = DialogResult.OK, .Location = New Point(184, 140)}
+    Friend WithEvents bCancel As New Button With {.Name = "bCancel", .Text = "Cancel", .DialogResult = DialogResult.Cancel, .Location = New Point(265, 140)}
 
     Public Sub New()
         Text = "Channel"

@@ -5,7 +5,7 @@
 Public Class fSM1TCPUnknown
     Inherits CALRAVEL.Nodes.Devices.DeviceWindow
 
-    Friend WithEvents lblInfo As New Label With {.Location = New Point(16, 96), .AutoSize = True, .Font = New Font("Verdana", 9.75F)}
+    Friend WithEvents lblInfo As New Label With {.Name = "lblInfo", .Location = New Point(16, 96), .AutoSize = True, .Font = New Font("Verdana", 9.75F)}
 
     Public Sub New()
         MyBase.New()

@@ -5,7 +5,7 @@
 Public Class DeviceStandIn
     Implements IDisposable
 
-    Private ReadOnly _process As Process
+    Private _process As Process
     Private ReadOnly _lines As New Concurrent.ConcurrentQueue(Of String)
     Public ReadOnly Base As String
     Public ReadOnly First As Integer
@@ -18,11 +18,22 @@ Public Class DeviceStandIn
         Dim psi As New ProcessStartInfo("python3", String.Format("-u ""{0}"" --first {1} --models {2} --timeout 120 --sd-kb 4096 --sd ""{3}"" {4}", script, first, models, SdFolder(first), extra))
         psi.UseShellExecute = False
         psi.RedirectStandardOutput = True
-        _process = Process.Start(psi)
-        AddHandler _process.OutputDataReceived, Sub(s, e) If e.Data IsNot Nothing Then _lines.Enqueue(e.Data)
-        _process.BeginOutputReadLine()
+        psi.RedirectStandardError = True
         Dim count = models.Split(","c).Length
-        Assert.True(WaitFor(Function() _lines.ToArray().Count(Function(l) l.StartsWith("READY")) >= count, 10000), "stand-in did not start")
+        ' A second start covers an address the system has not yet released.
+        For attempt = 1 To 2
+            _process = Process.Start(psi)
+            AddHandler _process.OutputDataReceived, Sub(s, e) If e.Data IsNot Nothing Then _lines.Enqueue(e.Data)
+            AddHandler _process.ErrorDataReceived, Sub(s, e) If e.Data IsNot Nothing Then _lines.Enqueue(e.Data)
+            _process.BeginOutputReadLine()
+            _process.BeginErrorReadLine()
+            If WaitFor(Function() _lines.ToArray().Count(Function(l) l.StartsWith("READY")) >= count OrElse _process.HasExited, 10000) AndAlso Not _process.HasExited Then Exit For
+            Dispose()
+            If attempt = 2 Then Assert.True(False, "stand-in did not start: " & String.Join(" | ", Lines))
+            Threading.Thread.Sleep(1000)
+            Do While _lines.TryDequeue(Nothing)
+            Loop
+        Next
     End Sub
 
     Public Shared Function SdFolder(first As Integer) As String

@@ -61,7 +61,7 @@ Public Class FramingTests
                 If Not ar.Success Then failures += 1
                 Threading.Thread.Sleep(300) ' a read queued while the last one finishes takes its result
             Loop Until ar.Success OrElse failures > 12
-            Assert.InRange(failures, 6, 12)
+            Assert.True(failures >= 6 AndAlso failures <= 12, failures & " failures; " & String.Join("; ", device.Lines))
             Assert.Contains(device.Lines, Function(l) l.StartsWith("UDP-RESET"))
             Assert.Equal("1.2.0", CStr(v.Value))
             nodes.Online = False

@@ -936,6 +936,8 @@ Public Class DeviceSM1TCPD9019
             TheVarAddress.EnumID = VARS_SM1TCP.VAR_SETUP_PARAMS
             Dim varread As Var = _vars.Add(Me, TheVarAddress)
             varread.ProtocolConfig.GetValuesFrom(PCShort)
+            ' The channel list is an object: its window reads it serialized.
+            CType(varread, iVarToDriver).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VVB_READ Or VAR_VALUE_BEHAVIOUR.VVB_OBJECT)
         Else
             cfg.DataloggerSupported = False
             TheVarAddress.VarConfig = cfg

@@ -1,0 +1,157 @@
+Imports CALRAVEL.Nodes.Devices
+Imports System.Windows.Forms
+Imports CALRAVEL.Controls
+
+''' <summary>
+''' The device windows as the program opens them (Device.DeviceWindow loads them from the UI library
+''' by name), on the X display, against the device stand-in. Message boxes the windows raise are
+''' answered OK and their text kept.
+''' </summary>
+Public Class WindowTests
+    Implements IDisposable
+    Private ReadOnly _device As New DeviceStandIn(101, "WD,PROBEETH,METEO,D9050,D9018,IMPCOUNT,D9019,WD")
+    Private ReadOnly _nodes As New Nodes
+    Private ReadOnly _messages As New List(Of String)
+    Private _answer As Action(Of Form)
+    Private WithEvents _dialogs As New Timer With {.Interval = 100, .Enabled = True}
+
+    Private Sub _dialogs_Tick(sender As Object, e As EventArgs) Handles _dialogs.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+            If f.GetType().Name = "ChannelDlg" AndAlso _answer IsNot Nothing AndAlso f.Visible Then
+                _answer(f)
+                _answer = Nothing
+            ElseIf f.GetType().Name.Contains("MessageBox") Then
+                _messages.Add(String.Join(" ", f.Controls.Cast(Of Control)().Select(Function(c) c.Text)))
+                f.Close()
+            End If
+        Next
+    End Sub
+
+    Private _dev As Device
+
+    Private Function Show(index As Integer, model As String, Optional port As Integer = 1001, Optional id As String = "VAR_SERIAL_NUMBER") As Form
+        _dev = Open(_nodes, _device.Ip(index), model, port, id)
+        Dim w = _dev.DeviceWindow
+        w.Show()
+        Return CType(w, Form)
+    End Function
+
+    Private Shared Function Ctl(Of T As Control)(f As Form, name As String) As T
+        Return CType(f.Controls.Find(name, True).First(), T)
+    End Function
+
+    Private Shared Function Rows(grid As DataGridView) As Integer
+        Return grid.Rows.Cast(Of DataGridViewRow)().Count(Function(r) Not r.IsNewRow)
+    End Function
+
+    Private Shared Function Pump(condition As Func(Of Boolean), Optional msecs As Integer = 20000) As Boolean
+        Dim until = Date.Now.AddMilliseconds(msecs)
+        Do Until condition()
+            If Date.Now > until Then Return False
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+        Return True
+    End Function
+
+    <Theory>
+    <InlineData(0, "DM_WD")>
+    <InlineData(1, "DM_PROBEETH")>
+    <InlineData(2, "DM_METEO")>
+    Public Sub TheWindowShowsTheTriggerTime(index As Integer, model As String)
+        Dim f = Show(index, model)
+        Assert.True(Pump(Function() Ctl(Of NumericUpDown)(f, "MIN").Value = 15), "trigger minutes")
+        f.Close()
+    End Sub
+
+    <Theory>
+    <InlineData(3, "DM_D9050", "0.2.0")>
+    <InlineData(4, "DM_D9018", "1.0.0")>
+    <InlineData(5, "DM_IMPCOUNT", "5.0.0")>
+    Public Sub TheWindowShowsFirmwareAndSerial(index As Integer, model As String, firmware As String)
+        Dim f = Show(index, model)
+        Assert.True(Pump(Function() Ctl(Of Label)(f, "lFirmwareVersion").Text = firmware AndAlso Ctl(Of Label)(f, "lSN").Text = "SN" & (101 + index).ToString("00000000")), "firmware and serial")
+        f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub AWrongPasswordIsRefused()
+        Dim f = Show(3, "DM_D9050")
+        Dim panel = Ctl(Of ctlProtectedPanel)(f, "ctlPPSetup")
+        panel.PPLogOn("not the password")
+        Assert.False(panel.PPIsAuthenticated)
+        f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub AChannelIsAddedThroughTheDialogAndTheTableSent()
+        Dim f = Show(3, "DM_D9050")
+        Assert.True(Pump(Function() Ctl(Of Label)(f, "lSN").Text = "SN00000104" AndAlso f.Enabled))
+        Ctl(Of TabControl)(f, "ctlTabs").SelectedTab = Ctl(Of TabPage)(f, "tpSetup")
+        Dim panel = Ctl(Of ctlProtectedPanel)(f, "ctlPPSetup")
+        panel.PPLogOn(panel.PPPassword)
+        Dim grid = Ctl(Of DataGridView)(f, "dgwChannels")
+        Assert.True(Pump(Function() Rows(grid) = 1 AndAlso Ctl(Of Button)(f, "bAdd").Enabled), "the table read: " & Rows(grid) & " " & Ctl(Of Button)(f, "bAdd").Enabled & " " & String.Join(";", _messages))
+        _answer = Sub(d)
+                      Ctl(Of NumericUpDown)(d, "CH").Value = 4
+                      Ctl(Of ComboBox)(d, "DV").SelectedValue = CByte(3)
+                      Ctl(Of NumericUpDown)(d, "AD").Value = 9
+                      Ctl(Of ComboBox)(d, "Sensor").SelectedIndex = 1
+                      Ctl(Of Button)(d, "bOK").PerformClick()
+                  End Sub
+        Ctl(Of Button)(f, "bAdd").PerformClick()
+        Assert.True(Rows(grid) = 2, String.Join(";", _messages))
+        Ctl(Of Button)(f, "btnwritetab").PerformClick()
+        Dim shown = _messages.Count
+        Assert.True(Pump(Function() _messages.Count > shown), "the window reports the write")
+        f.Close()
+        Dim table = CType(Read(_dev, "VAR_SETUP_PARAMS"), SetupTable)
+        Assert.Equal(2, CInt(table.ChannelNumber))
+        Assert.Equal(9, CInt(table.Channels(1).Address))
+        Assert.Equal(3, CInt(table.Channels(1).DeviceType))
+        Assert.Equal(2, CInt(table.Channels(1).ProbeType))
+    End Sub
+
+    <Fact>
+    Public Sub TheGatewayCountersShowOnTheManufacturerTab()
+        Dim f = Show(4, "DM_D9018")
+        Assert.True(Pump(Function() Ctl(Of Label)(f, "lFirmwareVersion").Text = "1.0.0"))
+        Dim panel = Ctl(Of ctlProtectedPanel)(f, "ctlPPManufacturer")
+        Ctl(Of TabControl)(f, "ctlTabs").SelectedTab = Ctl(Of TabPage)(f, "tpManufacturer")
+        panel.PPLogOn(panel.PPPassword)
+        Assert.True(Pump(Function() Ctl(Of NumericUpDown)(f, "nusResTimMins").Value = 30), "the read chain ends with the reset minutes")
+        Assert.Equal("3", Ctl(Of Label)(f, "lMicResCount").Text)
+        Assert.Equal("5", Ctl(Of Label)(f, "lResTimCount").Text)
+        f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub TheSdDataloggerWindowListsTheChannels()
+        Dim f = Show(6, "DM_D9019", 7945, "VAR_SETUP_PARAMS")
+        Dim menuSelect = f.GetType().GetMethod("MenuSelectElse", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        menuSelect.Invoke(f, New Object() {"Setup"})
+        Dim grid = Ctl(Of DataGridView)(f, "dgwChannels")
+        Assert.True(Pump(Function() Rows(grid) = 2), Rows(grid) & " " & String.Join(";", _messages))
+        Assert.Equal("Humidity", CStr(grid.Rows(1).Cells(1).Value))
+        f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub TheUnknownDevicesWindowShowsItsModel()
+        Dim v = _nodes.Add(Address(_device.Ip(7) & ":1001", "DM_UNKNOWN", "VAR_MODEL"))
+        _nodes.Online = True
+        Done(v.Read(New ArrayList))
+        Dim w = v.Parent.DeviceWindow
+        w.Show()
+        Dim f = CType(w, Form)
+        Assert.True(Pump(Function() Ctl(Of Label)(f, "lblInfo").Text.Contains("Model: WATCHDOG")))
+        f.Close()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _dialogs.Dispose()
+        _nodes.Online = False
+        _nodes.Dispose()
+        _device.Dispose()
+    End Sub
+End Class
