@@ -74,6 +74,38 @@ Public Class WindowTests
         f.Close()
     End Sub
 
+    ''' <summary>Clicks a button as a user does: its page brought to the front first.</summary>
+    Private Shared Sub Click(f As Form, name As String)
+        Dim b = Ctl(Of Button)(f, name)
+        Dim p As Control = b.Parent
+        Do Until p Is Nothing OrElse TypeOf p Is TabPage
+            p = p.Parent
+        Loop
+        If p IsNot Nothing Then CType(p.Parent, TabControl).SelectedTab = CType(p, TabPage)
+        Assert.True(Pump(Function() b.Enabled AndAlso b.Visible), name & " usable")
+        b.PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub TheWatchdogClockIsSyncedFromTheWindow()
+        Dim f = Show(0, "DM_WD")
+        Assert.True(Pump(Function() Ctl(Of NumericUpDown)(f, "MIN").Value = 15))
+        Dim shown = _messages.Count
+        Click(f, "btnSync")
+        Assert.True(_messages.Count > shown, "the window reports the sync")
+        f.Close()
+        Assert.True(Math.Abs((CDate(Read(_dev, "VAR_DL_TIME")) - Date.Now).TotalSeconds) < 5)
+    End Sub
+
+    <Fact>
+    Public Sub TheWeatherStationsRealTimeValuesAreShown()
+        Dim f = Show(2, "DM_METEO")
+        Assert.True(Pump(Function() Ctl(Of NumericUpDown)(f, "MIN").Value = 15))
+        Click(f, "BtnReal")
+        Assert.True(Pump(Function() Ctl(Of Label)(f, "lblRealTime1").Text.EndsWith("°C")), Ctl(Of Label)(f, "lblRealTime1").Text & String.Join(";", _messages))
+        f.Close()
+    End Sub
+
     <Fact>
     Public Sub AWrongPasswordIsRefused()
         Dim f = Show(3, "DM_D9050")

@@ -1869,7 +1869,7 @@ Namespace Nodes.Devices
                 TheVarAddress.EnumID = VARS_SM1TCP.VAR_SETUP_PARAMS
                 Dim tmpVarsp As Var = _vars.Add(Me, TheVarAddress)
                 tmpVarsp.ProtocolConfig.GetValuesFrom(prot)
-                CType(tmpVarsp, iVarToDriver).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VBA_IMMEDIATE_SETVALUE Or VAR_VALUE_BEHAVIOUR.VBA_CHECK_AFTER_WRITE)
+                CType(tmpVarsp, iVarToDriver).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VBA_IMMEDIATE_SETVALUE Or VAR_VALUE_BEHAVIOUR.VBA_CHECK_AFTER_WRITE Or VAR_VALUE_BEHAVIOUR.VVB_OBJECT)
 
 
                 TheVarAddress.ID = VARS_SM1TCP.VAR_VALUE.ToString()
@@ -1882,7 +1882,7 @@ Namespace Nodes.Devices
                 TheVarAddress.EnumID = VARS_SM1TCP.VAR_RESET
                 Dim tmpVart As Var = _vars.Add(Me, TheVarAddress)
                 tmpVart.ProtocolConfig.GetValuesFrom(prot)
-                CType(tmpVart, iVarToDriver).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VBA_IMMEDIATE_SETVALUE Or VAR_VALUE_BEHAVIOUR.VBA_CHECK_AFTER_WRITE)
+                CType(tmpVart, iVarToDriver).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VBA_IMMEDIATE_SETVALUE Or VAR_VALUE_BEHAVIOUR.VBA_CHECK_AFTER_WRITE Or VAR_VALUE_BEHAVIOUR.VVB_OBJECT)
 
                 TheVarAddress.ID = VARS_SM1TCP.VAR_DIGITALTIME.ToString()
                 TheVarAddress.EnumID = VARS_SM1TCP.VAR_DIGITALTIME
@@ -1895,13 +1895,13 @@ Namespace Nodes.Devices
                 Dim tmpVare As Var = _vars.Add(Me, TheVarAddress)
                 tmpVare.ProtocolConfig.GetValuesFrom(prot)
                 ' Auto-reset is the only variable that also gets VBA_WRITE_IF_CONNECTED.
-                CType(tmpVare, iVarToDriver).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VBA_IMMEDIATE_SETVALUE Or VAR_VALUE_BEHAVIOUR.VBA_CHECK_AFTER_WRITE Or VAR_VALUE_BEHAVIOUR.VBA_WRITE_IF_CONNECTED)
+                CType(tmpVare, iVarToDriver).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VBA_IMMEDIATE_SETVALUE Or VAR_VALUE_BEHAVIOUR.VBA_CHECK_AFTER_WRITE Or VAR_VALUE_BEHAVIOUR.VBA_WRITE_IF_CONNECTED Or VAR_VALUE_BEHAVIOUR.VVB_OBJECT)
 
                 TheVarAddress.ID = VARS_SM1TCP.VAR_PRINTER_SETTINGS.ToString()
                 TheVarAddress.EnumID = VARS_SM1TCP.VAR_PRINTER_SETTINGS
                 Dim tmpVarPs As Var = _vars.Add(Me, TheVarAddress)
                 tmpVarPs.ProtocolConfig.GetValuesFrom(prot)
-                CType(tmpVarPs, iVarToDriver).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VBA_IMMEDIATE_SETVALUE Or VAR_VALUE_BEHAVIOUR.VBA_CHECK_AFTER_WRITE)
+                CType(tmpVarPs, iVarToDriver).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VBA_IMMEDIATE_SETVALUE Or VAR_VALUE_BEHAVIOUR.VBA_CHECK_AFTER_WRITE Or VAR_VALUE_BEHAVIOUR.VVB_OBJECT)
 
 
                 varConf.DataloggerSupported = True
