@@ -147,7 +147,7 @@ Public Class WindowTests
     <Fact>
     Public Sub TheGatewayCountersShowOnTheManufacturerTab()
         Dim f = Show(4, "DM_D9018")
-        Assert.True(Pump(Function() Ctl(Of Label)(f, "lFirmwareVersion").Text = "1.0.0"))
+        Assert.True(Pump(Function() Ctl(Of Label)(f, "lSN").Text = "SN00000105" AndAlso f.Enabled))
         Dim panel = Ctl(Of ctlProtectedPanel)(f, "ctlPPManufacturer")
         Ctl(Of TabControl)(f, "ctlTabs").SelectedTab = Ctl(Of TabPage)(f, "tpManufacturer")
         panel.PPLogOn(panel.PPPassword)

@@ -13,8 +13,8 @@ Public Class Vars
     ''' </summary>
     Private m_CollVars As New Collection
     ''' <summary>
-    ''' Adds take the write lock and lookups take the read lock, so a lookup never sees an add half
-    ''' done.
+    ''' Adds and lookups all take the lock exclusively: a lookup never sees an add half done, and no
+    ''' two threads walk the Collection at once (Mono's Collection enumerators are not thread-safe).
     ''' </summary>
     Private ReadOnly _oLock As ReaderWriterLockSlim = New ReaderWriterLockSlim()
 
@@ -71,11 +71,11 @@ Public Class Vars
     End Sub
 
     Function Contains(ByVal TheFullAddress As String) As Boolean
-        _oLock.EnterReadLock()
+        _oLock.EnterWriteLock()
         Try
             Return (m_CollVars.Contains(TheFullAddress))
         Finally
-            _oLock.ExitReadLock()
+            _oLock.ExitWriteLock()
         End Try
     End Function
 
@@ -85,7 +85,7 @@ Public Class Vars
     ''' </summary>
     Default Public ReadOnly Property Item(TheFullAddress As String) As Var
         Get
-            _oLock.EnterReadLock()
+            _oLock.EnterWriteLock()
             Try
                 ' A missing key throws from the Collection instead of returning Nothing.
                 Dim v As Var = m_CollVars(TheFullAddress)
@@ -109,7 +109,7 @@ Public Class Vars
                 ' questo è l'ultimo tentativo; ritorno la variabile principale
                 Return v
             Finally
-                _oLock.ExitReadLock()
+                _oLock.ExitWriteLock()
             End Try
         End Get
     End Property
@@ -119,11 +119,11 @@ Public Class Vars
     ''' </summary>
     Public ReadOnly Property ItemWithoutAddedVariables(TheFullAddress As String) As Var
         Get
-            _oLock.EnterReadLock()
+            _oLock.EnterWriteLock()
             Try
                 Return m_CollVars(TheFullAddress)
             Finally
-                _oLock.ExitReadLock()
+                _oLock.ExitWriteLock()
             End Try
         End Get
     End Property
@@ -134,7 +134,7 @@ Public Class Vars
     ''' </summary>
     Public ReadOnly Property ItemFromID(ByVal TheID As String) As Var
         Get
-            _oLock.EnterReadLock()
+            _oLock.EnterWriteLock()
             Try
                 For Each V As Var In m_CollVars
                     If V.Address.ID = TheID Then
@@ -162,7 +162,7 @@ Public Class Vars
 
             Finally
                 ' The read lock is released here also when the not-found exception is thrown.
-                _oLock.ExitReadLock()
+                _oLock.ExitWriteLock()
             End Try
         End Get
     End Property
@@ -172,7 +172,7 @@ Public Class Vars
     ''' </summary>
     Public ReadOnly Property ItemFromIDWithoutAddedVariables(ByVal TheID As String) As Var
         Get
-            _oLock.EnterReadLock()
+            _oLock.EnterWriteLock()
             Try
                 For Each V As Var In m_CollVars
                     If V.Address.ID = TheID Then
@@ -183,7 +183,7 @@ Public Class Vars
                 Throw New Exceptions.CALRAVELException(Exceptions.CALRAVEL_ERR.ERR_INVALID_FIELD_VAL, "La variabile con Enum " & TheID.ToString & " non esiste")
 
             Finally
-                _oLock.ExitReadLock()
+                _oLock.ExitWriteLock()
             End Try
         End Get
     End Property
@@ -194,7 +194,7 @@ Public Class Vars
     ''' </summary>
     Public ReadOnly Property ItemFromID(ByVal TheID As Integer) As Var
         Get
-            _oLock.EnterReadLock()
+            _oLock.EnterWriteLock()
             Try
                 For Each V As Var In m_CollVars
                     If V.Address.EnumID = TheID Then
@@ -221,7 +221,7 @@ Public Class Vars
                 Throw New Exceptions.CALRAVELException(Exceptions.CALRAVEL_ERR.ERR_INVALID_FIELD_VAL, "La variabile con Enum " & TheID.ToString & " non esiste")
 
             Finally
-                _oLock.ExitReadLock()
+                _oLock.ExitWriteLock()
             End Try
         End Get
     End Property
@@ -231,7 +231,7 @@ Public Class Vars
     ''' </summary>
     Public ReadOnly Property ItemFromIDWithoutAddedVariables(ByVal TheID As Integer) As Var
         Get
-            _oLock.EnterReadLock()
+            _oLock.EnterWriteLock()
             Try
                 For Each V As Var In m_CollVars
                     If V.Address.EnumID = TheID Then
@@ -242,7 +242,7 @@ Public Class Vars
                 Throw New Exceptions.CALRAVELException(Exceptions.CALRAVEL_ERR.ERR_INVALID_FIELD_VAL, "La variabile con Enum " & TheID.ToString & " non esiste")
 
             Finally
-                _oLock.ExitReadLock()
+                _oLock.ExitWriteLock()
             End Try
         End Get
     End Property
@@ -258,11 +258,11 @@ Public Class Vars
     ''' ad un errore di integrità per aggiunta/rimozione da parte di un altro 
     ''' thread</remarks>
     Public Function GetEnumerator() As System.Collections.IEnumerator Implements IEnumerable.GetEnumerator
-        _oLock.EnterReadLock()
+        _oLock.EnterWriteLock()
         Try
             Return m_CollVars.GetEnumerator
         Finally
-            _oLock.ExitReadLock()
+            _oLock.ExitWriteLock()
         End Try
 
     End Function
