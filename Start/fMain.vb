@@ -148,17 +148,46 @@ Public Class fMain
     ''' </summary>
     Public Function OpenDevice(sr As ScanResults) As CALRAVEL.Nodes.Devices.Device
         Try
-            Dim v As CALRAVEL.Vars.Var = _nodes.Add(sr.TheVarAddress)
+            Dim va As CALRAVEL.Vars.VarAddress = sr.TheVarAddress
+            Dim v As CALRAVEL.Vars.Var
+            If va.NetConfig.Assembly.FileName = HTTP_DRIVER Then
+                If Not ChooseHttpAddress(va) Then Return Nothing
+                v = _nodes.Add(va, New CALRAVEL.Vars.VarGenericParameters())
+            Else
+                v = _nodes.Add(va)
+            End If
             v.ProtocolConfig.Timeouts.Retry = sr.Retry
             v.ProtocolConfig.Timeouts.ReadTimeoutMsecs = sr.Timeout
             _nodes.Online = True
-            v.Parent.DeviceWindow.Show()
+            If v.Parent.DeviceWindow IsNot Nothing Then v.Parent.DeviceWindow.Show()
             Return v.Parent
         Catch ex As Exception
             lblStatus.Text = ex.Message
             txtInfo.AppendText(Now.ToString() & " Open error: " & ex.ToString() & vbCrLf)
             Return Nothing
         End Try
+    End Function
+
+    Private Const HTTP_DRIVER As String = "CALRAVEL.Smart1.HTTP.WrapperLib.dll"
+
+    ''' <summary>
+    ''' A Smart1 HTTP device has no window: its address dialogs pick the gateway;;device and the
+    ''' variable, which are added on the data source the scan asked.
+    ''' </summary>
+    Private Function ChooseHttpAddress(ByRef va As CALRAVEL.Vars.VarAddress) As Boolean
+        Dim ui = ZabutLegacy.Calcara.AssemblyEx.LoadAssembly(va.NetConfig.Assembly.FilePath & "CALRAVEL.Smart1.HTTP.UI.WrapperLib.dll")
+        Dim deviceDialog = CType(ui.CreateInstance("CALRAVEL.Smart1.HTTP.UI.WrapperLib.fDeviceAddressConfig"), iDeviceAddressConfigDialog)
+        deviceDialog.Address = va.DeviceAddress
+        If deviceDialog.MyShowDialog() <> DialogResult.OK Then Return False
+        Dim varDialog = CType(ui.CreateInstance("CALRAVEL.Smart1.HTTP.UI.WrapperLib.fVarAddressConfig"), iVarAddressConfigDialog)
+        varDialog.VarNodoIpString = deviceDialog.Address
+        If varDialog.MyShowDialog() <> DialogResult.OK Then Return False
+        Dim nc As NetConfig = va.NetConfig
+        nc.Port.Address = deviceDialog.Address & ";;" & nc.Port.Address
+        va.NetConfig = nc
+        va.DeviceAddress = deviceDialog.Address
+        va.ID = varDialog.VarAddress
+        Return True
     End Function
 
     Private Sub fMain_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
