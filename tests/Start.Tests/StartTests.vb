@@ -30,20 +30,57 @@ Public Class StartTests
 
     <Fact>
     Public Sub Scan_Smart1TCP_ListsTheStandInDevices()
-        Using standIn As New DeviceStandIn(41, "WD,D9050")
+        Using standIn As New DeviceStandIn(171, "WD,D9050")
             Dim f = NewWindow("SMART1_TCP", "TCPIP_PORT")
             Try
-                f.nudFrom.Value = 40
-                f.nudTo.Value = 42
+                f.nudFrom.Value = 170
+                f.nudTo.Value = 172
                 f.nudTimeout.Value = 1000
                 f.btnScan.PerformClick()
                 Assert.True(PumpUntil(Function() ScanDone(f), 60), "scan did not complete")
                 Dim found = f.lvDevices.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text & "@" & i.SubItems(1).Text).ToArray()
-                Assert.Equal({"Smart1 WatchDog@127.0.0.41", "Smart1 D9050@127.0.0.42"}, found)
+                Assert.Equal({"Smart1 WatchDog@127.0.0.171", "Smart1 D9050@127.0.0.172"}, found)
             Finally
                 f.Close()
             End Try
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub Open_Smart1HTTP_AddsTheAddressChosenInItsDialogs()
+        Dim f = NewWindow("SMART1_HTTP", "TCPIP_PORT")
+        Try
+            ' A device as the Smart1 HTTP scan reports it: gateway;;device, on the data source asked.
+            Dim nc As New CALRAVEL.Nodes.Drivers.NetConfig()
+            nc.Assembly.FilePath = f.txtFilePath.Text
+            nc.Assembly.FileName = "CALRAVEL.Smart1.HTTP.WrapperLib.dll"
+            nc.Port.Type = CALRAVEL.Nodes.Drivers.PORT_TYPE.TCPIP_PORT
+            nc.Port.Address = "127.0.0.1"
+            Dim va As New CALRAVEL.Vars.VarAddress()
+            va.NetConfigWOSFA = nc
+            va.DeviceModelWOSFA = "DM_SM1H_GENERIC_SMART1_HTTP_DEVICE"
+            va.DeviceAddress = "GW1;;DEV7"
+            ' The dialogs are modal: a timer answers them (with no database the variable is typed).
+            Dim answer As New Timer With {.Interval = 200}
+            AddHandler answer.Tick, Sub()
+                                        Dim d = Application.OpenForms.Cast(Of Form)().LastOrDefault()
+                                        Select Case d.GetType().Name
+                                            Case "fDeviceAddressConfig"
+                                                CObj(d).Button1.PerformClick()
+                                            Case "fVarAddressConfig"
+                                                d.Controls.Find("cbVars", True)(0).Text = "temp"
+                                                CObj(d).OK_Button.PerformClick()
+                                        End Select
+                                    End Sub
+            answer.Start()
+            Dim device = f.OpenDevice(New CALRAVEL.NetScanLibrary.ScanResults(va, 1, 1000))
+            answer.Stop()
+            Assert.True(device IsNot Nothing, f.txtInfo.Text)
+            Assert.Equal("GW1;;DEV7", device.Address)
+            Assert.Contains(device.Vars.Cast(Of CALRAVEL.Vars.Var)(), Function(v) v.Address.ID = "temp" AndAlso v.Address.NetConfig.Port.Address = "GW1;;DEV7;;127.0.0.1")
+        Finally
+            f.Close()
+        End Try
     End Sub
 
     <Fact>
