@@ -29,7 +29,7 @@ Public Class StartTests
     End Function
 
     <Fact>
-    Public Sub Scan_Smart1TCP_ListsTheStandInDevices()
+    Public Sub Scan_Smart1TCP_ListsTheStandInDevicesAndOpensOne()
         Using standIn As New DeviceStandIn(171, "WD,D9050")
             Dim f = NewWindow("SMART1_TCP", "TCPIP_PORT")
             Try
@@ -40,6 +40,13 @@ Public Class StartTests
                 Assert.True(PumpUntil(Function() ScanDone(f), 60), "scan did not complete")
                 Dim found = f.lvDevices.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text & "@" & i.SubItems(1).Text).ToArray()
                 Assert.Equal({"Smart1 WatchDog@127.0.0.171", "Smart1 D9050@127.0.0.172"}, found)
+
+                Dim device = f.OpenDevice(CType(f.lvDevices.Items(0).Tag, CALRAVEL.NetScanLibrary.ScanResults))
+                Assert.True(device IsNot Nothing, f.txtInfo.Text)
+                Assert.Equal("127.0.0.171", device.Address)
+                Assert.True(CType(device.DeviceWindow, Form).Visible)
+                ' The window shows the device's clock, read live from the stand-in.
+                Assert.True(PumpUntil(Function() device.Vars.Cast(Of CALRAVEL.Vars.Var)().Any(Function(v) v.Address.ID = "VAR_DL_TIME" AndAlso v.ValueIsValid), 20))
             Finally
                 f.Close()
             End Try
