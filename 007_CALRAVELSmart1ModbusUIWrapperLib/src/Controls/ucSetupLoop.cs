@@ -30,8 +30,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
         {
             SuspendLayout();
             Build.Page(this, "ucSetupLoop", "Setup Loop 4-20 mA");
-            AddLoop(1, 40, out cbTypeLoop1, out nuUpDown4mA_Loop1, out nuUpDown20mA_Loop1, out cbAlarmLoop1, out bSetLoop1);
-            AddLoop(2, 300, out cbTypeLoop2, out nuUpDown4mA_Loop2, out nuUpDown20mA_Loop2, out cbAlarmLoop2, out bSetLoop2);
+            AddLoop(1, 10, out cbTypeLoop1, out nuUpDown4mA_Loop1, out nuUpDown20mA_Loop1, out cbAlarmLoop1, out bSetLoop1);
+            AddLoop(2, 210, out cbTypeLoop2, out nuUpDown4mA_Loop2, out nuUpDown20mA_Loop2, out cbAlarmLoop2, out bSetLoop2);
             lbMenoIn_nuUpDown4mA_Loop1 = Build.Dash(nuUpDown4mA_Loop1);
             lbMenoIn_nuUpDown20mA_Loop1 = Build.Dash(nuUpDown20mA_Loop1);
             lbMenoIn_cbAlarmLoop1 = Build.Dash(cbAlarmLoop1);
@@ -45,17 +45,17 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
         private void AddLoop(int n, int x, out ComboBox type, out NumericUpDown low, out NumericUpDown high, out ComboBox alarm, out Button set)
         {
-            Build.Add(this, new Label(), "lLoop" + n, "Loop " + n, x, 60, 200);
-            Build.Add(this, new Label(), "lTypeLoop" + n, "Type", x, 90, 90);
-            type = Build.Add(this, new ComboBox { DropDownStyle = ComboBoxStyle.DropDownList }, "cbTypeLoop" + n, "", x + 95, 88, 120);
-            Build.Add(this, new Label(), "l4mA_Loop" + n, "4 mA", x, 125, 90);
-            low = Build.Add(this, new NumericUpDown { DecimalPlaces = 1, Minimum = -2000, Maximum = 2000 }, "nuUpDown4mA_Loop" + n, "", x + 95, 123, 90);
-            Build.Add(this, new Label(), "l20mA_Loop" + n, "20 mA", x, 160, 90);
-            high = Build.Add(this, new NumericUpDown { DecimalPlaces = 1, Minimum = -2000, Maximum = 2000 }, "nuUpDown20mA_Loop" + n, "", x + 95, 158, 90);
-            Build.Add(this, new Label(), "lAlarmLoop" + n, "Break", x, 195, 90);
-            alarm = Build.Add(this, new ComboBox { DropDownStyle = ComboBoxStyle.DropDownList }, "cbAlarmLoop" + n, "", x + 95, 193, 90);
+            Build.Add(this, new Label(), "lLoop" + n, "Loop " + n, x, 50, 200);
+            Build.Add(this, new Label(), "lTypeLoop" + n, "Type", x, 78, 70);
+            type = Build.Add(this, new ComboBox { DropDownStyle = ComboBoxStyle.DropDownList }, "cbTypeLoop" + n, "", x + 75, 76, 110);
+            Build.Add(this, new Label(), "l4mA_Loop" + n, "4 mA", x, 108, 70);
+            low = Build.Add(this, new NumericUpDown { DecimalPlaces = 1, Minimum = -2000, Maximum = 2000 }, "nuUpDown4mA_Loop" + n, "", x + 75, 106, 90);
+            Build.Add(this, new Label(), "l20mA_Loop" + n, "20 mA", x, 138, 70);
+            high = Build.Add(this, new NumericUpDown { DecimalPlaces = 1, Minimum = -2000, Maximum = 2000 }, "nuUpDown20mA_Loop" + n, "", x + 75, 136, 90);
+            Build.Add(this, new Label(), "lAlarmLoop" + n, "Break", x, 168, 70);
+            alarm = Build.Add(this, new ComboBox { DropDownStyle = ComboBoxStyle.DropDownList }, "cbAlarmLoop" + n, "", x + 75, 166, 90);
             alarm.Items.AddRange(new object[] { "3.5mA", "21.5mA" });
-            set = Build.Add(this, new Button(), "bSetLoop" + n, "Set Loop " + n, x + 95, 240, 120);
+            set = Build.Add(this, new Button(), "bSetLoop" + n, "Set Loop " + n, x + 75, 200, 110);
         }
 
         /// <summary>Fills the type lists for the form's sensor type: a PT100 has no humidity or dew point.</summary>

@@ -22,15 +22,15 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
         {
             SuspendLayout();
             Build.Page(this, "ucSetupLoop_LoRa", "Setup Loop 4-20 mA");
-            Build.Add(this, new Label(), "lTypeLoop1", "Type", 40, 90, 90);
-            cbTypeLoop1 = Build.Add(this, new ComboBox { DropDownStyle = ComboBoxStyle.DropDownList }, "cbTypeLoop1", "", 135, 88, 120);
+            Build.Add(this, new Label(), "lTypeLoop1", "Type", 40, 78, 90);
+            cbTypeLoop1 = Build.Add(this, new ComboBox { DropDownStyle = ComboBoxStyle.DropDownList }, "cbTypeLoop1", "", 135, 76, 120);
             cbTypeLoop1.Items.AddRange(new object[] { "DISABLED", "UR", "TEMP", "DEW POINT" });
-            Build.Add(this, new Label(), "l4mA_Loop1", "4 mA", 40, 125, 90);
-            nuUpDown4mA_Loop1 = Build.Add(this, new NumericUpDown { DecimalPlaces = 1, Minimum = -2000, Maximum = 2000 }, "nuUpDown4mA_Loop1", "", 135, 123, 90);
-            Build.Add(this, new Label(), "l20mA_Loop1", "20 mA", 40, 160, 90);
-            nuUpDown20mA_Loop1 = Build.Add(this, new NumericUpDown { DecimalPlaces = 1, Minimum = -2000, Maximum = 2000 }, "nuUpDown20mA_Loop1", "", 135, 158, 90);
-            Build.Add(this, new Label(), "lAlarmLoop1", "Break", 40, 195, 90);
-            cbAlarmLoop1 = Build.Add(this, new ComboBox { DropDownStyle = ComboBoxStyle.DropDownList }, "cbAlarmLoop1", "", 135, 193, 90);
+            Build.Add(this, new Label(), "l4mA_Loop1", "4 mA", 40, 108, 90);
+            nuUpDown4mA_Loop1 = Build.Add(this, new NumericUpDown { DecimalPlaces = 1, Minimum = -2000, Maximum = 2000 }, "nuUpDown4mA_Loop1", "", 135, 106, 90);
+            Build.Add(this, new Label(), "l20mA_Loop1", "20 mA", 40, 138, 90);
+            nuUpDown20mA_Loop1 = Build.Add(this, new NumericUpDown { DecimalPlaces = 1, Minimum = -2000, Maximum = 2000 }, "nuUpDown20mA_Loop1", "", 135, 136, 90);
+            Build.Add(this, new Label(), "lAlarmLoop1", "Break", 40, 168, 90);
+            cbAlarmLoop1 = Build.Add(this, new ComboBox { DropDownStyle = ComboBoxStyle.DropDownList }, "cbAlarmLoop1", "", 135, 166, 90);
             cbAlarmLoop1.Items.AddRange(new object[] { "3.5mA", "21.5mA" });
             lbMenoInNumCtlr1 = Build.Dash(nuUpDown4mA_Loop1);
             lbMenoInNumCtlr2 = Build.Dash(nuUpDown20mA_Loop1);
