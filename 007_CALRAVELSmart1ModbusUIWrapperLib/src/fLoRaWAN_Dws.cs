@@ -459,7 +459,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                                 // The retries write that follows runs with them unchanged.
                                 _RetryCounter = 0;
 
-                                WriteInit("VAR_LORA_RETRIES", this.ucLoRaTx_Adv_Lora.nudRetries.Value);
+                                WriteInit("VAR_LORA_RETRIES", (float)this.ucLoRaTx_Adv_Lora.nudRetries.Value);
                             }
                         }
                         break;
@@ -553,7 +553,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                                 _dws.MonitorEnabled = false;
                                 _dws.Vars.Clear();
 
-                                WriteInit("VARS_FD_LORA_MODULE_WRITE2", ucLoRaModule_Lora.nudOutputPower.Value);
+                                WriteInit("VARS_FD_LORA_MODULE_WRITE2", (float)ucLoRaModule_Lora.nudOutputPower.Value);
                             }
                         }
                         break;

@@ -130,6 +130,7 @@ public partial class ucCalibration_PT100_LoRa
         this.tbGain_PT100.Size = new System.Drawing.Size(200, 21);
         this.tbGain_PT100.TabIndex = 2;
         this.tbGain_PT100.KeyPress += new System.Windows.Forms.KeyPressEventHandler(this.tbGain_PT100_KeyPress);
+        this.tbGain_PT100.KeyPress += new System.Windows.Forms.KeyPressEventHandler(this.tbGain_KeyPress);
         // 
         // lGain
         // 
@@ -165,6 +166,7 @@ public partial class ucCalibration_PT100_LoRa
         this.tbOffset_PT100.Size = new System.Drawing.Size(200, 21);
         this.tbOffset_PT100.TabIndex = 4;
         this.tbOffset_PT100.KeyPress += new System.Windows.Forms.KeyPressEventHandler(this.tbOffset_PT100_KeyPress);
+        this.tbOffset_PT100.KeyPress += new System.Windows.Forms.KeyPressEventHandler(this.tbOffset_KeyPress);
         // 
         // gBTimer
         // 

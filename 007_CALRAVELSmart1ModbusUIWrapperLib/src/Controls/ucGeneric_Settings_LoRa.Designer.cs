@@ -119,6 +119,13 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             this.bSetParams.Text = "Set Parameters";
             this.bSetParams.UseVisualStyleBackColor = true;
             this.bSetParams.Click += new System.EventHandler(this.bSetParams_Click_1);
+            this.bSetDevID.Click += new System.EventHandler(this.bSetDevID_Click);
+            this.bSetBudrate.Click += new System.EventHandler(this.bSetBudrate_Click);
+            this.bSetDataBIT.Click += new System.EventHandler(this.bSetDataBIT_Click);
+            this.bSetParity.Click += new System.EventHandler(this.bSetParity_Click);
+            this.bStopBit.Click += new System.EventHandler(this.bStopBit_Click);
+            this.bTerminalResistor.Click += new System.EventHandler(this.bTerminalResistor_Click);
+            this.lToolTip1.MouseHover += new System.EventHandler(this.lToolTip1_MouseHover);
             // 
             // lToolTip1
             // 
