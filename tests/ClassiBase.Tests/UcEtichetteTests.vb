@@ -16,7 +16,10 @@ Public Class UcEtichetteTests
     ''' Answers the control's next file dialog with the given file, as a user typing it and pressing the button.
     ''' </summary>
     Private Shared Sub RispondiDialogo(dlg As FileDialog, file As String)
+        ' The dialog opens in the file's folder: Mono's default folder (the Desktop) may not exist.
+        dlg.InitialDirectory = Path.GetDirectoryName(file)
         Dim t As New Timer With {.Interval = 200}
+
         AddHandler t.Tick, Sub()
                                Dim fdType As Type = GetType(FileDialog)
                                Dim combo = CType(fdType.GetField("fileNameComboBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dlg), ComboBox)
