@@ -13,7 +13,7 @@ Public Class AttivazioneTests
     Public Sub Dispose() Implements IDisposable.Dispose
         For Each radice As String In {"Software\Ralravik", "Software\Wow6432Node\Ralravik"}
             Dim k As RegistryKey = Registry.LocalMachine.OpenSubKey(radice, True)
-            If k IsNot Nothing AndAlso k.GetSubKeyNames().Contains(mSoftwareKey) Then k.DeleteSubKeyTree(mSoftwareKey)
+            If k IsNot Nothing AndAlso k.GetSubKeyNames().Contains(mSoftwareKey, StringComparer.OrdinalIgnoreCase) Then k.DeleteSubKeyTree(mSoftwareKey)
         Next
     End Sub
 

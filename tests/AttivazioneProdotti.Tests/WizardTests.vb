@@ -53,7 +53,7 @@ Public Class WizardTests
     Public Sub Dispose() Implements IDisposable.Dispose
         For Each radice As String In {"Software\Ralravik", "Software\Wow6432Node\Ralravik"}
             Dim k As RegistryKey = Registry.LocalMachine.OpenSubKey(radice, True)
-            If k IsNot Nothing AndAlso k.GetSubKeyNames().Contains(mSoftwareKey) Then k.DeleteSubKeyTree(mSoftwareKey)
+            If k IsNot Nothing AndAlso k.GetSubKeyNames().Contains(mSoftwareKey, StringComparer.OrdinalIgnoreCase) Then k.DeleteSubKeyTree(mSoftwareKey)
         Next
         If mProductIdAggiunto Then Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows NT\CurrentVersion", True).DeleteValue("ProductID")
     End Sub

@@ -55,6 +55,12 @@ Public Class StartTests
 
     <Fact>
     Public Sub Open_Smart1HTTP_AddsTheAddressChosenInItsDialogs()
+        ' The data source the Smart1 HTTP code reads from the registry: a closed port on this machine.
+        Dim keyPath = If(IntPtr.Size = 8, "Software\Wow6432Node\Ralravik\Telecontrollo", "Software\Ralravik\Telecontrollo")
+        Dim key = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(keyPath)
+        Dim oldDataSource = key.GetValue("Data Source")
+        key.SetValue("Data Source", "127.0.0.1,1")
+        Dim shown As String = Nothing
         Dim f = NewWindow("SMART1_HTTP", "TCPIP_PORT")
         Try
             ' A device as the Smart1 HTTP scan reports it: gateway;;device, on the data source asked.
@@ -67,26 +73,36 @@ Public Class StartTests
             va.NetConfigWOSFA = nc
             va.DeviceModelWOSFA = "DM_SM1H_GENERIC_SMART1_HTTP_DEVICE"
             va.DeviceAddress = "GW1;;DEV7"
-            ' The dialogs are modal: a timer answers them (with no database the variable is typed).
+            ' The dialogs are modal: a timer answers them (with no database the variable is typed). The
+            ' clicks are posted, so that a box they open is shown after the tick has returned.
             Dim answer As New Timer With {.Interval = 200}
             AddHandler answer.Tick, Sub()
                                         Dim d = Application.OpenForms.Cast(Of Form)().LastOrDefault()
+                                        ' After an unexpected box the dialogs are closed unanswered.
+                                        If shown IsNot Nothing AndAlso d IsNot f Then d.Close() : Return
                                         Select Case d.GetType().Name
                                             Case "fDeviceAddressConfig"
-                                                CObj(d).Button1.PerformClick()
+                                                d.BeginInvoke(New Action(Sub() CObj(d).Button1.PerformClick()))
                                             Case "fVarAddressConfig"
                                                 d.Controls.Find("cbVars", True)(0).Text = "temp"
-                                                CObj(d).OK_Button.PerformClick()
+                                                d.BeginInvoke(New Action(Sub() CObj(d).OK_Button.PerformClick()))
+                                            Case "MessageBoxForm"
+                                                ' An unexpected message box: noted and closed, the test fails with its text.
+                                                shown = CStr(d.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(d))
+                                                d.Close()
                                         End Select
                                     End Sub
             answer.Start()
             Dim device = f.OpenDevice(New CALRAVEL.NetScanLibrary.ScanResults(va, 1, 1000))
             answer.Stop()
+            Assert.True(shown Is Nothing, shown)
             Assert.True(device IsNot Nothing, f.txtInfo.Text)
             Assert.Equal("GW1;;DEV7", device.Address)
             Assert.Contains(device.Vars.Cast(Of CALRAVEL.Vars.Var)(), Function(v) v.Address.ID = "temp" AndAlso v.Address.NetConfig.Port.Address = "GW1;;DEV7;;127.0.0.1")
         Finally
             f.Close()
+            If oldDataSource Is Nothing Then key.DeleteValue("Data Source", False) Else key.SetValue("Data Source", oldDataSource)
+            key.Close()
         End Try
     End Sub
 
