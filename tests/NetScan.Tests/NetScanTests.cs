@@ -91,11 +91,12 @@ namespace NetScan.Tests
         }
 
         [Fact]
-        public void PD1000ScanListsTheModels()
+        public void PD1000ScanListsTheModelsBehindAddressesThatDoNotAnswer()
         {
-            using (var form = Open(new fPD1000NetScan(), "11", "12"))
+            using (var form = Open(new fPD1000NetScan(), "9", "13"))
             {
                 Assert.Equal(new[] { "1000/11", "1000/12" }, Scan(form));
+                Assert.Contains("Device 9 not found", Field<TextBox>(form, "txtInfo").Text);
                 form.Close();
             }
         }

@@ -224,6 +224,8 @@ namespace NetScan
                         if (_unloading || args.Command.Cancel.WaitOne(0, false))
                             break;
                         slaveAddress = (byte)i;
+                        try
+                        {
                         master.ReadHoldingRegisters(slaveAddress, startRegister, numberOfPoints);
                         ushort[] holding_register = master.ReadHoldingRegisters(slaveAddress, startRegister, numberOfPoints);
                         for (int x = 0; x < holding_register.GetUpperBound(0) - 1; x++)
@@ -239,6 +241,11 @@ namespace NetScan
                         item.SubItems.Add(i.ToString());
                         this.lvDevices.Items.Add(item);
                         Console.WriteLine("OK device: " + i + " " + holding_register[0].ToString());
+                        }
+                        catch
+                        {
+                            SetInfoText(System.DateTime.Now.ToString() + string.Format(" Device {0} not found...", slaveAddress));
+                        }
                         // The progress range is the scanned address range. For example, 1 to 255,
                         // with i as the current position.
                         args.Command.Progress(new ZabutLegacy.Calcara.TaskProgressEventArgs("progress", i, from, to1));
