@@ -62,7 +62,10 @@ Public Class ucEtichette
             End If
             i += 1
         Next
-        If posselezionata > -1 Then dgwEtichette.Rows(posselezionata).Selected = True
+        If posselezionata > -1 Then
+            dgwEtichette.ClearSelection()
+            dgwEtichette.Rows(posselezionata).Selected = True
+        End If
     End Sub
     ''' <summary>
     ''' Returns 0 when no row is selected.

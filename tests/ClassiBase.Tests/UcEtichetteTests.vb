@@ -49,6 +49,35 @@ Public Class UcEtichetteTests
     End Sub
 
     <Fact>
+    Public Sub Modifica_SecondLabel_ThenElimina_RemovesTheEditedOne()
+        Dim lista As cListaLabel = PostgresLabels.NuovaLista()
+        lista.Inserisci(EtichetteTests.Lab(1, "Basso", OP.OL_UGUALE, 5), True)
+        lista.Inserisci(EtichetteTests.Lab(2, "Alto", OP.OL_MAGGIORE_UGUALE, 10, OP.OL_MINORE, 20), True)
+        Using f As New Form
+            Dim uc As New ucEtichette With {.ListaEtichette = lista, .Dock = DockStyle.Fill}
+            f.Controls.Add(uc)
+            f.Show()
+            uc.RefreshGrid()
+            Dim griglia As DataGridView = CType(uc.Controls.Find("dgwEtichette", True)(0), DataGridView)
+            griglia.CurrentCell = griglia.Rows(1).Cells(0)
+            ' The edit dialog is answered as a user renaming the label and pressing OK.
+            Dim t As New Timer With {.Interval = 200}
+            AddHandler t.Tick, Sub()
+                                   Dim dlg As fNuovaEtichetta = Application.OpenForms.OfType(Of fNuovaEtichetta)().FirstOrDefault()
+                                   If dlg Is Nothing OrElse Not dlg.Visible Then Exit Sub
+                                   t.Stop()
+                                   dlg.Controls.Find("tbNome", True)(0).Text = "Altissimo"
+                                   CType(dlg.Controls.Find("OK_Button", True)(0), Button).PerformClick()
+                               End Sub
+            t.Start()
+            Clicca(uc, "bModifica_Click")
+            Assert.Equal("Altissimo", lista.Tipi(2).Nome)
+            Clicca(uc, "bElimina_Click")
+            Assert.Equal({"Basso"}, lista.Tipi.Values.Select(Function(l) l.Nome).ToArray())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Csv_ExportThenImport_SameLabels_SavedOverStoredOnes()
         Dim lista As cListaLabel = PostgresLabels.NuovaLista()
         lista.Inserisci(EtichetteTests.Lab(1, "Basso", OP.OL_MINORE, 10.5), True)
