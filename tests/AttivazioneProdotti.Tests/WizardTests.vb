@@ -92,7 +92,7 @@ Public Class WizardTests
 
     <Fact>
     Public Sub Telefono_WrongKeyRejected_DialogAgain()
-        ' The machine password comes from Windows' ProductID; this machine gets one if it has none.
+        ' The machine password comes from Windows' ProductID; this machine gets the README's made-up one if it has none.
         Dim cv As RegistryKey = Registry.LocalMachine.CreateSubKey("Software\Microsoft\Windows NT\CurrentVersion")
         If cv.GetValue("ProductID") Is Nothing Then
             cv.SetValue("ProductID", "00000-TEST-00000-AAAAA")
