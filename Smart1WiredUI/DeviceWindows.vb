@@ -1,90 +1,105 @@
 ' The Smart1 Wired device windows, one per form name the devices ask for: each is the base
-' window that reads model, address, firmware and serial number and holds the manufacturer panel.
+' window below, which reads model, address, firmware and serial number and holds the manufacturer
+' panel.
+
+''' <summary>
+''' The base of the Smart1 Wired windows: shows the model and address the device reports, as the
+''' Smart1 TCP windows do once the model is read.
+''' </summary>
+Public Class DeviceWindowSM1W
+    Inherits CALRAVEL.Nodes.Devices.DeviceWindowPlus
+
+    Protected Overrides Sub LoadAfterModelDetecting()
+        MyBase.LoadAfterModelDetecting()
+        lModel.Text = _model
+        lAddress.Text = _addressDriver
+    End Sub
+End Class
 
 Public Class fSM1WC116
-    Inherits CALRAVEL.Nodes.Devices.DeviceWindowPlus
+    Inherits DeviceWindowSM1W
 End Class
 
 Public Class fSM1WC118
-    Inherits CALRAVEL.Nodes.Devices.DeviceWindowPlus
+    Inherits DeviceWindowSM1W
 End Class
 
 Public Class fSM1WC202DIG
-    Inherits CALRAVEL.Nodes.Devices.DeviceWindowPlus
+    Inherits DeviceWindowSM1W
 End Class
 
 Public Class fSM1WC202DP_2
-    Inherits CALRAVEL.Nodes.Devices.DeviceWindowPlus
+    Inherits DeviceWindowSM1W
 End Class
 
 Public Class fSM1WC202W
-    Inherits CALRAVEL.Nodes.Devices.DeviceWindowPlus
+    Inherits DeviceWindowSM1W
 End Class
 
 Public Class fSM1WC306
-    Inherits CALRAVEL.Nodes.Devices.DeviceWindowPlus
+    Inherits DeviceWindowSM1W
 End Class
 
 Public Class fSM1WC309
-    Inherits CALRAVEL.Nodes.Devices.DeviceWindowPlus
+    Inherits DeviceWindowSM1W
 End Class
 
 Public Class fSM1WC309_P
-    Inherits CALRAVEL.Nodes.Devices.DeviceWindowPlus
+    Inherits DeviceWindowSM1W
 End Class
 
 Public Class fSM1WC312_2
-    Inherits CALRAVEL.Nodes.Devices.DeviceWindowPlus
+    Inherits DeviceWindowSM1W
 End Class
 
 Public Class fSM1WC825
-    Inherits CALRAVEL.Nodes.Devices.DeviceWindowPlus
+    Inherits DeviceWindowSM1W
 End Class
 
 Public Class fSM1WCLF485
-    Inherits CALRAVEL.Nodes.Devices.DeviceWindowPlus
+    Inherits DeviceWindowSM1W
 End Class
 
 Public Class fSM1WCRF
-    Inherits CALRAVEL.Nodes.Devices.DeviceWindowPlus
+    Inherits DeviceWindowSM1W
 End Class
 
 Public Class fSM1WD9020
-    Inherits CALRAVEL.Nodes.Devices.DeviceWindowPlus
+    Inherits DeviceWindowSM1W
 End Class
 
 Public Class fSM1WD9040
-    Inherits CALRAVEL.Nodes.Devices.DeviceWindowPlus
+    Inherits DeviceWindowSM1W
 End Class
 
 Public Class fSM1WD9050
-    Inherits CALRAVEL.Nodes.Devices.DeviceWindowPlus
+    Inherits DeviceWindowSM1W
 End Class
 
 Public Class fSM1WEASYLINK
-    Inherits CALRAVEL.Nodes.Devices.DeviceWindowPlus
+    Inherits DeviceWindowSM1W
 End Class
 
 Public Class fSM1WMeteo
-    Inherits CALRAVEL.Nodes.Devices.DeviceWindowPlus
+    Inherits DeviceWindowSM1W
 End Class
 
 Public Class fSM1WPT100DL
-    Inherits CALRAVEL.Nodes.Devices.DeviceWindowPlus
+    Inherits DeviceWindowSM1W
 End Class
 
 Public Class fSM1WURT232
-    Inherits CALRAVEL.Nodes.Devices.DeviceWindowPlus
+    Inherits DeviceWindowSM1W
 End Class
 
 Public Class fSM1WURT485
-    Inherits CALRAVEL.Nodes.Devices.DeviceWindowPlus
+    Inherits DeviceWindowSM1W
 End Class
 
 Public Class fSM1WUnknown
-    Inherits CALRAVEL.Nodes.Devices.DeviceWindowPlus
+    Inherits DeviceWindowSM1W
 End Class
 
 Public Class fSM1WWD
-    Inherits CALRAVEL.Nodes.Devices.DeviceWindowPlus
+    Inherits DeviceWindowSM1W
 End Class

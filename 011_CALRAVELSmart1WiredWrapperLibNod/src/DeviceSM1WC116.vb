@@ -481,6 +481,10 @@ Public Class DeviceSM1WC116
     ''' <param name="Name">public member's name</param>
     ''' <remarks></remarks>
     Public Overrides Function GetLogVar(ByVal Name As String) As Object
+        Select Case Name
+            Case "DeviceModel" : Return "SM1WC116"
+            Case "AddressDriver" : Return MyBase.Address
+        End Select
         Return Nothing
     End Function
 

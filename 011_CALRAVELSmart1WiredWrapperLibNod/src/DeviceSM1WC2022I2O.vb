@@ -531,7 +531,9 @@ Public Class DeviceSM1WC2022I2O
             TheVarAddress.VarConfig = theVarConfig
 
             var2add = VARS_SM1W.VAR_SERIAL_NUMBER : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = 1
-            _vars.Add(Me, TheVarAddress).ProtocolConfig.GetValuesFrom(prtcsc)
+            Dim serialVar As Var = _vars.Add(Me, TheVarAddress)
+            serialVar.ProtocolConfig.GetValuesFrom(prtcsc)
+            DirectCast(serialVar, CALRAVEL.Vars.Internal.iVarToDriver).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VB_POLLED)
             var2add = VARS_SM1W.VAR_FIRMWARE_VERSION : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = 2
             _vars.Add(Me, TheVarAddress).ProtocolConfig.GetValuesFrom(prtcsc)
             var2add = VARS_SM1W.VAR_INPUTBYTE : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = 4
@@ -541,8 +543,8 @@ Public Class DeviceSM1WC2022I2O
             var2add = VARS_SM1W.VAR_INPUTBIT_2 : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = 6
             _vars.Add(Me, TheVarAddress).ProtocolConfig.GetValuesFrom(prtcsc)
 
-            ' Relays, output parameters and address are marked polled; serial, firmware and inputs
-            ' keep the default behaviour.
+            ' Relays, output parameters and address are marked polled, as the serial number above;
+            ' firmware and inputs keep the default behaviour.
             var2add = VARS_SM1W.VAR_RELE_1 : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = 23
             Dim rele1Var As Var = _vars.Add(Me, TheVarAddress)
             rele1Var.ProtocolConfig.GetValuesFrom(prtcsc)

@@ -463,7 +463,9 @@ Public Class DeviceSM1WC2024O
                 'A
                 TheVarAddress.ID = VARS_SM1W.VAR_SERIAL_NUMBER.ToString
                 TheVarAddress.EnumID = CInt(VARS_SM1W.VAR_SERIAL_NUMBER)
-                MyBase._vars.Add(Me, TheVarAddress).ProtocolConfig.GetValuesFrom(DefaultProtocolConfig)
+                Dim A As Var = MyBase._vars.Add(Me, TheVarAddress)
+                A.ProtocolConfig.GetValuesFrom(DefaultProtocolConfig)
+                CType(A, CALRAVEL.Vars.Internal.iVarToDriver).SetVarValueBehaviour(CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.CHANGE_REASON)
 
                 'B
                 TheVarAddress.ID = VARS_SM1W.VAR_FIRMWARE_VERSION.ToString
@@ -476,8 +478,8 @@ Public Class DeviceSM1WC2024O
                 Dim C As Var = MyBase._vars.Add(Me, TheVarAddress)
                 C.ProtocolConfig.GetValuesFrom(DefaultProtocolConfig)
 
-                ' Relays, output parameters and address use CHANGE_REASON behaviour; serial
-                ' number and firmware keep the default.
+                ' Serial number, relays, output parameters and address use CHANGE_REASON
+                ' behaviour; firmware keeps the default.
                 CType(C, CALRAVEL.Vars.Internal.iVarToDriver).SetVarValueBehaviour(CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.CHANGE_REASON)
 
                 'D

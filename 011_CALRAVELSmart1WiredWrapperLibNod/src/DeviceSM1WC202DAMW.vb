@@ -26,6 +26,7 @@ Public Class DeviceSM1WC202DAMW
     Public Overrides Function GetLogVar(Name As String) As Object
         Select Case Name
             Case "DeviceModel" : Return "SM1WC202DAMW"
+            Case "AddressDriver" : Return MyBase.Address
             Case Else : Return Nothing
         End Select
     End Function

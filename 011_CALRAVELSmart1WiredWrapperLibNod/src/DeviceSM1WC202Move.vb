@@ -498,7 +498,9 @@ Public Class DeviceSM1WC202Move
             ' before ID and EnumID are overwritten for the next one.
             TheVarAddress.ID = VARS_SM1W.VAR_SERIAL_NUMBER.ToString
             TheVarAddress.EnumID = VARS_SM1W.VAR_SERIAL_NUMBER
-            _vars.Add(Me, TheVarAddress).ProtocolConfig.GetValuesFrom(proCfgSh)
+            Dim varSerial As CALRAVEL.Vars.Var = _vars.Add(Me, TheVarAddress)
+            varSerial.ProtocolConfig.GetValuesFrom(proCfgSh)
+            CType(varSerial, CALRAVEL.Vars.Internal.iVarToDriver).SetVarValueBehaviour(CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.SET_VAR_VALUE_AFTER_NET_REQUEST)
 
             TheVarAddress.ID = VARS_SM1W.VAR_FIRMWARE_VERSION.ToString
             TheVarAddress.EnumID = VARS_SM1W.VAR_FIRMWARE_VERSION
@@ -520,9 +522,8 @@ Public Class DeviceSM1WC202Move
             TheVarAddress.EnumID = VARS_SM1W.VAR_RELE_1
             Dim varRele1 As CALRAVEL.Vars.Var = _vars.Add(Me, TheVarAddress)
             varRele1.ProtocolConfig.GetValuesFrom(proCfgSh)
-            ' Relays, output parameters, address, alarms and sensor type get
-            ' SET_VAR_VALUE_AFTER_NET_REQUEST. Serial number, firmware and inputs keep the
-            ' default behaviour.
+            ' Serial number, relays, output parameters, address, alarms and sensor type get
+            ' SET_VAR_VALUE_AFTER_NET_REQUEST. Firmware and inputs keep the default behaviour.
             CType(varRele1, CALRAVEL.Vars.Internal.iVarToDriver).SetVarValueBehaviour(CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.SET_VAR_VALUE_AFTER_NET_REQUEST)
 
             TheVarAddress.ID = VARS_SM1W.VAR_RELE_2.ToString

@@ -709,6 +709,11 @@ Public Class DeviceSM1WC306
         End Get
     End Property
 
+    Public Overrides Function GetLogVar(ByVal Name As String) As Object
+        If Name = "DeviceModel" Then Return "SM1WC306"
+        Return MyBase.GetLogVar(Name)
+    End Function
+
 
 #End Region
 

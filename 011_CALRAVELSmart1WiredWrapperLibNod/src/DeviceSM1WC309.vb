@@ -1072,6 +1072,10 @@ Public Class DeviceSM1WC309
 
         If Name = "FileName" Then
             _res = mFileName
+        ElseIf Name = "DeviceModel" Then
+            _res = "SM1WC309"
+        ElseIf Name = "AddressDriver" Then
+            _res = MyBase.Address
         End If
 
         Return _res

@@ -236,8 +236,12 @@ Public Class DeviceSM1WC309_P
 
     Protected Overrides Function WriteVar(ByVal var As Var, ByVal args As System.Collections.ArrayList) As TaskAsyncResult
 
-        ' This returns Nothing for every variable, so no write task is queued through this
-        ' method.
+        ' The serial number and the clock, which NetRequest writes, are queued at high priority;
+        ' any other variable returns Nothing.
+        Select Case CType(var.Address.EnumID, VARS_SM1W)
+            Case VARS_SM1W.VAR_SERIAL_NUMBER, VARS_SM1W.VAR_DL_TIME
+                Return TaskAdd(New TaskSM1W(TASK_ACTION.TA_WRITE, _parent.Parent.Driver, Me, var, args), TASK_PRIORITY.TP_1_HIGH)
+        End Select
         Return Nothing
 
     End Function
@@ -1004,6 +1008,11 @@ Risprova:
     End Function
 
     Public Overrides Function ExecuteVarWrite(ByVal VarName As String, ByVal Value As Object) As TaskAsyncResult
+        Dim Q As Var = Me.Vars.ItemFromID(VarName)
+        Select Case CType(Q.Address.EnumID, VARS_SM1W)
+            Case VARS_SM1W.VAR_SERIAL_NUMBER, VARS_SM1W.VAR_DL_TIME
+                Return Q.Write(New ArrayList({Value}))
+        End Select
         Return Nothing
     End Function
 

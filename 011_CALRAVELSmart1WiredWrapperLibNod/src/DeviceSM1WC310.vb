@@ -482,6 +482,8 @@ Public Class DeviceSM1WC310
                 Return SerialNumber
             Case "DeviceModel"
                 Return "SM1WC310"
+            Case "AddressDriver"
+                Return MyBase.Address
             Case "Temperature"
                 ' In a single-channel download VAR_LASTSAMPLEL1 holds that one channel, so
                 ' "Temperature" returns it.

@@ -415,6 +415,7 @@ Public Class DeviceSM1WCLF485
     Public Overrides Function GetLogVar(ByVal Name As String) As Object
         Select Case Name
             Case "DeviceModel" : Return "SM1WCLF485"
+            Case "AddressDriver" : Return MyBase.Address
             Case Else : Return Nothing
         End Select
     End Function

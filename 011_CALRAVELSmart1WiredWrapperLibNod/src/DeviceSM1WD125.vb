@@ -651,6 +651,8 @@ Public Class DeviceSM1WD125
         Select Case Name
             Case "DeviceModel"
                 Return "SM1WD125"
+            Case "AddressDriver"
+                Return MyBase.Address
             Case "FileName"
                 ' The file name decides where ReadDataloggerTemp puts blocks: an empty name
                 ' sends them to the channel vars, any other name to that file.

@@ -372,6 +372,12 @@ Partial Public Class DeviceSM1WD9020
         End Try
     End Sub
     Public Overrides Function GetLogVar(ByVal Name As String) As Object
+        Select Case Name
+            Case "DeviceModel"
+                Return "SM1WD9020"
+            Case "AddressDriver"
+                Return MyBase.Address
+        End Select
         'No changes, no datalogger is used into DeviceSM1WD9020 class
         Return Nothing
     End Function
@@ -382,7 +388,7 @@ Partial Public Class DeviceSM1WD9020
 
     Public Overrides Function GetVarProp(ByVal VarName As String, ByVal PropName As String) As Object
 
-        Dim TheVar As Var = Vars.Item(VarName)
+        Dim TheVar As Var = Vars.ItemFromID(VarName)
 
         Try
 
@@ -416,7 +422,7 @@ Partial Public Class DeviceSM1WD9020
 
     End Sub
     Public Overrides Function ExecuteVarRead(ByVal VarName As String) As ZabutLegacy.Calcara.TaskAsyncResult
-        Dim TheVar As Var = Vars.Item(VarName)
+        Dim TheVar As Var = Vars.ItemFromID(VarName)
         Select Case CType(TheVar.Address.EnumID, VARS_SM1W)
             ' Only these vars can be read from here. Any other var returns Nothing, and no
             ' task is queued.
@@ -432,7 +438,7 @@ Partial Public Class DeviceSM1WD9020
 
     End Function
     Public Overrides Function ExecuteVarWrite(ByVal VarName As String, ByVal Value As Object) As ZabutLegacy.Calcara.TaskAsyncResult
-        Dim TheVar As Var = Vars.Item(VarName)
+        Dim TheVar As Var = Vars.ItemFromID(VarName)
 
         Select Case CType(TheVar.Address.EnumID, VARS_SM1W)
             ' Only these three vars can be written from here. Any other var returns Nothing.

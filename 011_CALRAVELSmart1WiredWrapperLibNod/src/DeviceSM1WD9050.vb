@@ -626,6 +626,12 @@ EndSelect:
 
 #Region "Service & Protected Settings properties"
     Public Overrides Function GetLogVar(ByVal Name As String) As Object
+        Select Case Name
+            Case "DeviceModel"
+                Return "SM1WD9050"
+            Case "AddressDriver"
+                Return MyBase.Address
+        End Select
         Return Nothing
     End Function
 

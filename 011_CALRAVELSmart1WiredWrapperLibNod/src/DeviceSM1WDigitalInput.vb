@@ -556,6 +556,12 @@ Public Class DeviceSM1WUnknown
     End Property
 
     Public Overrides Function GetLogVar(ByVal Name As String) As Object
+        Select Case Name
+            Case "DeviceModel"
+                Return "SM1WUnknown"
+            Case "AddressDriver"
+                Return MyBase.Address
+        End Select
         Return Nothing
     End Function
 
@@ -572,7 +578,7 @@ Public Class DeviceSM1WUnknown
     End Sub
 
     Public Overrides Function ExecuteVarRead(ByVal VarName As String) As TaskAsyncResult
-        Return Nothing
+        Return Vars.ItemFromID(VarName).Read(New ArrayList)
     End Function
 
     Public Overrides Function ExecuteVarWrite(ByVal VarName As String, ByVal Value As Object) As TaskAsyncResult

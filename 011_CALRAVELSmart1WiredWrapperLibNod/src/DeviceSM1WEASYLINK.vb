@@ -2348,6 +2348,8 @@ Public Class DeviceSM1WEASYLINK
                 Return mFromFile
             Case "DeviceModel"
                 Return "SM1WEASYLINK"
+            Case "AddressDriver"
+                Return MyBase.Address
             Case "VersionOld"
                 Return VersionOld
             Case "AutomaticMission"

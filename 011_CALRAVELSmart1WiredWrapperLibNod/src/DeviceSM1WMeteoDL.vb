@@ -854,6 +854,12 @@ Public Class DeviceSM1WMeteoDL
 #End Region
 
     Public Overrides Function GetLogVar(ByVal Name As String) As Object
+        Select Case Name
+            Case "DeviceModel"
+                Return "SM1WMeteoDL"
+            Case "AddressDriver"
+                Return MyBase.Address
+        End Select
         Return Nothing
     End Function
 

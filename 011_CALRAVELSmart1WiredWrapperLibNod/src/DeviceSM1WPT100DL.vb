@@ -501,6 +501,12 @@ Public Class DeviceSM1WPT100DL
 #Region "PoskupSimManager"
 
     Public Overrides Function GetLogVar(ByVal Name As String) As Object
+        Select Case Name
+            Case "DeviceModel"
+                Return "SM1WPT100DL"
+            Case "AddressDriver"
+                Return MyBase.Address
+        End Select
         Return Nothing
     End Function
 

@@ -582,6 +582,12 @@ Public Class DeviceSM1WURT232
   End Property
 
   Public Overrides Function GetLogVar(ByVal Name As String) As Object
+    Select Case Name
+      Case "DeviceModel"
+        Return "SM1WURT232"
+      Case "AddressDriver"
+        Return MyBase.Address
+    End Select
     Return Nothing
   End Function
   Public Overrides Sub SetLogVar(ByVal Name As String, ByVal Value As Object)

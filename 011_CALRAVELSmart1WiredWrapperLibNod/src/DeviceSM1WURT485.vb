@@ -897,12 +897,14 @@ qua:
 
 
     ''' <summary>
-    ''' Only "DeviceModel" is known, and any other name returns Nothing.
+    ''' Only "DeviceModel" and "AddressDriver" are known, and any other name returns Nothing.
     ''' </summary>
     Public Overrides Function GetLogVar(ByVal Name As String) As Object
         Select Case Name
             Case "DeviceModel"
                 Return "SM1WURT485"
+            Case "AddressDriver"
+                Return MyBase.Address
             Case Else
                 Return Nothing
         End Select

@@ -36,12 +36,11 @@ Public Class DeviceSM1WWD
 	End Sub
 
 	''' <summary>
-	''' Only these four ids are queued for writing; any other id, serial number included, throws
-	''' before a task is created.
+	''' Only these five ids are queued for writing; any other id throws before a task is created.
 	''' </summary>
 	Protected Overrides Function WriteVar(ByVal var As CALRAVEL.Vars.Var, args As ArrayList) As TaskAsyncResult
 		Select Case CType(var.Address.EnumId, VARS_SM1W)
-			Case VARS_SM1W.VAR_DL_TIME, VARS_SM1W.VAR_DL_TRIGGERTIME, VARS_SM1W.VAR_ADDRESS, VARS_SM1W.VAR_AVVIO
+			Case VARS_SM1W.VAR_SERIAL_NUMBER, VARS_SM1W.VAR_DL_TIME, VARS_SM1W.VAR_DL_TRIGGERTIME, VARS_SM1W.VAR_ADDRESS, VARS_SM1W.VAR_AVVIO
 
 				'coda standard
 				Dim newTask As New WrapperLib.Tasks.TaskSM1W(TASK_ACTION.actionWRITE, _parent.Parent.Driver, Me, var, args)
@@ -222,13 +221,15 @@ Public Class DeviceSM1WWD
 #Region " Log vars "
 
 	''' <summary>
-	''' Only "DeviceModel" is answered, by exact case-sensitive match; every other name gives
-	''' Nothing.
+	''' Only "DeviceModel" and "AddressDriver" are answered, by exact case-sensitive match; every
+	''' other name gives Nothing.
 	''' </summary>
 	Public Overrides Function GetLogVar(ByVal Name As String) As Object
 		Select Case Name
 			Case "DeviceModel"
 				Return "SM1WWD"
+			Case "AddressDriver"
+				Return MyBase.Address
 		End Select
 		Return Nothing
 	End Function

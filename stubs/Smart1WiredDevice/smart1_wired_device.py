@@ -13,7 +13,9 @@ driver's ReadCommands/WriteCommands tables pair them, else the code below it) an
 The relay board keeps one state byte: 0100 (state, monostable, relay number, time) sets or
 clears the relay's bit, 0101 returns the byte. The datalogger memory answers 0A04 (with a 3-byte
 address/length payload: that slice; without: the first stored record) and 0A0D (the next record),
-then 201 when no record is left; 0A06 erases it and answers 255 (content not valid). Frames for an address not configured get no answer, as on a shared line.
+then 201 when no record is left; a clock write (0A01) right after that 201 is answered with 202
+(clock synchronised), the status the datalogger drivers read after they set the clock at the end
+of a download; 0A06 erases it and answers 255 (content not valid). Frames for an address not configured get no answer, as on a shared line.
 
   python3 smart1_wired_device.py --port 0 --device 5:C825:SN00000005:1.02 [--reg 5:0200:<hex>]
         [--record 7:<hex>]... [--eeprom 7:<hex>]
@@ -32,6 +34,7 @@ PAIRS = {
 }
 MODEL, FIRMWARE, SERIAL = 0x0001, 0x0006, 0x0007
 DL_READ, DL_NEXT, DL_ERASE, DL_END, DL_INVALID = 0x0A04, 0x0A0D, 0x0A06, 201, 255
+DL_CLOCK_WRITE, DL_SYNCHRONISED = 0x0A01, 202
 RELAY_WRITE, RELAY_READ = 0x0100, 0x0101
 
 
@@ -48,6 +51,7 @@ class Device:
         self.records = []
         self.next_record = 0
         self.eeprom = b""
+        self.ended = False
 
 
 class Bus:
@@ -61,6 +65,10 @@ class Bus:
         if dev is None:
             return None
         with self.lock:
+            ended, dev.ended = dev.ended, False
+            if code == DL_CLOCK_WRITE and data and ended:
+                dev.regs[code - 1] = dev.regs[code] = bytes(data)
+                return True, bytes([DL_SYNCHRONISED])
             if code == DL_READ and len(data) == 3:
                 start = data[0] + data[1] * 256
                 return True, dev.eeprom[start:start + data[2]]
@@ -68,6 +76,7 @@ class Bus:
                 dev.next_record = 0 if code == DL_READ else dev.next_record + 1
                 if dev.next_record < len(dev.records):
                     return True, dev.records[dev.next_record]
+                dev.ended = True
                 return True, bytes([DL_END])
             if code == DL_ERASE:
                 dev.records, dev.eeprom = [], b""

@@ -133,6 +133,34 @@ Public Class DeviceJobsTests
     End Sub
 
     <Fact>
+    Public Sub D9050DataloggerDownloadEndsWithTheRecordsInTheirChannels()
+        Dim start = Date.Now.Date.AddHours(9)
+        ' day, month, hour, minute, second, minutes between samples, channel, data bytes; two floats
+        Dim header = Function(channel As Byte) New Byte() {CByte(start.Day), CByte(start.Month), 9, 0, 0, 15, channel, 8}
+        Using dev As New DeviceStandIn("--device 10:D9050:SN00000010:1.00",
+                                       "--record 10:" & Hex(header(1), PicFloat(20.5F), PicFloat(21.25F)),
+                                       "--record 10:" & Hex(header(2), PicFloat(55.0F), PicFloat(56.5F))), nodes As New Nodes
+            Dim ch1 = nodes.Add(dev.Address(10, "DM_D9050", "VAR_DL_CHANNEL1"))
+            Dim ch2 = ch1.Parent.Vars.ItemFromID(VARS_SM1W.VAR_DL_CHANNEL2)
+            nodes.Online = True
+            ' the first request only publishes the channels; a read queued before the node is done
+            ' with the previous one takes its result, so reads repeat until the download has run
+            Dim until = Date.Now.AddSeconds(20)
+            Do
+                Done(ch1.Read(New ArrayList))
+            Loop Until ch1.Datalogger.Blocks.Read() OrElse Date.Now > until
+            For Each expected In {(ch1, 20.5, 21.25), (ch2, 55.0, 56.5)}
+                Dim block = expected.Item1.Datalogger.Blocks.Dequeue()
+                Dim first = block.Dequeue()
+                Dim second = block.Dequeue()
+                Assert.Equal({expected.Item2, expected.Item3}, {CDbl(first.Value), CDbl(second.Value)})
+                Assert.Equal({start, start.AddMinutes(15)}, {first.Time, second.Time})
+            Next
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub D9050SetupTableIsWrittenAndReadBack()
         Using dev As New DeviceStandIn("--device 11:D9050:SN00000011:1.00"), nodes As New Nodes
             Dim v = nodes.Add(dev.Address(11, "DM_D9050", "VAR_SETUP_PARAMS"))

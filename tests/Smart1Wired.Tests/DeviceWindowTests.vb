@@ -4,8 +4,8 @@ Imports CALRAVEL.Nodes.Devices
 ''' <summary>
 ''' Opening a device as the start program does: the device loads its window from
 ''' CALRAVEL.Smart1.Wired.UI.WrapperLib.dll by form name, and the window reads firmware and serial
-''' number from the device stand-in through the device service; a serial number written through
-''' that service reaches the device.
+''' number from the device stand-in through the device service and shows model and address; a
+''' serial number written through that service reaches the device.
 ''' </summary>
 Public Class DeviceWindowTests
     Private Shared Function Label(form As Form, name As String) As String
@@ -13,35 +13,41 @@ Public Class DeviceWindowTests
     End Function
 
     <Fact>
-    Public Sub TheC825WindowShowsFirmwareAndSerialReadFromTheDevice()
+    Public Sub TheCLF485WindowShowsModelAddressFirmwareAndSerialReadFromTheDevice()
         DeviceStandIn.LetTheCoreFindTheWindows()
-        Using dev As New DeviceStandIn("--device 5:C825:SN00000005:1.02"), nodes As New Nodes
-            Dim v = nodes.Add(dev.Address(5, "DM_C825", "VAR_REALTIME_PARAMS"))
+        Using dev As New DeviceStandIn("--device 5:CLF485:SN00000005:1.02"), nodes As New Nodes
+            Dim v = nodes.Add(dev.Address(5, "DM_CLF485", "VAR_SERIAL_NUMBER"))
             nodes.Online = True
             Dim window = v.Parent.DeviceWindow
             Dim form = CType(window, Form)
-            Assert.Equal("fSM1WC825", form.GetType().Name)
+            Assert.Equal("fSM1WCLF485", form.GetType().Name)
             window.Show()
             Dim until = Date.Now.AddSeconds(30)
             Do While (Label(form, "lFirmwareVersion") <> "1.02" OrElse Label(form, "lSN") <> "SN00000005") AndAlso Date.Now < until
                 Application.DoEvents()
                 Threading.Thread.Sleep(20)
             Loop
+            Assert.Equal("SM1WCLF485", Label(form, "lModel"))
+            Assert.Equal("5", Label(form, "lAddress"))
             Assert.Equal("1.02", Label(form, "lFirmwareVersion"))
             Assert.Equal("SN00000005", Label(form, "lSN"))
-
             window.Close()
+            nodes.Online = False
+        End Using
+    End Sub
 
-            ' the window's serial number write: the device service with the window's address; a
-            ' read the window queued before the write may still answer first, so the read is repeated
+    <Fact>
+    Public Sub TheC309WindowsSerialNumberWriteReachesTheDevice()
+        Using dev As New DeviceStandIn("--device 3:C309:SN00000003:1.00"), nodes As New Nodes
+            Dim v = nodes.Add(dev.Address(3, "DM_C309P", "VAR_SERIAL_NUMBER"))
+            nodes.Online = True
+            ' the window's serial number write: the device service with the window's address
             Dim service = CType(v.Parent, IDeviceService)
             Dim w = service.ExecuteVarWrite("", "VAR_SERIAL_NUMBER", "SN87654321")
+            Assert.NotNull(w)
             Assert.True(w.WaitForComplete(20000) AndAlso w.Success)
-            until = Date.Now.AddSeconds(10)
-            Do
-                Dim r = service.ExecuteVarRead("", "VAR_SERIAL_NUMBER")
-                Assert.True(r.WaitForComplete(20000) AndAlso r.Success)
-            Loop Until CStr(service.Var_GetValue("", "VAR_SERIAL_NUMBER")) = "SN87654321" OrElse Date.Now > until
+            Dim r = service.ExecuteVarRead("", "VAR_SERIAL_NUMBER")
+            Assert.True(r.WaitForComplete(20000) AndAlso r.Success)
             Assert.Equal("SN87654321", CStr(service.Var_GetValue("", "VAR_SERIAL_NUMBER")))
             nodes.Online = False
         End Using
