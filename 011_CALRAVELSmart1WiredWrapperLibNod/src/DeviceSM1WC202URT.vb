@@ -83,7 +83,7 @@ Public Class DeviceSM1WC202URT
 
 		'Carico il Last Reset, se c'è.
 		If _parent IsNot Nothing Then
-			_LastRainReset = _parent.Parent.Settings.GetVal(MyBase.Address, "LastRainReset", Now.ToString("dd/MM/yy HH:mm:ss"))
+			_LastRainReset = Date.ParseExact(CStr(_parent.Parent.Settings.GetVal(MyBase.Address, "LastRainReset", Now.ToString("dd/MM/yy HH:mm:ss"))), "dd/MM/yy HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
 		End If
 
 	End Sub
