@@ -159,6 +159,8 @@ Public Class fMain
             v.ProtocolConfig.Timeouts.Retry = sr.Retry
             v.ProtocolConfig.Timeouts.ReadTimeoutMsecs = sr.Timeout
             _nodes.Online = True
+            ' In demo mode the device's simulated vars are monitored, so the node's simulator generates them.
+            If va.NetConfig.Simulating Then v.Parent.Vars.OfType(Of CALRAVEL.Simulate.Vars.SimVar)().ToList().ForEach(Sub(s) s.VarMon = CALRAVEL.Vars.VAR_MON.VM_CHANGED)
             If v.Parent.DeviceWindow IsNot Nothing Then v.Parent.DeviceWindow.Show()
             Return v.Parent
         Catch ex As Exception

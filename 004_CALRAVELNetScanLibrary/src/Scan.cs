@@ -318,6 +318,7 @@ namespace CALRAVEL.NetScanLibrary
 								netconfig.Idle.Allowed = true;
 								netconfig.Idle.IdleSecs = 5;
 								netconfig.Simulating = ss.TheVarAddress.NetConfig.Simulating;
+								netconfig.SimulatingSettings = ss.TheVarAddress.NetConfig.SimulatingSettings;
 								VarAddress va = new VarAddress();
 								va.NetConfigWOSFA = netconfig;
 
@@ -410,6 +411,7 @@ namespace CALRAVEL.NetScanLibrary
 								netconfig.Idle.Allowed = true;
 								netconfig.Idle.IdleSecs = 5;
 								netconfig.Simulating = ss.TheVarAddress.NetConfig.Simulating;
+								netconfig.SimulatingSettings = ss.TheVarAddress.NetConfig.SimulatingSettings;
 								VarAddress va = new VarAddress();
 
 								va.NetConfigWOSFA = netconfig;
@@ -589,6 +591,7 @@ namespace CALRAVEL.NetScanLibrary
 									}
 
 									netconfig2.Simulating = ss.TheVarAddress.NetConfig.Simulating;
+									netconfig2.SimulatingSettings = ss.TheVarAddress.NetConfig.SimulatingSettings;
 									VarAddress va = new VarAddress();
 									va.NetConfigWOSFA = netconfig2;
 
@@ -689,6 +692,7 @@ namespace CALRAVEL.NetScanLibrary
 								netconfig2.Idle.Allowed = true;
 								netconfig2.Idle.IdleSecs = 5;
 								netconfig2.Simulating = ss.TheVarAddress.NetConfig.Simulating;
+								netconfig2.SimulatingSettings = ss.TheVarAddress.NetConfig.SimulatingSettings;
 								VarAddress va = new VarAddress();
 								va.NetConfigWOSFA = netconfig2;
 
@@ -791,6 +795,7 @@ namespace CALRAVEL.NetScanLibrary
 							netconfig2.Idle.Allowed = true;
 							netconfig2.Idle.IdleSecs = 5;
 							netconfig2.Simulating = ss.TheVarAddress.NetConfig.Simulating;
+							netconfig2.SimulatingSettings = ss.TheVarAddress.NetConfig.SimulatingSettings;
 							VarAddress va = new VarAddress();
 							va.NetConfigWOSFA = netconfig2;
 
@@ -920,6 +925,7 @@ namespace CALRAVEL.NetScanLibrary
 							netconfig2.Idle.Allowed = true;
 							netconfig2.Idle.IdleSecs = 5;
 							netconfig2.Simulating = ss.TheVarAddress.NetConfig.Simulating;
+							netconfig2.SimulatingSettings = ss.TheVarAddress.NetConfig.SimulatingSettings;
 							VarAddress va = new VarAddress();
 							va.NetConfigWOSFA = netconfig2;
 
@@ -1175,6 +1181,7 @@ namespace CALRAVEL.NetScanLibrary
 			netconfig.Idle.IdleSecs = 0;
 			netconfig.Idle.Allowed = false;
 			netconfig.Simulating = ss.TheVarAddress.NetConfig.Simulating;
+			netconfig.SimulatingSettings = ss.TheVarAddress.NetConfig.SimulatingSettings;
 			VarAddress va = new VarAddress();
 			va.NetConfigWOSFA = netconfig;
 
@@ -1264,6 +1271,7 @@ namespace CALRAVEL.NetScanLibrary
 
 
 			netconfig.Simulating = ss.TheVarAddress.NetConfig.Simulating;
+			netconfig.SimulatingSettings = ss.TheVarAddress.NetConfig.SimulatingSettings;
 			VarAddress va = new VarAddress();
 			va.NetConfigWOSFA = netconfig;
 						

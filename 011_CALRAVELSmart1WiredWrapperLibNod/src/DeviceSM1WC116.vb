@@ -750,7 +750,6 @@ Public Class DeviceSM1WC116
               8,
               Parity.None,
               StopBits.One).ToString
-        nc.Port.Type = PORT_TYPE.PT_RS232
 
         TheVarAddress.NetConfig = nc
 

@@ -100,6 +100,8 @@ Public Class DeviceSM1WURT232
 
     Select Case cmd.Action
       Case CALRAVEL.Tasks.TASK_ACTION.READ_ASCII, CALRAVEL.Tasks.TASK_ACTION.READ_BINARY
+        ' When simulating, a read sends nothing and leaves the value the node's simulator gave the var.
+        If cmd.Var.Address.NetConfig.Simulating Then Exit Sub
         Select Case CType(cmd.Var.Address.EnumID, VARS_SM1W)
           Case VARS_SM1W.VAR_FIRMWARE_VERSION
             Dim firmware As String = String.Empty
@@ -126,7 +128,6 @@ Public Class DeviceSM1WURT232
             Dim dew As Single
             Dim out1 As Single
             Dim out2 As Single
-            ' When simulating, no request is sent and all five vars are still published as 0.
             If cmd.Var.Address.NetConfig.Simulating = False Then
               ReadOgniC(cmd, temp, rh, dew, out1, out2)
             End If
@@ -878,7 +879,6 @@ Public Class DeviceSM1WURT232
       ' are written into the caller's NetConfig before it is cloned and are in place before
       ' InitBase runs.
       .Port.Settings = New Castiddana.COMMSettings(2400, 8, IO.Ports.Parity.None, IO.Ports.StopBits.One).ToString()
-      .Port.Type = CALRAVEL.Nodes.Drivers.PORT_TYPE.pSerialPort
       TheVarAddress.NetConfig = addressNetConfig
     End With
     Me.InitBase(TheParent, TheVarAddress)

@@ -131,9 +131,13 @@ Namespace Drivers
         Protected Overrides Sub NetRequest(ByVal args As ZabutLegacy.Calcara.TaskCommandEventArgs)
 
             Dim taskCmd As CALRAVEL.Tasks.TaskCommand
-            ' In simulation the command returns untouched: RtnArgs is not cleared and the error
-            ' fields are not reset.
-            If _config.Simulating Then Return
+            ' In simulation the command returns untouched (RtnArgs is not cleared and the error
+            ' fields are not reset), except the serial read: the simulated button is the one saved
+            ' in the .308 file named by SimulatingSettings, and answers with its serial number.
+            If _config.Simulating Then
+                If args.Command.Args(0) = Devices.VARS_C308.VAR_SERIAL_NUMBER Then args.Command.RtnArgs.Add(CObj(ZabutLegacy.Adranon.BinSerializeEx.BytesToObject(IO.File.ReadAllBytes(_config.SimulatingSettings))).SerialNumber)
+                Return
+            End If
 
             taskCmd = args.Command
             ' Args.Item(0) holds the var id; the remaining Args positions depend on the action and

@@ -117,13 +117,13 @@ Namespace Simulate
 
 #Region "Synchronized"
         ''' <summary>
-        ''' One pass per loop iteration, regenerating only variables monitored as VM_CHANGED. Every
-        ''' entry in _parent.Vars must be a SimVar, or the For Each cast throws.
+        ''' One pass per loop iteration, regenerating only simulated variables monitored as
+        ''' VM_CHANGED; a plain Var of the node has no generator and is left to its device.
         ''' </summary>
         Protected Overridable Sub Simulate(CancelThread As Threading.ManualResetEvent)
-            For Each v As CALRAVEL.Simulate.Vars.SimVar In _parent.Vars
-                If v.VarMon = CALRAVEL.Vars.VAR_MON.VM_CHANGED Then
-                    v.SimGenerate()
+            For Each v As CALRAVEL.Vars.Var In _parent.Vars
+                If v.VarMon = CALRAVEL.Vars.VAR_MON.VM_CHANGED AndAlso TypeOf v Is CALRAVEL.Simulate.Vars.SimVar Then
+                    CType(v, CALRAVEL.Simulate.Vars.SimVar).SimGenerate()
                 End If
 
                 ' Cancellation is checked after each variable, so a cancelled pass stops after at

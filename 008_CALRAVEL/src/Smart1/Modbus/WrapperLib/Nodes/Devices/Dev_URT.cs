@@ -957,11 +957,30 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
             var = _vars.Add(this, TheVarAddress);
             var.ProtocolConfig.GetValuesFrom(shortOperation);
             var.Name = "Valore di temperatura PT100 calibrata";
+
+            // When simulating, the device's vars are the core's simulated ones, with the same
+            // settings, so that the node's simulator generates them.
+            if (TheVarAddress.NetConfig.Simulating)
+            {
+                CALRAVEL.Vars.Vars plain = _vars;
+                _vars = new CALRAVEL.Vars.Vars();
+                foreach (Var v in plain)
+                {
+                    CALRAVEL.Simulate.Vars.SimVarAnalog simulated = new CALRAVEL.Simulate.Vars.SimVarAnalog(this, v.Address);
+                    simulated.ProtocolConfig.GetValuesFrom(v.ProtocolConfig);
+                    simulated.Name = v.Name;
+                    ((iVarToDriver)simulated).SetVarValueBehaviour(v.ValueBehaviour);
+                    _vars.Add(simulated);
+                }
+            }
 		}
 
 		protected override void NetRequest(TaskCommandEventArgs args)
 		{
 			TaskCommand command= (TaskCommand)args.Command;
+			// When simulating, a request sends nothing and leaves the value the node's simulator
+			// gave the var.
+			if (command.Var.Address.NetConfig.Simulating) return;
             List<float> processValues = new List<float>();
             List<string> processStringValues = new List<string>();
             List<ushort> processWordValues = new List<ushort>();

@@ -125,7 +125,8 @@ Namespace Global.CALRAVEL.Smart1.Wired.WrapperLib.Nodes
         Public Overrides Sub Init(ByVal TheParent As CALRAVEL.Nodes.Nodes, ByRef TheNetConfig As NetConfig)
             ' Set before InitBase so the base setup sees the friendly name.
             TheNetConfig.Assembly.FriendlyName = _friendlyName
-            InitBase(TheParent, TheNetConfig, New Nodes.Drivers.DriverSM1W(), New Nodes.Devices.DevicesSM1W())
+            ' A simulating node gets the driver's simulator, which generates the devices' simulated vars.
+            InitBase(TheParent, TheNetConfig, New Nodes.Drivers.DriverSM1W(), New Nodes.Devices.DevicesSM1W(), If(TheNetConfig.Simulating, New Simulate.URT232Simulator(), Nothing))
         End Sub
 
         Protected Overrides Sub Terminate()

@@ -5,8 +5,7 @@ Imports CALRAVEL.Simulate
 Namespace Global.CALRAVEL.Smart1.Wired.WrapperLib.Nodes.Simulate
 
     ''' <summary>
-    ''' Every override is empty, so creating, initialising or terminating this simulator has no
-    ''' effect.
+    ''' Only the base setup runs: the core's loop generates the node's simulated vars.
     ''' </summary>
     Public Class URT232Simulator
         Inherits Simulator
@@ -15,6 +14,7 @@ Namespace Global.CALRAVEL.Smart1.Wired.WrapperLib.Nodes.Simulate
         End Sub
 
         Public Overrides Sub Init(TheParent As Node)
+            InitBase(TheParent)
         End Sub
 
         Protected Overrides Sub Terminate()

@@ -1,0 +1,123 @@
+''' <summary>
+''' Demo mode through the start's window: with Demo mode ticked, the scan of each driver lists a
+''' simulated device, and opening it shows its window over values that the simulation made.
+''' </summary>
+Public Class StartDemoTests
+
+    ''' <summary>Pumps the window's messages until the condition holds or the time is up.</summary>
+    Private Shared Function PumpUntil(condition As Func(Of Boolean), secs As Integer) As Boolean
+        Dim until = Date.Now.AddSeconds(secs)
+        Do Until condition() OrElse Date.Now > until
+            Application.DoEvents() : Threading.Thread.Sleep(20)
+        Loop
+        Return condition()
+    End Function
+
+    ''' <summary>Scans address 1 of the serial port in demo mode and returns the window once done.</summary>
+    Private Shared Function DemoScan(deviceType As String, portType As String, port As String, simulating As String) As CALRAVEL.Start.fMain
+        Dim f As New CALRAVEL.Start.fMain()
+        f.Show()
+        f.cmbDeviceType.SelectedItem = deviceType
+        f.cmbPortType.SelectedItem = portType
+        f.txtAddress.Text = port
+        f.nudFrom.Value = 1
+        f.nudTo.Value = 1
+        f.chkDemo.Checked = True
+        f.txtSimulating.Text = simulating
+        f.btnScan.PerformClick()
+        Assert.True(PumpUntil(Function() f.btnScan.Text = "Scan" AndAlso f.btnScan.Enabled, 60), "scan did not complete")
+        Return f
+    End Function
+
+    Private Shared Function Found(f As CALRAVEL.Start.fMain) As String()
+        Return f.lvDevices.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text & "@" & i.SubItems(1).Text).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' Opens the first device found as a user does and waits for the simulated var's value to
+    ''' change: the node's simulator samples a sine every 10 s (the var's interval).
+    ''' </summary>
+    Private Shared Sub OpenAndSeeValuesChange(f As CALRAVEL.Start.fMain, varId As String)
+        Dim device = f.OpenDevice(CType(f.lvDevices.Items(0).Tag, CALRAVEL.NetScanLibrary.ScanResults))
+        Assert.True(device IsNot Nothing, f.txtInfo.Text)
+        Assert.True(CType(device.DeviceWindow, Form).Visible)
+        Dim v = device.Vars.ItemFromID(varId)
+        Assert.IsAssignableFrom(Of CALRAVEL.Simulate.Vars.SimVar)(v)
+        Dim first = CSng(v.Value)
+        Assert.True(PumpUntil(Function() CSng(v.Value) <> first, 30), varId & " did not change from " & first)
+        ' A read, as the window makes one, succeeds and leaves the simulated value.
+        Dim simulated = CSng(v.Value)
+        Dim r = device.ExecuteVarRead(varId)
+        Assert.True(r.WaitForComplete(20000) AndAlso r.Success, varId & " read failed")
+        Assert.Equal(simulated, CSng(v.Value))
+    End Sub
+
+    <Fact>
+    Public Sub Demo_Smart1Wired_TheProbeOfTheSettingsIsListedAndItsValuesChange()
+        ' The Smart1 Wired window asks its device for "DeviceModel"; until every device answers, the
+        ' error box it shows is closed here.
+        Dim closer As New Timer With {.Interval = 500}
+        AddHandler closer.Tick, Sub() Application.OpenForms.Cast(Of Form)().Where(Function(d) d.GetType().Name = "MessageBoxForm").ToList().ForEach(Sub(d) d.Close())
+        closer.Start()
+        Dim f = DemoScan("SMART1_WIRED", "ASYMETRIC_SERIAL_PORT", "COM21", "DM_URT_232")
+        Try
+            Assert.Equal({"Smart1 URT Probe@1"}, Found(f))
+            OpenAndSeeValuesChange(f, "VAR_URT_TEMPERATURE")
+        Finally
+            f.Close()
+            closer.Stop()
+        End Try
+    End Sub
+
+    <Runtime.InteropServices.DllImport("__Internal")>
+    Private Shared Sub mono_dllmap_insert(assembly As IntPtr, dll As String, func As String, tdll As String, tfunc As String)
+    End Sub
+
+    <Fact>
+    Public Sub Demo_Smart1Modbus_ADeviceIsListedAndItsValuesChange()
+        ' The Modbus driver opens its serial port even in demo mode: a bare pseudo-terminal stands
+        ' for it (Mono's DTR/RTS call on it is answered by isatty, as in the Modbus stand-in's tests).
+        mono_dllmap_insert(IntPtr.Zero, "MonoPosixHelper", "set_signal", "libMonoPosixHelper.so", "isatty")
+        Dim link = "/tmp/ttyCALRAVEL_demo" & Process.GetCurrentProcess().Id
+        Dim pty = Process.Start(New ProcessStartInfo("socat", "pty,link=" & link & ",rawer pty,rawer") With {.UseShellExecute = False})
+        Dim f As CALRAVEL.Start.fMain = Nothing
+        Try
+            Assert.True(PumpUntil(Function() IO.File.Exists(link), 10), "no pseudo-terminal")
+            f = DemoScan("SMART1_MODBUS", "RS485_PORT", link, "")
+            Assert.Equal({"RTD-BB-A@1"}, Found(f))
+            OpenAndSeeValuesChange(f, "VAR_PT100_OUT")
+        Finally
+            If f IsNot Nothing Then f.Close()
+            pty.Kill()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Demo_C308_TheButtonOfTheSavedFileIsListedAndItsWindowShowsTheFile()
+        ' A .308 file as the C308 window saves it: the button's serial, status and log.
+        Dim bin = AppDomain.CurrentDomain.BaseDirectory
+        Dim c308 = Reflection.Assembly.LoadFrom(IO.Path.Combine(bin, "CALRAVEL.C308.WrapperLib.dll"))
+        Dim saved = Activator.CreateInstance(c308.GetTypes().First(Function(t) t.Name = "ButtonContainer22New"))
+        saved.SerialNumber = "00000000C3082241"
+        saved.Description = "demo cold room"
+        saved.s22.Mission.Rate = 600
+        saved.s22.Mission.MissionSamples = 4
+        saved.LogData = New List(Of Single) From {3.5F, 4.0F, 4.5F, 4.25F}
+        Dim file = IO.Path.GetTempFileName()
+        IO.File.WriteAllBytes(file, ZabutLegacy.Adranon.BinSerializeEx.ObjectToBytes(saved))
+        Dim f = DemoScan("C308", "ASYMETRIC_SERIAL_PORT", "COM21", file)
+        Try
+            Assert.Equal({"C308 Temp 1F Datalogger@00000000C3082241"}, Found(f))
+            Dim device = f.OpenDevice(CType(f.lvDevices.Items(0).Tag, CALRAVEL.NetScanLibrary.ScanResults))
+            Assert.True(device IsNot Nothing, f.txtInfo.Text)
+            Dim window = CType(device.DeviceWindow, Form)
+            Assert.True(window.Visible)
+            Assert.True(CBool(device.GetLogVar("FromFile")))
+            Assert.Equal(saved.LogData, CType(ZabutLegacy.Adranon.BinSerializeEx.BytesToObject(device.GetLogVar("TempLog")), List(Of Single)))
+            Assert.Equal("demo cold room", window.Controls.Find("tbDescription", True)(0).Text)
+        Finally
+            f.Close()
+            IO.File.Delete(file)
+        End Try
+    End Sub
+End Class
