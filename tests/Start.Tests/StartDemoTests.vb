@@ -89,6 +89,7 @@ Public Class StartDemoTests
         Finally
             If f IsNot Nothing Then f.Close()
             pty.Kill()
+            IO.File.Delete(link)
         End Try
     End Sub
 
