@@ -539,7 +539,7 @@ Public Class DeviceSM1WC116
     Public Overrides Function ExecuteVarRead(ByVal VarName As String) As ZabutLegacy.Calcara.TaskAsyncResult
         Dim theVar As [Var] = MyBase.Vars.ItemFromID(VarName)
         Select Case CType(theVar.Address.EnumID, VARS_SM1W)
-            Case VARS_SM1W.VAR_PRESSURE, VARS_SM1W.VAR_CURRENT, VARS_SM1W.VAR_CALIBRATION_PARAMS, VARS_SM1W.VAR_OUT_PARAMS
+            Case VARS_SM1W.VAR_FIRMWARE_VERSION, VARS_SM1W.VAR_SERIAL_NUMBER, VARS_SM1W.VAR_PRESSURE, VARS_SM1W.VAR_CURRENT, VARS_SM1W.VAR_CALIBRATION_PARAMS, VARS_SM1W.VAR_OUT_PARAMS
                 Return theVar.Read(New ArrayList)
             Case Else
         End Select

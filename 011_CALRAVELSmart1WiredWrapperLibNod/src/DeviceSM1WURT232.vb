@@ -659,7 +659,9 @@ Public Class DeviceSM1WURT232
     Dim ar As Calcara.TaskAsyncResult
     Dim var As Vars.Var = _vars.ItemFromID(VarName)
     Select Case CType(var.Address.EnumID, VARS_SM1W)
-      Case VARS_SM1W.VAR_DEBUG, _
+      Case VARS_SM1W.VAR_FIRMWARE_VERSION, _
+           VARS_SM1W.VAR_SERIAL_NUMBER, _
+           VARS_SM1W.VAR_DEBUG, _
            VARS_SM1W.VAR_URT_TEMPERATURE, _
            VARS_SM1W.VAR_URT_RELATIVE_HUMIDITY, _
            VARS_SM1W.VAR_URT_DEWPOINT, _

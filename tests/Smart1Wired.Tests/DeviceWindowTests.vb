@@ -12,22 +12,26 @@ Public Class DeviceWindowTests
         Return form.Controls.Find(name, True).Single().Text
     End Function
 
-    <Fact>
-    Public Sub TheCLF485WindowShowsModelAddressFirmwareAndSerialReadFromTheDevice()
+    ''' <summary>Each device class answers the window's model, address, firmware and serial reads itself.</summary>
+    <Theory>
+    <InlineData("CLF485", "DM_CLF485", "SM1WCLF485")>
+    <InlineData("RT", "DM_URT_232", "SM1WURT232")>
+    <InlineData("C116", "DM_C116_232", "SM1WC116")>
+    Public Sub TheWindowShowsModelAddressFirmwareAndSerialReadFromTheDevice(standIn As String, model As String, shown As String)
         DeviceStandIn.LetTheCoreFindTheWindows()
-        Using dev As New DeviceStandIn("--device 5:CLF485:SN00000005:1.02"), nodes As New Nodes
-            Dim v = nodes.Add(dev.Address(5, "DM_CLF485", "VAR_SERIAL_NUMBER"))
+        Using dev As New DeviceStandIn("--device 5:" & standIn & ":SN00000005:1.02"), nodes As New Nodes
+            Dim v = nodes.Add(dev.Address(5, model, "VAR_SERIAL_NUMBER"))
             nodes.Online = True
             Dim window = v.Parent.DeviceWindow
             Dim form = CType(window, Form)
-            Assert.Equal("fSM1WCLF485", form.GetType().Name)
+            Assert.Equal("f" & shown, form.GetType().Name)
             window.Show()
             Dim until = Date.Now.AddSeconds(30)
             Do While (Label(form, "lFirmwareVersion") <> "1.02" OrElse Label(form, "lSN") <> "SN00000005") AndAlso Date.Now < until
                 Application.DoEvents()
                 Threading.Thread.Sleep(20)
             Loop
-            Assert.Equal("SM1WCLF485", Label(form, "lModel"))
+            Assert.Equal(shown, Label(form, "lModel"))
             Assert.Equal("5", Label(form, "lAddress"))
             Assert.Equal("1.02", Label(form, "lFirmwareVersion"))
             Assert.Equal("SN00000005", Label(form, "lSN"))

@@ -4,15 +4,6 @@
 ''' </summary>
 Public Class StartDemoTests
 
-    ''' <summary>Pumps the window's messages until the condition holds or the time is up.</summary>
-    Private Shared Function PumpUntil(condition As Func(Of Boolean), secs As Integer) As Boolean
-        Dim until = Date.Now.AddSeconds(secs)
-        Do Until condition() OrElse Date.Now > until
-            Application.DoEvents() : Threading.Thread.Sleep(20)
-        Loop
-        Return condition()
-    End Function
-
     ''' <summary>Scans address 1 of the serial port in demo mode and returns the window once done.</summary>
     Private Shared Function DemoScan(deviceType As String, portType As String, port As String, simulating As String) As CALRAVEL.Start.fMain
         Dim f As New CALRAVEL.Start.fMain()
@@ -25,7 +16,7 @@ Public Class StartDemoTests
         f.chkDemo.Checked = True
         f.txtSimulating.Text = simulating
         f.btnScan.PerformClick()
-        Assert.True(PumpUntil(Function() f.btnScan.Text = "Scan" AndAlso f.btnScan.Enabled, 60), "scan did not complete")
+        Assert.True(StartTests.PumpUntil(Function() f.btnScan.Text = "Scan" AndAlso f.btnScan.Enabled, 60), "scan did not complete")
         Return f
     End Function
 
@@ -44,7 +35,7 @@ Public Class StartDemoTests
         Dim v = device.Vars.ItemFromID(varId)
         Assert.IsAssignableFrom(Of CALRAVEL.Simulate.Vars.SimVar)(v)
         Dim first = CSng(v.Value)
-        Assert.True(PumpUntil(Function() CSng(v.Value) <> first, 30), varId & " did not change from " & first)
+        Assert.True(StartTests.PumpUntil(Function() CSng(v.Value) <> first, 30), varId & " did not change from " & first)
         ' A read, as the window makes one, succeeds and leaves the simulated value.
         Dim simulated = CSng(v.Value)
         Dim r = device.ExecuteVarRead(varId)
@@ -54,18 +45,12 @@ Public Class StartDemoTests
 
     <Fact>
     Public Sub Demo_Smart1Wired_TheProbeOfTheSettingsIsListedAndItsValuesChange()
-        ' The Smart1 Wired window asks its device for "DeviceModel"; until every device answers, the
-        ' error box it shows is closed here.
-        Dim closer As New Timer With {.Interval = 500}
-        AddHandler closer.Tick, Sub() Application.OpenForms.Cast(Of Form)().Where(Function(d) d.GetType().Name = "MessageBoxForm").ToList().ForEach(Sub(d) d.Close())
-        closer.Start()
         Dim f = DemoScan("SMART1_WIRED", "ASYMETRIC_SERIAL_PORT", "COM21", "DM_URT_232")
         Try
             Assert.Equal({"Smart1 URT Probe@1"}, Found(f))
             OpenAndSeeValuesChange(f, "VAR_URT_TEMPERATURE")
         Finally
             f.Close()
-            closer.Stop()
         End Try
     End Sub
 
@@ -82,7 +67,7 @@ Public Class StartDemoTests
         Dim pty = Process.Start(New ProcessStartInfo("socat", "pty,link=" & link & ",rawer pty,rawer") With {.UseShellExecute = False})
         Dim f As CALRAVEL.Start.fMain = Nothing
         Try
-            Assert.True(PumpUntil(Function() IO.File.Exists(link), 10), "no pseudo-terminal")
+            Assert.True(StartTests.PumpUntil(Function() IO.File.Exists(link), 10), "no pseudo-terminal")
             f = DemoScan("SMART1_MODBUS", "RS485_PORT", link, "")
             Assert.Equal({"RTD-BB-A@1"}, Found(f))
             OpenAndSeeValuesChange(f, "VAR_PT100_OUT")

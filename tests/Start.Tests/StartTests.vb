@@ -13,7 +13,7 @@ Public Class StartTests
     End Function
 
     ''' <summary>Pumps the window's messages until the condition holds or the time is up.</summary>
-    Private Shared Function PumpUntil(condition As Func(Of Boolean), secs As Integer) As Boolean
+    Friend Shared Function PumpUntil(condition As Func(Of Boolean), secs As Integer) As Boolean
         Dim sw = Stopwatch.StartNew()
         Do Until condition()
             If sw.Elapsed.TotalSeconds > secs Then Return False
