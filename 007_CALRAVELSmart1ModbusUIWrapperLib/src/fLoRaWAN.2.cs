@@ -290,8 +290,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
         }
 
         /// <summary>
-        /// The model comes from the service on a network scan, and from the text of _address
-        /// otherwise. For example, an address containing "DM_URT_BB_L" gives "URT-BB-L" and the
+        /// The model comes from the service on a network scan or with no address text, and from
+        /// the text of _address otherwise. For example, an address containing "DM_URT_BB_L" gives "URT-BB-L" and the
         /// header "Smart1 Modbus URT-BB-L".
         /// </summary>
         protected override void LoadAfterModelDetecting()
@@ -300,7 +300,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 
             try
             {
-                if (_service.IsNetScan)
+                if (_service.IsNetScan || string.IsNullOrWhiteSpace(_address))
                 {
                     switch (_service.DeviceModel)
                     {

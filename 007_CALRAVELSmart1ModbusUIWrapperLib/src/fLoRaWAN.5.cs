@@ -373,6 +373,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
             _dws.Vars.Clear();
 
             _polling = false;
+            _writeArg = null;
 
             // The button set chosen depends on LoopEnabled being "Attiva"; any other value uses
             // the LoopEnabled0 panel.

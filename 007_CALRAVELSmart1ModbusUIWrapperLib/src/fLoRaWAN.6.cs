@@ -324,7 +324,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                     break;
                 case "LoRa Tx":
                     ManageUserControls(ucLoRaTx_Lora);
-                    Monitor("VARS_FD_SAMPLING_TRANSMISSION");
+                    Monitor("VARS_FD_ANALOG_INPUT");   // then the digital I/O flags, then sampling and transmission
                     break;
                 case "LoRa Module":
                     ManageUserControls(ucLoRaModule_Lora);

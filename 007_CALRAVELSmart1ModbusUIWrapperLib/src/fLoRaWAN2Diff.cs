@@ -903,6 +903,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                                 bool_chbLoopEnabled = false;
                             }
                             AddSecWriting = (DateTime.Now - DateTime.Now).Seconds;
+                            Enabled = true;
                             Warning_Error_Messages(ucManufacturer_Lora.Name, "LOOP_ENABLED", false);
                             ActionNow = Action.ManufLogin;
                             PulsantiManufactorer(true);

@@ -14,9 +14,9 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
     {
 
         /// <summary>
-        /// Sets the window title from the detected model. Net-scan sessions map the service's
-        /// DeviceModel code. Otherwise the model is inferred from the address text, which must
-        /// contain "DM_URT" or "DM_PT100".
+        /// Sets the window title from the detected model. Net-scan sessions, and windows opened
+        /// with no address text, map the service's DeviceModel code. Otherwise the model is
+        /// inferred from the address text, which must contain "DM_URT" or "DM_PT100".
         /// </summary>
         protected override void LoadAfterModelDetecting()
         {
@@ -30,6 +30,10 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                 {
                     _fromNetScan = true;
                     _netScanRetry = _service.NetScanRetry;
+                }
+                // Without an address text to read it from, the model is the device's own.
+                if (_service.IsNetScan || string.IsNullOrWhiteSpace(_address))
+                {
                     switch (_service.DeviceModel)
                     {
                         case "DM_URT":

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Windows.Forms;
 using System.Xml.Serialization;
 using CALRAVEL;
@@ -224,6 +225,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				{
 				case Action.CalWizard:
 					ucCalWIZ_Urt.lbUrtReadingValue.Text = ((object)_service.GetVarProp(_address, "VAR_UR_OUT", "Value")).ToString();
+					_initTime = DateTime.Now;
+					monitoredVar.ReadIfNotBusy();
 					break;
 				case Action.RealTime:
 					AggiornaRealTime();
@@ -270,6 +273,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					{
 					case Action.CalWizard:
 						ucCalWIZ_PT100.lbTempReadingValue.Text = ((object)_service.GetVarProp(_address, "VAR_PT100_OUT", "Value")).ToString();
+						_initTime = DateTime.Now;
+						monitoredVar.ReadIfNotBusy();
 						break;
 					case Action.RealTime:
 						AggiornaRealTime();
@@ -325,6 +330,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					// Temperature is shown in the humidity reading label of the wizard, the same
 					// label used for the humidity value.
 					ucCalWIZ_Urt.lbUrtReadingValue.Text = ((object)_service.GetVarProp(_address, "VAR_T_OUT", "Value")).ToString();
+					_initTime = DateTime.Now;
+					monitoredVar.ReadIfNotBusy();
 					break;
 				case Action.RealTime:
 					AggiornaRealTime();
@@ -498,6 +505,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 						bool_chbLoopEnabled = false;
 					}
 					AddSecWriting = (DateTime.Now - DateTime.Now).Seconds;
+					((Control)(object)this).Enabled = true;
 					Warning_Error_Messages(((Control)(object)ucManufacturer).Name, "LOOP_ENABLED", false);
 					ActionNow = Action.ManufLogin;
 					PulsantiManufactorer(true);
@@ -1249,9 +1257,9 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				if (ActionNow == Action.SetCalParams_PT100)
 				{
 					ActionNow = Action.Calibration;
-					// The comparison is text against float.ToString in the current culture, so the
-					// text must be formatted the same way to match.
-					if (ucCalPT100.tbGain_PT100.Text == PT100_GAIN_Value.ToString() && ucCalPT100.tbOffset_PT100.Text == PT100_OFFSET_Value.ToString())
+					// The text, with a comma read as the decimal point, is compared with the value in
+					// the invariant culture, the form the boxes show it in.
+					if (ucCalPT100.tbGain_PT100.Text.Replace(',', '.') == PT100_GAIN_Value.ToString(CultureInfo.InvariantCulture) && ucCalPT100.tbOffset_PT100.Text.Replace(',', '.') == PT100_OFFSET_Value.ToString(CultureInfo.InvariantCulture))
 					{
 						MessageBox.Show("Calibrazione Sensore Umidità correttamente.", string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
 					}
@@ -1268,9 +1276,9 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				// The device value is unboxed straight to float, so the property must hold a boxed
 				// float or the cast throws.
 				PT100_GAIN_Value = (float)(object)_service.GetVarProp(_address, "VAR_PT100_GAIN", "Value");
-				ucCalPT100.tbGain_PT100.Text = PT100_GAIN_Value.ToString();
+				ucCalPT100.tbGain_PT100.Text = PT100_GAIN_Value.ToString(CultureInfo.InvariantCulture);
 				PT100_OFFSET_Value = (float)(object)_service.GetVarProp(_address, "VAR_PT100_OFFSET", "Value");
-				ucCalPT100.tbOffset_PT100.Text = PT100_OFFSET_Value.ToString();
+				ucCalPT100.tbOffset_PT100.Text = PT100_OFFSET_Value.ToString(CultureInfo.InvariantCulture);
 				Application.DoEvents();
 				SetUpdating(false, 1);
 				EnableCtls(true, 1);
@@ -1307,7 +1315,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					ActionNow = Action.Calibration;
 					// The temperature check reads _URT_T_GAIN_Value and _URT_T_OFFSET_Value, while
 					// the assignments below set URT_T_GAIN_Value and URT_T_OFFSET_Value.
-					if (ucCalURT.tbUrGain.Text == URT_UR_GAIN_Value.ToString() && ucCalURT.tbOffsetUR.Text == URT_UR_OFFSET_Value.ToString() && ucCalURT.tbTempGain.Text == _URT_T_GAIN_Value.ToString() && ucCalURT.tbTempOffset.Text == _URT_T_OFFSET_Value.ToString())
+					if (ucCalURT.tbUrGain.Text.Replace(',', '.') == URT_UR_GAIN_Value.ToString(CultureInfo.InvariantCulture) && ucCalURT.tbOffsetUR.Text.Replace(',', '.') == URT_UR_OFFSET_Value.ToString(CultureInfo.InvariantCulture) && ucCalURT.tbTempGain.Text.Replace(',', '.') == _URT_T_GAIN_Value.ToString(CultureInfo.InvariantCulture) && ucCalURT.tbTempOffset.Text.Replace(',', '.') == _URT_T_OFFSET_Value.ToString(CultureInfo.InvariantCulture))
 					{
 						MessageBox.Show("Calibrazione Sensore Umidità e Sensore Temperatura eseguita correttamente.", string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
 					}
@@ -1324,7 +1332,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				if (ActionNow == Action.SetCalUrt_UR)
 				{
 					ActionNow = Action.Calibration;
-					if (ucCalURT.tbUrGain.Text == URT_UR_GAIN_Value.ToString() && ucCalURT.tbOffsetUR.Text == URT_UR_OFFSET_Value.ToString())
+					if (ucCalURT.tbUrGain.Text.Replace(',', '.') == URT_UR_GAIN_Value.ToString(CultureInfo.InvariantCulture) && ucCalURT.tbOffsetUR.Text.Replace(',', '.') == URT_UR_OFFSET_Value.ToString(CultureInfo.InvariantCulture))
 					{
 						MessageBox.Show("Calibrazione Sensore Umidità eseguita correttamente.", string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
 					}
@@ -1341,7 +1349,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				if (ActionNow == Action.SetCalUrt_T)
 				{
 					ActionNow = Action.Calibration;
-					if (ucCalURT.tbTempGain.Text == _URT_T_GAIN_Value.ToString() && ucCalURT.tbTempOffset.Text == _URT_T_OFFSET_Value.ToString())
+					if (ucCalURT.tbTempGain.Text.Replace(',', '.') == _URT_T_GAIN_Value.ToString(CultureInfo.InvariantCulture) && ucCalURT.tbTempOffset.Text.Replace(',', '.') == _URT_T_OFFSET_Value.ToString(CultureInfo.InvariantCulture))
 					{
 						MessageBox.Show("Calibrazione Sensore Temperatura eseguita correttamente.", string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
 					}
@@ -1358,13 +1366,13 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				// The cached gains and offsets are refreshed after the check, so the next write is
 				// compared with these values.
 				URT_UR_GAIN_Value = (float)(object)_service.GetVarProp(_address, "VAR_UR_GAIN", "Value");
-				ucCalURT.tbUrGain.Text = URT_UR_GAIN_Value.ToString();
+				ucCalURT.tbUrGain.Text = URT_UR_GAIN_Value.ToString(CultureInfo.InvariantCulture);
 				URT_UR_OFFSET_Value = (float)(object)_service.GetVarProp(_address, "VAR_UR_OFFSET", "Value");
-				ucCalURT.tbOffsetUR.Text = URT_UR_OFFSET_Value.ToString();
+				ucCalURT.tbOffsetUR.Text = URT_UR_OFFSET_Value.ToString(CultureInfo.InvariantCulture);
 				URT_T_GAIN_Value = (float)(object)_service.GetVarProp(_address, "VAR_T_GAIN", "Value");
-				ucCalURT.tbTempGain.Text = URT_T_GAIN_Value.ToString();
+				ucCalURT.tbTempGain.Text = URT_T_GAIN_Value.ToString(CultureInfo.InvariantCulture);
 				URT_T_OFFSET_Value = (float)(object)_service.GetVarProp(_address, "VAR_T_OFFSET", "Value");
-				ucCalURT.tbTempOffset.Text = URT_T_OFFSET_Value.ToString();
+				ucCalURT.tbTempOffset.Text = URT_T_OFFSET_Value.ToString(CultureInfo.InvariantCulture);
 				Application.DoEvents();
 				SetUpdating(false, 1);
 				EnableCtls(true, 1);
@@ -1417,6 +1425,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 						}
 						_dws.MonitorEnabled = false;
 						((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
+						((Control)(object)this).Enabled = true;
 						ActionNow = Action.ManufLogin;
 						PulsantiManufactorer(true);
 						break;

@@ -400,6 +400,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
       _dws.MonitorEnabled = false;
       _dws.Vars.Clear();
       _polling = false;
+      _writeArg = null;
       ucRealTime.bStopPolling.Text = @"Start Polling";
       ucRealTime.bReadRealTime.Enabled = true;
       _RTFaultTimes = 0;

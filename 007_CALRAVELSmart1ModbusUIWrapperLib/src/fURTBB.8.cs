@@ -215,7 +215,10 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
             Monitor(readBack);
         }
 
-        /// <summary>The var whose read confirms a write to a page, or null when none does.</summary>
+        /// <summary>
+        /// The var whose read confirms a write to a page, or null when none does. The loop enable
+        /// write's own handler reads it back, before this is called.
+        /// </summary>
         internal static string ReadBackVar(string page, string field)
         {
             if (page.StartsWith("ucSetupOutput")) return "VARS_FD_SETUP_OUTPUT";
@@ -223,7 +226,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
             if (page.StartsWith("ucGeneric_Settings") || page == "VARS_FD_SETTINGS_WRITE") return "VARS_FD_SETTINGS";
             if (page.EndsWith("_PT100")) return "VARS_FD_CAL_PT100";
             if (page.StartsWith("SetCalUrt")) return "VARS_FD_CAL_URT";
-            if (page.StartsWith("ucManufactorer") && field != string.Empty) return field.StartsWith("VAR_") ? field : "VAR_" + field;
+            if (page.StartsWith("ucManufactorer") && field != string.Empty && field != "LOOP_ENABLED") return field.StartsWith("VAR_") ? field : "VAR_" + field;
             return null;
         }
     }

@@ -5,7 +5,9 @@ pair. The other end is a link (default /tmp/ttyCALRAVEL0) that the program's por
 Input and holding registers live in memory per slave address, so reads return what writes stored.
 
   python3 stubs/Smart1Modbus/smart1_modbus_slave.py [--link /tmp/ttyCALRAVEL0] [--timeout SECS]
-          [--die-with-parent] [--device ADDR:MODEL ...]     (default 1:URT-BB-A 2:RTD-BB-A 3:URT-BB-L 4:RTD-BB-L 10:C901 11:PD1000)
+          [--die-with-parent] [--stdin] [--device ADDR:MODEL ...]     (default 1:URT-BB-A 2:RTD-BB-A 3:URT-BB-L 4:RTD-BB-L 10:C901 11:PD1000)
+With --stdin, each line "ADDR REG VALUE" read from standard input sets input register REG of slave ADDR,
+as a measured value changes when the sensor's surroundings do.
 The program is then started with MONO_CONFIG=<link>.mono-config (written here, see write_mono_config).
 """
 import argparse, ctypes, os, re, select, signal, struct, subprocess, sys, termios, time, tty
@@ -26,8 +28,10 @@ def smart1_maps(model, address):
         inp[5 + i] = ord(ch)
     for i in range(8):                                        # UUID
         inp[25 + i] = 0x1000 + address * 16 + i
-    for i, w in enumerate([112, 0x70B3, 0xD57E, 0xD000, 0x0001, 0x70B3, 0xD57E, 0xD000, 0x0002,
-                           0, 0, 0, 0, 0x0013, 0x0001, 1, 0xFFB5, 0]):   # LoRa module info
+    # LoRa module info as the driver reads it: firmware 1 12, DevEUI 70B3D57ED0000001 (each word
+    # low byte first), AppEUI, network id, device state 1, RSSI -75, execution status 0
+    for i, w in enumerate([1, 12, 0xB370, 0x7ED5, 0x00D0, 0x0100, 0, 0, 0, 0, 0x70B3, 0xD57E, 0xD000, 0x0002,
+                           0x0013, 0x0001, 1, 0xFFB5, 0]):
         inp[50 + i] = w
     live = {103: 552, 107: 235, 108: 140, 109: 1093, 110: 237, 111: 1250, 112: 400, 113: 1, 114: 0, 115: 0, 116: 1}
     inp.update(live)
@@ -106,10 +110,19 @@ def request_length(buf):
     return 8
 
 
-def serve(fd, slaves, deadline, parent):
+def serve(fd, slaves, deadline, parent, measures):
     buf = b""
+    sources = [fd] + ([sys.stdin] if measures else [])
     while (deadline is None or time.time() < deadline) and (parent is None or os.getppid() == parent):
-        if not select.select([fd], [], [], 0.5)[0]:
+        ready = select.select(sources, [], [], 0.5)[0]
+        if sys.stdin in ready:
+            line = sys.stdin.buffer.raw.readline()          # unbuffered: one line per select
+            if not line:
+                sources.remove(sys.stdin)
+            elif line.split():
+                addr, reg, value = map(int, line.split())
+                slaves[addr].inp[reg] = value & 0xFFFF
+        if fd not in ready:
             continue
         try:
             chunk = os.read(fd, 256)
@@ -161,6 +174,7 @@ def main():
     ap.add_argument("--timeout", type=float, default=None, help="exit after this many seconds")
     ap.add_argument("--device", action="append", default=None, help="ADDR:MODEL")
     ap.add_argument("--die-with-parent", action="store_true", help="exit when the process that started it ends")
+    ap.add_argument("--stdin", action="store_true", help="read measured values (ADDR REG VALUE lines) from standard input")
     a = ap.parse_args()
     devices = a.device or ["1:URT-BB-A", "2:RTD-BB-A", "3:URT-BB-L", "4:RTD-BB-L", "10:C901", "11:PD1000"]
     slaves = {}
@@ -186,7 +200,7 @@ def main():
     if mono_config:
         print("start the program with MONO_CONFIG=" + mono_config, flush=True)
     try:
-        serve(fd, slaves, None if a.timeout is None else time.time() + a.timeout, os.getppid() if a.die_with_parent else None)
+        serve(fd, slaves, None if a.timeout is None else time.time() + a.timeout, os.getppid() if a.die_with_parent else None, a.stdin)
     finally:
         socat.terminate()
         socat.wait()

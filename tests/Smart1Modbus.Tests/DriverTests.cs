@@ -2,6 +2,7 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.IO.Ports;
+using System.Linq;
 using CALRAVEL.Exceptions;
 using CALRAVEL.NetScanLibrary;
 using CALRAVEL.Nodes.Devices;
@@ -145,6 +146,7 @@ namespace Smart1Modbus.Tests
             Device lora = Add(3, "DM_URT_BB_L", "VARS_FD_REALTIME1").Parent;
             Read(lora, "VARS_FD_REALTIME1");
             Assert.Equal(23.5f, Convert.ToSingle(lora.GetVarProp("VAR_T_OUT_URT", "Value")));
+            Assert.Equal(new[] { "ON", "OFF", "OFF", "ON" }, new[] { "VAR_DO1_ST_RTD", "VAR_DO2_ST_RTD", "VAR_DI1_ST_URT", "VAR_DI2_ST_URT" }.Select(id => lora.GetVarProp(id, "Value").ToString()));
             Done(lora.ExecuteVarWrite("VAR_LOOP_HIGH", 80f));
             Read(lora, "VARS_FD_SETUP_LOOP");
             Assert.Equal(80d, Convert.ToDouble(lora.GetVarProp("VAR_LOOP_HIGH", "Value")));

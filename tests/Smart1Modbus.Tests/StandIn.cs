@@ -23,13 +23,20 @@ namespace Smart1Modbus.Tests
             string root = AppDomain.CurrentDomain.BaseDirectory;
             while (!File.Exists(Path.Combine(root, "CALRAVEL.sln"))) root = Path.GetDirectoryName(root.TrimEnd('/'));
             _process = Process.Start(new ProcessStartInfo("python3",
-                "\"" + Path.Combine(root, "stubs", "Smart1Modbus", "smart1_modbus_slave.py") + "\" --die-with-parent --timeout 600 --link " + Link)
-            { UseShellExecute = false, RedirectStandardOutput = true });
+                "\"" + Path.Combine(root, "stubs", "Smart1Modbus", "smart1_modbus_slave.py") + "\" --die-with-parent --stdin --timeout 600 --link " + Link)
+            { UseShellExecute = false, RedirectStandardOutput = true, RedirectStandardInput = true });
             _process.StandardOutput.ReadLine();   // the ready line
             for (int i = 0; i < 100 && !File.Exists(Link); i++) Thread.Sleep(50);
         }
 
         public string Link { get; private set; }
+
+        /// <summary>A measured value (input register) of one device changes, as its surroundings do.</summary>
+        public void Measure(int address, int register, int value)
+        {
+            _process.StandardInput.WriteLine(address + " " + register + " " + value);
+            _process.StandardInput.Flush();
+        }
 
         public void Dispose()
         {

@@ -111,7 +111,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 if (tbGain_PT100.Text.Length > 0)
                 {
                     // The range is inclusive: -100 and 100 pass, while 101 or -101 are refused.
-                    if (float.Parse(tbGain_PT100.Text) < -100f | float.Parse(tbGain_PT100.Text) > 100f)
+                    if (float.Parse(tbGain_PT100.Text.Replace(',', '.'), CultureInfo.InvariantCulture) < -100f | float.Parse(tbGain_PT100.Text.Replace(',', '.'), CultureInfo.InvariantCulture) > 100f)
                     {
                         MessageBox.Show("Il Valore PT100 Gain è fuori Range -100÷100.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error);
                         return;
@@ -120,7 +120,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
                 if (tbOffset_PT100.Text.Length > 0)
                 {
-                    if (float.Parse(tbOffset_PT100.Text) < -100f | float.Parse(tbOffset_PT100.Text) > 100f)
+                    if (float.Parse(tbOffset_PT100.Text.Replace(',', '.'), CultureInfo.InvariantCulture) < -100f | float.Parse(tbOffset_PT100.Text.Replace(',', '.'), CultureInfo.InvariantCulture) > 100f)
                     {
                         MessageBox.Show("Il Valore PT100 Offset è fuori Range -100÷100.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error);
                         return;
@@ -130,7 +130,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 // Compared before the assignments below overwrite PT100_GAIN_Value and
                 // PT100_OFFSET_Value, so the check sees the values the form last held. When both
                 // match, nothing is written and ValoriNonCambiati(false) is called instead.
-                if (float.Parse(tbGain_PT100.Text.Trim()) == thisformInvoke.PT100_GAIN_Value & float.Parse(tbOffset_PT100.Text.Trim()) == thisformInvoke.PT100_OFFSET_Value)
+                if (float.Parse(tbGain_PT100.Text.Trim().Replace(',', '.'), CultureInfo.InvariantCulture) == thisformInvoke.PT100_GAIN_Value & float.Parse(tbOffset_PT100.Text.Trim().Replace(',', '.'), CultureInfo.InvariantCulture) == thisformInvoke.PT100_OFFSET_Value)
                 {
                     thisformInvoke.ValoriNonCambiati(false);
                     return;
@@ -175,7 +175,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
         /// <summary>
         /// Gain box entry rules. A 0 is refused as the first character or straight after a lone
         /// "-", so a value like 0,5 cannot be typed. A comma is refused first or right after "-",
-        /// and only one comma is accepted. Otherwise only digits and backspace get through.
+        /// and only one comma or dot is accepted. Otherwise only digits and backspace get through.
         /// </summary>
         private void tbGain_PT100_KeyPress(object sender, KeyPressEventArgs e)
         {
@@ -205,7 +205,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
             if (e.KeyChar == '-' & tbGain_PT100.Text.IndexOf('-') < 0 && tbGain_PT100.Text.Length == 0 & tbGain_PT100.Text.IndexOf(',') >= 0)
                 return;
-            if (e.KeyChar == ',' & tbGain_PT100.Text.IndexOf(',') < 0)
+            if ((e.KeyChar == ',' | e.KeyChar == '.') & tbGain_PT100.Text.IndexOfAny(new[] { ',', '.' }) < 0)
                 return;
             // A "-" is accepted once, at any position in the text, not only at the start.
             if (e.KeyChar == '-' & tbGain_PT100.Text.IndexOf('-') < 0)
@@ -249,7 +249,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
             if (e.KeyChar == '-' & tbOffset_PT100.Text.IndexOf('-') < 0 && tbOffset_PT100.Text.Length == 0 & tbOffset_PT100.Text.IndexOf(',') >= 0)
                 return;
-            if (e.KeyChar == ',' & tbOffset_PT100.Text.IndexOf(',') < 0)
+            if ((e.KeyChar == ',' | e.KeyChar == '.') & tbOffset_PT100.Text.IndexOfAny(new[] { ',', '.' }) < 0)
                 return;
             if (e.KeyChar == '-' & tbOffset_PT100.Text.IndexOf('-') < 0)
                 return;

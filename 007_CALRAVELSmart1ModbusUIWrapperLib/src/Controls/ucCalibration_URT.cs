@@ -62,7 +62,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             // The range is inclusive, so -100 and 100 pass. Empty boxes are not range-checked.
             if (tbUrGain.Text.Length > 0)
             {
-                if (float.Parse(tbUrGain.Text) < -100 || float.Parse(tbUrGain.Text) > 100)
+                if (float.Parse(tbUrGain.Text.Replace(',', '.'), CultureInfo.InvariantCulture) < -100 || float.Parse(tbUrGain.Text.Replace(',', '.'), CultureInfo.InvariantCulture) > 100)
                 {
                     MessageBox.Show("Il Valore UR Gain è fuori Range -100÷100.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error);
                     return;
@@ -71,7 +71,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
             if (tbOffsetUR.Text.Length > 0)
             {
-                if (float.Parse(tbOffsetUR.Text) < -100 || float.Parse(tbOffsetUR.Text) > 100)
+                if (float.Parse(tbOffsetUR.Text.Replace(',', '.'), CultureInfo.InvariantCulture) < -100 || float.Parse(tbOffsetUR.Text.Replace(',', '.'), CultureInfo.InvariantCulture) > 100)
                 {
                     MessageBox.Show("Il Valore UR Offset è fuori Range -100÷100.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error);
                     return;
@@ -80,7 +80,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
             if (tbTempGain.Text.Length > 0)
             {
-                if (float.Parse(tbTempGain.Text) < -100 || float.Parse(tbTempGain.Text) > 100)
+                if (float.Parse(tbTempGain.Text.Replace(',', '.'), CultureInfo.InvariantCulture) < -100 || float.Parse(tbTempGain.Text.Replace(',', '.'), CultureInfo.InvariantCulture) > 100)
                 {
                     MessageBox.Show("Il Valore Temp Gain è fuori Range -100÷100.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error);
                     return;
@@ -89,7 +89,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
             if (tbTempOffset.Text.Length > 0)
             {
-                if (float.Parse(tbTempOffset.Text) < -100 || float.Parse(tbTempOffset.Text) > 100)
+                if (float.Parse(tbTempOffset.Text.Replace(',', '.'), CultureInfo.InvariantCulture) < -100 || float.Parse(tbTempOffset.Text.Replace(',', '.'), CultureInfo.InvariantCulture) > 100)
                 {
                     MessageBox.Show("Il Valore Temp Offset è fuori Range -100÷100.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error);
                     return;
@@ -99,9 +99,9 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             // The write is skipped only when all four trimmed texts equal the values the form
             // already holds. The nested test checks the UR gain first, and any mismatch goes on to
             // write.
-            if (tbUrGain.Text.Trim() == thisformInvoke.URT_UR_GAIN_Value.ToString())
+            if (tbUrGain.Text.Trim().Replace(',', '.') == thisformInvoke.URT_UR_GAIN_Value.ToString(CultureInfo.InvariantCulture))
             {
-                if (tbOffsetUR.Text.Trim() == thisformInvoke.URT_UR_OFFSET_Value.ToString() && tbTempGain.Text.Trim() == thisformInvoke._URT_T_GAIN_Value.ToString() && tbTempOffset.Text.Trim() == thisformInvoke._URT_T_OFFSET_Value.ToString())
+                if (tbOffsetUR.Text.Trim().Replace(',', '.') == thisformInvoke.URT_UR_OFFSET_Value.ToString(CultureInfo.InvariantCulture) && tbTempGain.Text.Trim().Replace(',', '.') == thisformInvoke._URT_T_GAIN_Value.ToString(CultureInfo.InvariantCulture) && tbTempOffset.Text.Trim().Replace(',', '.') == thisformInvoke._URT_T_OFFSET_Value.ToString(CultureInfo.InvariantCulture))
                 {
                     thisformInvoke.ValoriNonCambiati(false);
                     return;
@@ -221,7 +221,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
         }
 
         /// <summary>
-        /// Key filter for signed decimals with a comma separator. A leading 0 is refused, and so is
+        /// Key filter for signed decimals with a comma or dot separator. A leading 0 is refused, and so is
         /// a 0 right after a lone minus. A comma is refused as the first character or right after a
         /// lone minus.
         /// </summary>
@@ -258,8 +258,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 return;
             }
 
-            // A comma is accepted once, and any further comma falls through to IsNumeric.
-            if (e.KeyChar == ',' && tbUrGain.Text.IndexOf(',') < 0)
+            // One comma or dot is accepted, and any further one falls through to IsNumeric.
+            if ((e.KeyChar == ',' || e.KeyChar == '.') && tbUrGain.Text.IndexOfAny(new[] { ',', '.' }) < 0)
             {
                 return;
             }
@@ -312,7 +312,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 return;
             }
 
-            if (e.KeyChar == ',' && tbOffsetUR.Text.IndexOf(',') < 0)
+            if ((e.KeyChar == ',' || e.KeyChar == '.') && tbOffsetUR.Text.IndexOfAny(new[] { ',', '.' }) < 0)
             {
                 return;
             }
@@ -362,7 +362,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 return;
             }
 
-            if (e.KeyChar == ',' && tbTempGain.Text.IndexOf(',') < 0)
+            if ((e.KeyChar == ',' || e.KeyChar == '.') && tbTempGain.Text.IndexOfAny(new[] { ',', '.' }) < 0)
             {
                 return;
             }
@@ -412,7 +412,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 return;
             }
 
-            if (e.KeyChar == ',' && tbTempOffset.Text.IndexOf(',') < 0)
+            if ((e.KeyChar == ',' || e.KeyChar == '.') && tbTempOffset.Text.IndexOfAny(new[] { ',', '.' }) < 0)
             {
                 return;
             }

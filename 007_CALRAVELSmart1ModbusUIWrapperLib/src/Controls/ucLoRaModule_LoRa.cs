@@ -1,8 +1,12 @@
+using System;
 using System.Windows.Forms;
 
 namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 {
-    /// <summary>LoRa Module page: encryption key, network security, output power, auto-join, adaptive rate.</summary>
+    /// <summary>
+    /// LoRa Module page: encryption key, network security, output power, auto-join, adaptive rate.
+    /// Its Set writes auto-join and adaptive rate, the module write the form holds.
+    /// </summary>
     public class ucLoRaModule_LoRa : UserControl
     {
         private fLoRaWAN thisformInvoke;
@@ -30,7 +34,14 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             nudOutputPower = Build.Add(this, new NumericUpDown { Maximum = 14 }, "nudOutputPower", "", 200, 148, 80);
             cbAutoJoin = Build.Add(this, new CheckBox(), "cbAutoJoin", "Auto join", 40, 190, 150);
             cbAdaptiveRate = Build.Add(this, new CheckBox(), "cbAdaptiveRate", "Adaptive rate", 200, 190, 150);
+            Build.Add(this, new Button(), "bSetModule", "Set", 360, 188, 80).Click += bSetModule_Click;
             ResumeLayout(false);
+        }
+
+        private void bSetModule_Click(object sender, EventArgs e)
+        {
+            thisformInvoke.bTimeOutErrShown = false;
+            thisformInvoke.Write_ModuleTransmission3();
         }
     }
 }

@@ -160,6 +160,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             fURTBB_formInvoke.bTimeOutErrShown = false;
 
             fURTBB_formInvoke.PulsantiManufactorer(false);
+            fURTBB_formInvoke.ActionNow = fURTBB.Action.Manufactorer;
 
             // se il textBox è piu piccolo del length che deve avere; allora lo completo con gli spazi
             if (tbSensorSN.Text.Trim().Length < 20)

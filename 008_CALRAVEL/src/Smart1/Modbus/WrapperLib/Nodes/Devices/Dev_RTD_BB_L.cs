@@ -739,6 +739,13 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
             VVARS_FD_SETUP_OUTPUT2_WRITE.Name = "FD Registri Scrittura Setup Output1";
             ((iVarToDriver)VVARS_FD_SETUP_OUTPUT2_WRITE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
+            TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETTINGS_WRITE.ToString();
+            TheVarAddress.EnumID = 6013;
+            CALRAVEL.Vars.Var VVARS_FD_SETTINGS_WRITE = _vars.Add(this, TheVarAddress);
+            VVARS_FD_SETTINGS_WRITE.ProtocolConfig.GetValuesFrom(classicProto);
+            VVARS_FD_SETTINGS_WRITE.Name = "FD Scrittura Valori Settings";
+            ((iVarToDriver)VVARS_FD_SETTINGS_WRITE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
+
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_DIGITAL_INPUT_OUTPUT_WRITE.ToString();
             TheVarAddress.EnumID = 6020;
             CALRAVEL.Vars.Var VVARS_FD_DIGITAL_INPUT_OUTPUT_WRITE = _vars.Add(this, TheVarAddress);
@@ -1005,6 +1012,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_DEVICE_FACTORY_RESET:
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_DELETE_STORED_DATA:
                 case URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETUP_LOOP_WRITE:
+                case URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETTINGS_WRITE:
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_SLAVE_ADDR:
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_BAUDRATE:
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_DATABITS:
@@ -1071,7 +1079,8 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
 
                         return aVar.Write(lista);
                     }
-                    else if (varID == URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETUP_LOOP_WRITE) {
+                    else if (varID == URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETUP_LOOP_WRITE ||
+                        varID == URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETTINGS_WRITE) {
                         ushort[] regsValues = null;
 
                         regsValues = (ushort[])((byte[])Value).BytesToObject();
@@ -1283,6 +1292,19 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
 
                             WriteOutput(varID, regsValue_VARS_FD_SAMPLING_TRANSMISSION_WRITE, _thisCommand);
                             SetVarValueByNetRequestEx(_thisCommand.Var, regsValue_VARS_FD_SAMPLING_TRANSMISSION_WRITE);
+
+                            break;
+
+                        case URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETTINGS_WRITE:
+                            aggiunta = 0;
+                            ushort[] regsValue_VARS_FD_SETTINGS_WRITE = new ushort[6];
+                            foreach (object item in _thisCommand.Args) {
+                                regsValue_VARS_FD_SETTINGS_WRITE[aggiunta] = (ushort)item;
+                                aggiunta++;
+                            }
+
+                            WriteOutput(varID, regsValue_VARS_FD_SETTINGS_WRITE, _thisCommand);
+                            SetVarValueByNetRequestEx(_thisCommand.Var, regsValue_VARS_FD_SETTINGS_WRITE);
 
                             break;
 
@@ -1587,7 +1609,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
 
                         case URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_REALTIME1:
 
-                            // The block needs at least 13 words. Each word is converted to float
+                            // The block needs at least 14 words. Each word is converted to float
                             // first, then cast to Int16 and divided by 10, for example 235 becomes
                             // 23.5.
                             ReadProcessValue(_thisCommand, varID, OutPutValue);
@@ -1597,10 +1619,10 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                             SetVarValueByNetRequestEx(30111, ReturnURT_FloatValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_OUT_RTD, OutPutValue[7]));
 
                             // Any non-zero word counts as ON.
-                            if (OutPutValue[9] > 0) SetVarValueByNetRequestEx(30114, "ON"); else SetVarValueByNetRequestEx(30114, "OFF");
-                            if (OutPutValue[10] > 0) SetVarValueByNetRequestEx(30115, "ON"); else SetVarValueByNetRequestEx(30115, "OFF");
-                            if (OutPutValue[11] > 0) SetVarValueByNetRequestEx(30116, "ON"); else SetVarValueByNetRequestEx(30116, "OFF");
-                            if (OutPutValue[12] > 0) SetVarValueByNetRequestEx(30117, "ON"); else SetVarValueByNetRequestEx(30117, "OFF");
+                            if (OutPutValue[10] > 0) SetVarValueByNetRequestEx(30114, "ON"); else SetVarValueByNetRequestEx(30114, "OFF");
+                            if (OutPutValue[11] > 0) SetVarValueByNetRequestEx(30115, "ON"); else SetVarValueByNetRequestEx(30115, "OFF");
+                            if (OutPutValue[12] > 0) SetVarValueByNetRequestEx(30116, "ON"); else SetVarValueByNetRequestEx(30116, "OFF");
+                            if (OutPutValue[13] > 0) SetVarValueByNetRequestEx(30117, "ON"); else SetVarValueByNetRequestEx(30117, "OFF");
 
                             SetVarValueByNetRequestEx((Int32)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_REALTIME1, 0);
                             break;
@@ -1711,8 +1733,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                         case URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_RETRIES:
 
                             ReadProcessValue(_thisCommand, varID, OutPutshort);
-                            // The whole list is stored as the value, not its first element.
-                            SetVarValueByNetRequestEx(40420, OutPutshort);
+                            SetVarValueByNetRequestEx(40420, OutPutshort[0]);
 
                             break;
 
@@ -2973,6 +2994,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_TX_ENABLE_WRITE:
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_TYPE:
                 case URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETUP_LOOP_WRITE:
+                case URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETTINGS_WRITE:
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_SLAVE_ADDR:
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_BAUDRATE:
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_DATABITS:

@@ -898,6 +898,10 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 						UtilData = (ushort[])((TaskCommand)cmd).Args[1];
 						res = _master.WriteMultipleRegistersWithResponse(address, 352, UtilData);
 						break;
+					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETTINGS_WRITE:
+						UtilData = (ushort[])((TaskCommand)cmd).Args[1];
+						_master.WriteMultipleRegisters(address, 100, UtilData);
+						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETUP_OUTPUT1_WRITE:
 						UtilData = (ushort[])((TaskCommand)cmd).Args[1];
 						res = _master.WriteMultipleRegistersWithResponse(address, 300, UtilData);
@@ -1186,9 +1190,9 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 						((TaskCommand)cmd).RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_REALTIME1:
-						// Reads 13 input registers from 103, which is one more than the wired
-						// REALTIME1 read.
-						UtilData = _master.ReadInputRegisters(address, 103, 13);
+						// Reads 14 input registers from 103, up to the DI2 status at 116: two more
+						// than the wired REALTIME1 read.
+						UtilData = _master.ReadInputRegisters(address, 103, 14);
 						((TaskCommand)cmd).RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_REALTIME2:
