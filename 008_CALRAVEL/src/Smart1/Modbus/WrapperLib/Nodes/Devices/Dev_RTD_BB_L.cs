@@ -1893,8 +1893,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
 
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_RETRIES:
                     SimpleReadRequest(URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_RETRIES, cmd);
-                    processValue.Add((ushort)(cmd.RtnArgs[0]));
-                    return;
+                    break;
 
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_ACK:
 
