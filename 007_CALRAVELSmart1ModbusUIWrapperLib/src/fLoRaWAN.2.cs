@@ -291,8 +291,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 
         /// <summary>
         /// The model comes from the service on a network scan or with no address text, and from
-        /// the text of _address otherwise. For example, an address containing "DM_URT_BB_L" gives "URT-BB-L" and the
-        /// header "Smart1 Modbus URT-BB-L".
+        /// the text of _address otherwise. For example, an address containing "DM_URT_BB_L" gives
+        /// "URT-BB-L" and the header "Smart1 Modbus URT-BB-L".
         /// </summary>
         protected override void LoadAfterModelDetecting()
         {

@@ -221,9 +221,9 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
         }
 
         /// <summary>
-        /// Key filter for signed decimals with a comma or dot separator. A leading 0 is refused, and so is
-        /// a 0 right after a lone minus. A comma is refused as the first character or right after a
-        /// lone minus.
+        /// Key filter for signed decimals with a comma or dot separator. A leading 0 is refused, and
+        /// so is a 0 right after a lone minus. A comma is refused as the first character or right
+        /// after a lone minus.
         /// </summary>
         private void tbUrGain_KeyPress(object sender, KeyPressEventArgs e)
         {
