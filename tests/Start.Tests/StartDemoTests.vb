@@ -54,27 +54,15 @@ Public Class StartDemoTests
         End Try
     End Sub
 
-    <Runtime.InteropServices.DllImport("__Internal")>
-    Private Shared Sub mono_dllmap_insert(assembly As IntPtr, dll As String, func As String, tdll As String, tfunc As String)
-    End Sub
-
     <Fact>
     Public Sub Demo_Smart1Modbus_ADeviceIsListedAndItsValuesChange()
-        ' The Modbus driver opens its serial port even in demo mode: a bare pseudo-terminal stands
-        ' for it (Mono's DTR/RTS call on it is answered by isatty, as in the Modbus stand-in's tests).
-        mono_dllmap_insert(IntPtr.Zero, "MonoPosixHelper", "set_signal", "libMonoPosixHelper.so", "isatty")
-        Dim link = "/tmp/ttyCALRAVEL_demo" & Process.GetCurrentProcess().Id
-        Dim pty = Process.Start(New ProcessStartInfo("socat", "pty,link=" & link & ",rawer pty,rawer") With {.UseShellExecute = False})
-        Dim f As CALRAVEL.Start.fMain = Nothing
+        ' In demo mode the driver opens no serial port: the link named does not exist.
+        Dim f = DemoScan("SMART1_MODBUS", "RS485_PORT", "/tmp/ttyCALRAVEL_demo_none", "")
         Try
-            Assert.True(StartTests.PumpUntil(Function() IO.File.Exists(link), 10), "no pseudo-terminal")
-            f = DemoScan("SMART1_MODBUS", "RS485_PORT", link, "")
             Assert.Equal({"RTD-BB-A@1"}, Found(f))
             OpenAndSeeValuesChange(f, "VAR_PT100_OUT")
         Finally
-            If f IsNot Nothing Then f.Close()
-            pty.Kill()
-            IO.File.Delete(link)
+            f.Close()
         End Try
     End Sub
 

@@ -50,6 +50,10 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
         #region IDriver
         public override bool		Connect()
 		{
+			// In simulation mode the port is never opened, as NetRequest never touches it.
+			if ( _config.Simulating == true )
+				return true;
+
 			// Any open handle is closed first so that a reconnect always reopens the port with the
 			// current settings.
 			try
