@@ -831,9 +831,20 @@ namespace CALRAVEL.NetScanLibrary
 									va.IDWOSFA = "VAR_DL_TIME";
 									break;
 
+								case "D9019":
+									ArrayModelString = "Smart1 D9019";
+									va.DeviceModelWOSFA = "DM_D9019";
+									va.IDWOSFA = "VAR_SETUP_PARAMS";
+									// The D9019 device talks its file protocol, on that protocol's
+									// default port (RalravikTCPD9019's constant).
+									netconfig2.Port.Address = ss.BaseIPAddress + "." + addressNode.ToString() + ":7945";
+									va.NetConfigWOSFA = netconfig2;
+									break;
+
 								default:
 									ArrayModelString = "Unknown Smart1 Model";
 									va.DeviceModelWOSFA = "DM_UNKNOWN";
+									va.IDWOSFA = "VAR_MODEL";
 									break;
 							}
 

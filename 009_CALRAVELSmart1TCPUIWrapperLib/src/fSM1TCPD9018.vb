@@ -113,6 +113,8 @@ Public Class fSM1TCPD9018
 
                 _writeArg = Nothing
                 _tar = Nothing
+                _writeVariable = ""
+                _dws.MonitorEnabled = False
             End If
         End Select
     End Sub

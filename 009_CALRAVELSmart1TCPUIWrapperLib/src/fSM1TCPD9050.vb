@@ -27,16 +27,16 @@ Public Class fSM1TCPD9050
         MyBase.LoadAfterModelDetecting()
 
         'swap tabs
-        Dim t1 = ctlTabs.TabPages(TAB_MANUFACTURER)
-        ' The tab at TAB_MANUFACTURER and the one after it are removed and re-added in swapped
-        ' order, so the manufacturer tab ends last. Its index then becomes 2, after info (0) and
-        ' setup (TAB_SETUP = 1).
-        Dim t2 = ctlTabs.TabPages(TAB_MANUFACTURER + 1)
+        Dim t1 = ctlTabs.TabPages("tpManufacturer")
+        ' The setup and manufacturer tabs are removed and re-added in that order, so the
+        ' manufacturer tab ends last, after info (0) and setup (TAB_SETUP = 1). The pages are taken
+        ' by name: Mono's TabControl orders the designer's pages by their child index.
+        Dim t2 = tpSetup
         ctlTabs.TabPages.Remove(t2)
         ctlTabs.TabPages.Remove(t1)
-        TAB_MANUFACTURER = 2
         ctlTabs.TabPages.Add(t2)
         ctlTabs.TabPages.Add(t1)
+        TAB_MANUFACTURER = ctlTabs.TabPages.IndexOf(t1)
 
         _modelVerbose = "Smart1 D9050 Datalogger"
         _title = "CALRAVEL Driver for Smart1 D9050 Datalogger"
@@ -519,6 +519,7 @@ Public Class fSM1TCPD9050
     End Sub
 
     Private Sub AvviaBootloader()
+        StopPolling()
         Try
             Dim bin As Object = True
             WriteInit("VAR_AVVIO", bin)
@@ -528,6 +529,7 @@ Public Class fSM1TCPD9050
     End Sub
 
     Private Sub ResetDevice()
+        StopPolling()
         Try
             Dim bin As Object = True
             WriteInit("VAR_RESET_DEVICE", bin)

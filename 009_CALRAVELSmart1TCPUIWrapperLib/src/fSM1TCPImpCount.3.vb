@@ -7,13 +7,14 @@ Partial Public Class fSM1TCPImpCount
     Protected Overrides Sub LoadAfterModelDetecting()
         MyBase.LoadAfterModelDetecting()
 
-        ' References are taken before any removal, because each Remove shifts the indices of the
-        ' pages after it.
-        Dim tpZero As TabPage = ctlTabs.TabPages(TAB_MANUFACTURER)
-        Dim tpSetup As TabPage = ctlTabs.TabPages(TAB_MANUFACTURER + 1)
-        Dim tpDatalogger As TabPage = ctlTabs.TabPages(TAB_MANUFACTURER + 2)
-        Dim tpPrinter As TabPage = ctlTabs.TabPages(TAB_MANUFACTURER + 3)
-        Dim tpAlarms As TabPage = ctlTabs.TabPages(TAB_MANUFACTURER + 4)
+        ' References are taken before any removal, by page rather than by index: Mono's
+        ' TabControl orders the designer's pages by their child index. Each local holds the page
+        ' before the one it is named after (real time, setup, datalogger, printer).
+        Dim tpZero As TabPage = ctlTabs.TabPages("tpManufacturer")
+        Dim tpSetup As TabPage = Me.tpRealTime
+        Dim tpDatalogger As TabPage = Me.tpSetup
+        Dim tpPrinter As TabPage = Me.tpDatalogger
+        Dim tpAlarms As TabPage = Me.tpPrinter
 
 
         ctlTabs.TabPages.Remove(tpAlarms)
@@ -21,9 +22,6 @@ Partial Public Class fSM1TCPImpCount
         ctlTabs.TabPages.Remove(tpDatalogger)
         ctlTabs.TabPages.Remove(tpSetup)
         ctlTabs.TabPages.Remove(tpZero)
-        ' This must match where tpZero ends up after the Adds below; changing the Add order means
-        ' changing this value too.
-        TAB_MANUFACTURER = 5
         ctlTabs.TabPages.Add(tpSetup)
         ctlTabs.TabPages.Add(tpDatalogger)
         ctlTabs.TabPages.Add(tpPrinter)
@@ -31,6 +29,7 @@ Partial Public Class fSM1TCPImpCount
         ' tpZero is added last, so the manufacturer page follows the setup, datalogger, printer
         ' and alarm pages.
         ctlTabs.TabPages.Add(tpZero)
+        TAB_MANUFACTURER = ctlTabs.TabPages.IndexOf(tpZero)
 
         _modelVerbose = "Smart1 C840 Pulse Counter"
         _title = "CALRAVEL Driver for Smart1 C840 Pulse Counter"

@@ -12,7 +12,9 @@ interval, tag, length, then the samples) that VAR_DL_EEPROM / VAR_DL_EEPROM_ACK 
 time, ending with the single byte 0xCA.
 UDP port 65535 answers the reset handshake: 0x4C -> 0x41, then 0x45 reboots the device.
 The D9019 also serves its SD card (a folder) over the "Ralravik TCP" file protocol on --d9019-port:
-"Welcome", identification, "Connected", then cmd|subcmd|len_lo|len_hi|payload requests.
+"Welcome", identification, "Connected", then cmd|subcmd|len_lo|len_hi|payload requests. Its Smart1
+pass-through (3/1 a frame, 3/2 the answer) reaches the Smart1 Wired devices on its channels (--channel,
+the Smart1 Wired stand-in's device code, imported from stubs/Smart1WiredDevice).
 
 Fault switches for trying the driver's recovery: --noise N sends N stray bytes before each reply,
 --drop N closes the connection of each of the first N requests unanswered, --mute answers
@@ -20,10 +22,16 @@ nothing until a UDP reset.
 
     python3 stubs/Smart1TCPDevice/smart1tcp_device.py [--base 127.0.0] [--first 1]
         [--models WD,D9050,PROBEETH,IMPCOUNT,METEO,D9018,D9019] [--port 1001] [--d9019-port 7945]
-        [--sd DIR] [--timeout SECS]
+        [--sd DIR] [--channel ADDR:MODEL:SERIAL:FIRMWARE]... [--timeout SECS]
+Another name in --models is a device answering that model (one the driver does not know).
 Prints "READY <ip> <model>" per device once listening; stops on SIGTERM, Ctrl-C or --timeout.
 """
-import argparse, datetime, math, os, socket, socketserver, struct, sys, threading, time
+import argparse, datetime, importlib.util, math, os, socket, socketserver, struct, sys, threading, time
+
+_spec = importlib.util.spec_from_file_location('smart1_wired_device', os.path.join(
+    os.path.dirname(os.path.abspath(__file__)), '..', 'Smart1WiredDevice', 'smart1_wired_device.py'))
+wired = importlib.util.module_from_spec(_spec)
+_spec.loader.exec_module(wired)
 
 VAR_SERIAL, VAR_FIRMWARE, VAR_MODEL, VAR_FACTORY = 1, 2, 3, 5
 VAR_DL_TIME, VAR_TRIGGER, VAR_EEPROM, VAR_REALTIME, VAR_SETUP = 16, 17, 21, 0x2D, 0x2E
@@ -54,7 +62,7 @@ def pic_float(value):
 class Device:
     def __init__(self, kind, ip, serial):
         self.kind, self.ip = kind, ip
-        self.model, firmware = MODELS[kind]
+        self.model, firmware = MODELS.get(kind, (kind, '1.0.0'))  # any other name: a model of that name
         self.lock = threading.Lock()
         self.clock_offset = datetime.timedelta(hours=-3)
         self.regs = {VAR_SERIAL: serial.encode(), VAR_FIRMWARE: firmware.encode(), VAR_MODEL: self.model.encode(),
@@ -227,6 +235,7 @@ class SdHandler(socketserver.BaseRequestHandler):
         sd, dev = self.server.sd, self.server.device
         self.request.settimeout(30)
         self.request.sendall(b'Welcome')
+        link = None  # this connection's end of the channels' bus
         try:
             ident = self.request.recv(64)
             if not ident:
@@ -302,16 +311,25 @@ class SdHandler(socketserver.BaseRequestHandler):
                     used = sum(os.path.getsize(os.path.join(r, f)) for r, _, fs in os.walk(sd) for f in fs) // 1024
                     total = self.server.sd_kb
                     self.send(c, s, struct.pack('<II', total, max(total - used, 0)))
-                elif cmd == '3' and sub == '1':  # Smart1 pass-through: keep the frame's reply
-                    reply = dev.handle(payload[3], payload[4] << 8 | payload[5], payload[6:-1]) if len(payload) >= 7 else None
-                    self.pending = reply or b''
+                elif cmd == '3' and sub == '1':  # Smart1 pass-through: the frame goes out on the channels' bus
+                    if link is None:
+                        link, far = socket.socketpair()
+                        link.settimeout(0.2)
+                        threading.Thread(target=wired.serve, args=(far, self.server.bus), daemon=True).start()
+                    link.sendall(payload)
                     self.send(c, s, b'\x01')
-                elif cmd == '3' and sub == '2':
-                    self.send(c, s, getattr(self, 'pending', b''))
+                elif cmd == '3' and sub == '2':  # the bus's answer, none yet while it is empty
+                    try:
+                        self.send(c, s, link.recv(512) if link else b'')
+                    except socket.timeout:
+                        self.send(c, s)
                 else:
                     self.send(c, s)
         except (EOFError, OSError, ValueError):
             return
+        finally:
+            if link is not None:
+                link.close()
 
 
 def make_sd(folder, dev):
@@ -358,6 +376,8 @@ def main():
     p.add_argument('--d9019-port', type=int, default=7945)
     p.add_argument('--sd', default=None, help='folder of the D9019 SD card (default: a new one under /tmp)')
     p.add_argument('--sd-kb', type=int, default=4096)
+    p.add_argument('--channel', action='append', help='a Smart1 Wired device on the D9019 channels (default: '
+                   '1:C825:SN00000901:1.02 and 2:C118:SN00000902:1.00, the addresses of the card\'s channel file)')
     p.add_argument('--noise', type=int, default=0)
     p.add_argument('--drop', type=int, default=0)
     p.add_argument('--mute', action='store_true')
@@ -378,7 +398,11 @@ def main():
             sd = opts.sd or os.path.join('/tmp', 'smart1tcp-sd-%d' % os.getpid())
             make_sd(sd, dev)
             f = Server((ip, opts.d9019_port), SdHandler)
-            f.device, f.sd, f.sd_kb = dev, sd, opts.sd_kb
+            f.device, f.sd, f.sd_kb, f.bus = dev, sd, opts.sd_kb, wired.Bus()
+            for spec in opts.channel or ['1:C825:SN00000901:1.02', '2:C118:SN00000902:1.00']:
+                addr, model, serial, firmware = spec.split(':', 3)
+                d = f.bus.devices.setdefault(int(addr), wired.Device())
+                d.regs[wired.MODEL], d.regs[wired.SERIAL], d.regs[wired.FIRMWARE] = model.encode(), serial.encode(), firmware.encode()
             servers.append(f)
         say('READY', ip, dev.model)
     for s in servers:

@@ -21,7 +21,7 @@ Public Class WindowTests
                 _answer(f)
                 _answer = Nothing
             ElseIf f.GetType().Name.Contains("MessageBox") Then
-                _messages.Add(String.Join(" ", f.Controls.Cast(Of Control)().Select(Function(c) c.Text)))
+                _messages.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)))
                 f.Close()
             End If
         Next
@@ -145,7 +145,7 @@ Public Class WindowTests
     End Sub
 
     <Fact>
-    Public Sub TheGatewayCountersShowOnTheManufacturerTab()
+    Public Sub TheGatewayCountersShowAndItsResetTimeoutIsSet()
         Dim f = Show(4, "DM_D9018")
         Assert.True(Pump(Function() Ctl(Of Label)(f, "lSN").Text = "SN00000105" AndAlso f.Enabled))
         Dim panel = Ctl(Of ctlProtectedPanel)(f, "ctlPPManufacturer")
@@ -154,17 +154,89 @@ Public Class WindowTests
         Assert.True(Pump(Function() Ctl(Of NumericUpDown)(f, "nusResTimMins").Value = 30), "the read chain ends with the reset minutes")
         Assert.Equal("3", Ctl(Of Label)(f, "lMicResCount").Text)
         Assert.Equal("5", Ctl(Of Label)(f, "lResTimCount").Text)
+        Ctl(Of NumericUpDown)(f, "nusResTimMins").Value = 45
+        Click(f, "bSetTimeout")
+        Assert.True(Pump(Function() _messages.Any(Function(m) m.Contains("Timeout set successfully."))), String.Join(";", _messages))
+        ' The finished write leaves the window's update loop idle: no error is logged after it.
+        Dim log As New IO.StringWriter
+        Dim output = Console.Out
+        Console.SetOut(log)
+        Try
+            Pump(Function() False, 1500)
+        Finally
+            Console.SetOut(output)
+        End Try
+        Assert.DoesNotContain("Object reference", log.ToString())
+        f.Close()
+        Assert.Equal(45, CInt(Read(_dev, "VAR_TIMEOUT_RESET_MIN")))
+    End Sub
+
+    <Theory>
+    <InlineData("bResetDev", "Device reset successfully.")>
+    <InlineData("bAvviaBootloader", "Bootloader started successfully.")>
+    Public Sub TheDataloggersResetAndBootloaderEndAfterTheSetupTab(button As String, message As String)
+        Dim f = Show(3, "DM_D9050")
+        Assert.True(Pump(Function() Ctl(Of Label)(f, "lSN").Text = "SN00000104" AndAlso f.Enabled))
+        Ctl(Of TabControl)(f, "ctlTabs").SelectedTab = Ctl(Of TabPage)(f, "tpSetup")
+        Dim panel = Ctl(Of ctlProtectedPanel)(f, "ctlPPSetup")
+        panel.PPLogOn(panel.PPPassword)
+        Assert.True(Pump(Function() Rows(Ctl(Of DataGridView)(f, "dgwChannels")) = 1 AndAlso f.Enabled))
+        Ctl(Of TabControl)(f, "ctlTabs").SelectedTab = Ctl(Of TabPage)(f, "tpManufacturer")
+        panel = Ctl(Of ctlProtectedPanel)(f, "ctlPPManufacturer")
+        panel.PPLogOn(panel.PPPassword)
+        Click(f, button)
+        Assert.True(Pump(Function() _messages.Any(Function(m) m.Contains(message)) AndAlso f.Enabled), String.Join(";", _messages))
+        f.Close()
+    End Sub
+
+    ''' <summary>The pulse counter's window on a page chosen by itself, its panel (if any) logged on.</summary>
+    Private Function ShowCounterPage(page As String, Optional panel As String = Nothing) As Form
+        Dim f = Show(5, "DM_IMPCOUNT")
+        Assert.True(Pump(Function() Ctl(Of Label)(f, "lSN").Text = "SN00000106" AndAlso f.Enabled))
+        Ctl(Of TabControl)(f, "ctlTabs").SelectedTab = Ctl(Of TabPage)(f, page)
+        If panel IsNot Nothing Then Ctl(Of ctlProtectedPanel)(f, panel).PPLogOn(Ctl(Of ctlProtectedPanel)(f, panel).PPPassword)
+        Return f
+    End Function
+
+    <Fact>
+    Public Sub TheCountersRealTimePagePollsTheCounters()
+        Dim f = ShowCounterPage("tpRealTime")
+        Assert.True(Pump(Function() Ctl(Of Label)(f, "lMean1").Text = FormatNumber(1.5, 2)), Ctl(Of Label)(f, "lMean1").Text & String.Join(";", _messages))
+        Assert.Equal("Stop Polling", Ctl(Of Button)(f, "bStartPolling").Text)
         f.Close()
     End Sub
 
     <Fact>
-    Public Sub TheSdDataloggerWindowListsTheChannels()
+    Public Sub TheCountersDataloggerAndPrinterPagesReadTheirSettings()
+        Dim f = ShowCounterPage("tpDatalogger", "ctlPPDatalogger")
+        Assert.True(Pump(Function() Ctl(Of TextBox)(f, "tbSetCount1").Text = "0" AndAlso f.Enabled), String.Join(";", _messages))
+        Ctl(Of TabControl)(f, "ctlTabs").SelectedTab = Ctl(Of TabPage)(f, "tpPrinter")
+        Assert.True(Pump(Function() Ctl(Of TextBox)(f, "tbText1").Text.Trim() = "CALRAVEL" AndAlso f.Enabled), String.Join(";", _messages))
+        Assert.Empty(_messages)
+        f.Close()
+    End Sub
+
+    ''' <summary>
+    ''' The channel list, then a channel's double-click: the Smart1 Wired device behind it (the
+    ''' stand-in's C118 on address 2) opens through the pass-through, and closing it brings the
+    ''' D9019 window back.
+    ''' </summary>
+    <Fact>
+    Public Sub TheSdDataloggerListsTheChannelsAndOpensAChannelsDevice()
         Dim f = Show(6, "DM_D9019", 7945, "VAR_SETUP_PARAMS")
         Dim menuSelect = f.GetType().GetMethod("MenuSelectElse", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
         menuSelect.Invoke(f, New Object() {"Setup"})
         Dim grid = Ctl(Of DataGridView)(f, "dgwChannels")
         Assert.True(Pump(Function() Rows(grid) = 2), Rows(grid) & " " & String.Join(";", _messages))
         Assert.Equal("Humidity", CStr(grid.Rows(1).Cells(1).Value))
+        Dim doubleClick = GetType(DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        doubleClick.Invoke(grid, New Object() {New DataGridViewCellEventArgs(1, 1)})
+        Dim channel = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(w) w.GetType().Name = "fSM1WC118")
+        Assert.True(channel IsNot Nothing, String.Join(";", _messages))
+        Assert.False(f.Visible)
+        Assert.True(Pump(Function() Ctl(Of Label)(channel, "lFirmwareVersion").Text = "1.00" AndAlso Ctl(Of Label)(channel, "lSN").Text = "SN00000902"), String.Join(";", _messages))
+        channel.Close()
+        Assert.True(Pump(Function() f.Visible))
         f.Close()
     End Sub
 

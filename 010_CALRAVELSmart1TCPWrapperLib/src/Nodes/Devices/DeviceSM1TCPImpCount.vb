@@ -1719,6 +1719,8 @@ Namespace Nodes.Devices
                     VARS_SM1TCP.VAR_DL_TRIGGERTIME, _
                     VARS_SM1TCP.VAR_REALTIME_PARAMS, _
                     VARS_SM1TCP.VAR_SETUP_PARAMS, _
+                    VARS_SM1TCP.VAR_RESET, _
+                    VARS_SM1TCP.VAR_PRINTER_SETTINGS, _
                     VARS_SM1TCP.VAR_DL_CHANNEL1, _
                     VARS_SM1TCP.VAR_DL_CHANNEL2, _
                     VARS_SM1TCP.VAR_DL_CHANNEL3, _
