@@ -178,9 +178,8 @@ Partial Public Class fSM1TCPD9019
 
     ''' <summary>
     ''' Opens the window of the Smart1 device on the double-clicked channel, reached through this
-    ''' device's Smart1 pass-through, in a node collection of its own. The device is asked its model
-    ''' first, as a Smart1 Wired scan asks it, and opened as that model (an unknown one as
-    ''' DM_UNKNOWN). This window hides until that one closes (FormClosedEventHandler, finishFD).
+    ''' device's Smart1 pass-through, in a node collection of its own. This window hides until that
+    ''' one closes (FormClosedEventHandler, finishFD).
     ''' </summary>
     Private Sub ucChannels_dgwChannelsCellDoubleClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles ucChannels.dgwChannelsCellDoubleClick
         If e.RowIndex < 0 OrElse _channels Is Nothing OrElse e.RowIndex >= _channels.Length Then Exit Sub
@@ -195,15 +194,10 @@ Partial Public Class fSM1TCPD9019
             va.DeviceModel = "DM_UNKNOWN"
             va.DeviceAddress = _channels(e.RowIndex).ADDRESS.ToString
             va.ID = "VAR_MODEL"
-            Dim v = AddChannelDevice(va)
-            Dim ta = v.Read(New ArrayList)
-            ZabutLegacy.Calcara.TaskAsyncResult.WaitForComplete(ta)
-            If Not ta.Success Then Throw ta.Error
-            pr_nodes.Online = False
-            pr_nodes.Dispose()
-            va.DeviceModel = "DM_" & CStr(v.Value).Split(ChrW(0))(0).Trim().Replace("-", "")
-            va.ID = "VAR_SERIAL_NUMBER"
-            v = AddChannelDevice(va)
+            pr_nodes = New CALRAVEL.Nodes.Nodes
+            Dim v = pr_nodes.Add(va)
+            v.Parent.Parent.Parent.Driver.ExtDriver = New RalravikTCPD9019
+            pr_nodes.Online = True
             pr_dw = v.Parent.DeviceWindow
             pr_dw.IsManufacturerLogon = _IsManufacturerLogon
             pr_dw.IsMaintenanceLogon = _IsMaintenanceLogon
@@ -218,14 +212,6 @@ Partial Public Class fSM1TCPD9019
             Windows.Forms.MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
     End Sub
-
-    Private Function AddChannelDevice(va As CALRAVEL.Vars.VarAddress) As CALRAVEL.Vars.Var
-        pr_nodes = New CALRAVEL.Nodes.Nodes
-        Dim v = pr_nodes.Add(va)
-        v.Parent.Parent.Parent.Driver.ExtDriver = New RalravikTCPD9019
-        pr_nodes.Online = True
-        Return v
-    End Function
 
     Private Sub ucManufacturer_bSetClick(sender As Object, e As EventArgs) Handles ucManufacturer.bSetClick
         _service.SetLogVar(_address, "SDMemThreshold", CDbl(ucManufacturer.nudSDMemDelTresh.Value))

@@ -218,8 +218,8 @@ Public Class WindowTests
 
     ''' <summary>
     ''' The channel list, then a channel's double-click: the Smart1 Wired device behind it (the
-    ''' stand-in's C118 on address 2) opens through the pass-through, and closing it brings the
-    ''' D9019 window back.
+    ''' stand-in's C118 on address 2) opens as an unknown Smart1 Wired device through the
+    ''' pass-through, and closing it brings the D9019 window back.
     ''' </summary>
     <Fact>
     Public Sub TheSdDataloggerListsTheChannelsAndOpensAChannelsDevice()
@@ -231,7 +231,7 @@ Public Class WindowTests
         Assert.Equal("Humidity", CStr(grid.Rows(1).Cells(1).Value))
         Dim doubleClick = GetType(DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
         doubleClick.Invoke(grid, New Object() {New DataGridViewCellEventArgs(1, 1)})
-        Dim channel = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(w) w.GetType().Name = "fSM1WC118")
+        Dim channel = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(w) w.GetType().Name = "fSM1WUnknown")
         Assert.True(channel IsNot Nothing, String.Join(";", _messages))
         Assert.False(f.Visible)
         Assert.True(Pump(Function() Ctl(Of Label)(channel, "lFirmwareVersion").Text = "1.00" AndAlso Ctl(Of Label)(channel, "lSN").Text = "SN00000902"), String.Join(";", _messages))
