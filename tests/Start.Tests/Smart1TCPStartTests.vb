@@ -9,13 +9,7 @@ Partial Public Class StartTests
         Using standIn As New DeviceStandIn(175, "D9019,C999")
             Dim f = NewWindow("SMART1_TCP", "TCPIP_PORT")
             Try
-                f.nudFrom.Value = 175
-                f.nudTo.Value = 176
-                f.nudTimeout.Value = 1000
-                f.btnScan.PerformClick()
-                Assert.True(PumpUntil(Function() ScanDone(f), 60), "scan did not complete")
-                Dim found = f.lvDevices.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text & "@" & i.SubItems(1).Text).ToArray()
-                Assert.Equal({"Smart1 D9019@127.0.0.175", "Unknown Smart1 Model@127.0.0.176"}, found)
+                Assert.Equal({"Smart1 D9019@127.0.0.175", "Unknown Smart1 Model@127.0.0.176"}, ScanFound(f, 175, 176))
                 Dim windows As New List(Of String)
                 For Each item As ListViewItem In f.lvDevices.Items
                     Dim device = f.OpenDevice(CType(item.Tag, CALRAVEL.NetScanLibrary.ScanResults))

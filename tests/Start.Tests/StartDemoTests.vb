@@ -20,10 +20,6 @@ Public Class StartDemoTests
         Return f
     End Function
 
-    Private Shared Function Found(f As CALRAVEL.Start.fMain) As String()
-        Return f.lvDevices.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text & "@" & i.SubItems(1).Text).ToArray()
-    End Function
-
     ''' <summary>
     ''' Opens the first device found as a user does and waits for the simulated var's value to
     ''' change: the node's simulator samples a sine every 10 s (the var's interval).
@@ -43,24 +39,15 @@ Public Class StartDemoTests
         Assert.Equal(simulated, CSng(v.Value))
     End Sub
 
-    <Fact>
-    Public Sub Demo_Smart1Wired_TheProbeOfTheSettingsIsListedAndItsValuesChange()
-        Dim f = DemoScan("SMART1_WIRED", "ASYMETRIC_SERIAL_PORT", "COM21", "DM_URT_232")
+    ''' <summary>Smart1 Wired: the probe the settings name; Smart1 Modbus: no serial port is opened (the link named does not exist).</summary>
+    <Theory>
+    <InlineData("SMART1_WIRED", "ASYMETRIC_SERIAL_PORT", "COM21", "DM_URT_232", "Smart1 URT Probe@1", "VAR_URT_TEMPERATURE")>
+    <InlineData("SMART1_MODBUS", "RS485_PORT", "/tmp/ttyCALRAVEL_demo_none", "", "RTD-BB-A@1", "VAR_PT100_OUT")>
+    Public Sub Demo_ADeviceIsListedAndItsValuesChange(deviceType As String, portType As String, port As String, simulating As String, listed As String, varId As String)
+        Dim f = DemoScan(deviceType, portType, port, simulating)
         Try
-            Assert.Equal({"Smart1 URT Probe@1"}, Found(f))
-            OpenAndSeeValuesChange(f, "VAR_URT_TEMPERATURE")
-        Finally
-            f.Close()
-        End Try
-    End Sub
-
-    <Fact>
-    Public Sub Demo_Smart1Modbus_ADeviceIsListedAndItsValuesChange()
-        ' In demo mode the driver opens no serial port: the link named does not exist.
-        Dim f = DemoScan("SMART1_MODBUS", "RS485_PORT", "/tmp/ttyCALRAVEL_demo_none", "")
-        Try
-            Assert.Equal({"RTD-BB-A@1"}, Found(f))
-            OpenAndSeeValuesChange(f, "VAR_PT100_OUT")
+            Assert.Equal({listed}, StartTests.Found(f))
+            OpenAndSeeValuesChange(f, varId)
         Finally
             f.Close()
         End Try
@@ -81,7 +68,7 @@ Public Class StartDemoTests
         IO.File.WriteAllBytes(file, ZabutLegacy.Adranon.BinSerializeEx.ObjectToBytes(saved))
         Dim f = DemoScan("C308", "ASYMETRIC_SERIAL_PORT", "COM21", file)
         Try
-            Assert.Equal({"C308 Temp 1F Datalogger@00000000C3082241"}, Found(f))
+            Assert.Equal({"C308 Temp 1F Datalogger@00000000C3082241"}, StartTests.Found(f))
             Dim device = f.OpenDevice(CType(f.lvDevices.Items(0).Tag, CALRAVEL.NetScanLibrary.ScanResults))
             Assert.True(device IsNot Nothing, f.txtInfo.Text)
             Dim window = CType(device.DeviceWindow, Form)

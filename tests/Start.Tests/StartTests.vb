@@ -28,18 +28,27 @@ Public Class StartTests
         Return f.btnScan.Text = "Scan" AndAlso f.btnScan.Enabled
     End Function
 
+    ''' <summary>The devices the window lists, as model@address.</summary>
+    Friend Shared Function Found(f As CALRAVEL.Start.fMain) As String()
+        Return f.lvDevices.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text & "@" & i.SubItems(1).Text).ToArray()
+    End Function
+
+    ''' <summary>Scans the address range as a user does and returns what the window lists.</summary>
+    Private Shared Function ScanFound(f As CALRAVEL.Start.fMain, from As Integer, [to] As Integer) As String()
+        f.nudFrom.Value = from
+        f.nudTo.Value = [to]
+        f.nudTimeout.Value = 1000
+        f.btnScan.PerformClick()
+        Assert.True(PumpUntil(Function() ScanDone(f), 60), "scan did not complete")
+        Return Found(f)
+    End Function
+
     <Fact>
     Public Sub Scan_Smart1TCP_ListsTheStandInDevicesAndOpensOne()
         Using standIn As New DeviceStandIn(171, "WD,D9050")
             Dim f = NewWindow("SMART1_TCP", "TCPIP_PORT")
             Try
-                f.nudFrom.Value = 170
-                f.nudTo.Value = 172
-                f.nudTimeout.Value = 1000
-                f.btnScan.PerformClick()
-                Assert.True(PumpUntil(Function() ScanDone(f), 60), "scan did not complete")
-                Dim found = f.lvDevices.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text & "@" & i.SubItems(1).Text).ToArray()
-                Assert.Equal({"Smart1 WatchDog@127.0.0.171", "Smart1 D9050@127.0.0.172"}, found)
+                Assert.Equal({"Smart1 WatchDog@127.0.0.171", "Smart1 D9050@127.0.0.172"}, ScanFound(f, 170, 172))
 
                 Dim device = f.OpenDevice(CType(f.lvDevices.Items(0).Tag, CALRAVEL.NetScanLibrary.ScanResults))
                 Assert.True(device IsNot Nothing, f.txtInfo.Text)
