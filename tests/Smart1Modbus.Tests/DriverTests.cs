@@ -54,6 +54,7 @@ namespace Smart1Modbus.Tests
         {
             Assert.True(ar.WaitForComplete(20000), "task not completed");
             Assert.True(ar.Success, ar.Error == null ? "failed" : ar.Error.Message);
+            System.Threading.Thread.Sleep(300); // a task queued while the last one finishes takes its result
         }
 
         private static object Read(Device device, string id)
@@ -125,6 +126,7 @@ namespace Smart1Modbus.Tests
             Device urt = Add(1, "DM_URT", "VAR_PASSWORD_CTRL").Parent;
             TaskAsyncResult wrong = urt.ExecuteVarWrite("VAR_PASSWORD_CTRL", 4321);
             Assert.True(wrong.WaitForComplete(20000));
+            System.Threading.Thread.Sleep(300);
             Assert.False(wrong.Success);
             Assert.Equal(CALRAVEL_ERR.ERR_MOD_PWD_MANUFACTURER_ERRATA, ((CALRAVELException)wrong.Error).ErrCode);
             Done(urt.ExecuteVarWrite("VAR_PASSWORD_CTRL", 1234));
