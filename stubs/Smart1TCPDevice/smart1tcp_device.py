@@ -400,9 +400,7 @@ def main():
             f = Server((ip, opts.d9019_port), SdHandler)
             f.device, f.sd, f.sd_kb, f.bus = dev, sd, opts.sd_kb, wired.Bus()
             for spec in opts.channel or ['1:C825:SN00000901:1.02', '2:C118:SN00000902:1.00']:
-                addr, model, serial, firmware = spec.split(':', 3)
-                d = f.bus.devices.setdefault(int(addr), wired.Device())
-                d.regs[wired.MODEL], d.regs[wired.SERIAL], d.regs[wired.FIRMWARE] = model.encode(), serial.encode(), firmware.encode()
+                f.bus.add(spec)
             servers.append(f)
         say('READY', ip, dev.model)
     for s in servers:

@@ -59,6 +59,12 @@ class Bus:
         self.devices = {}
         self.lock = threading.Lock()
 
+    def add(self, spec):
+        """A device on the bus from ADDR:MODEL:SERIAL:FIRMWARE."""
+        addr, model, serial, firmware = spec.split(":", 3)
+        dev = self.devices.setdefault(int(addr), Device())
+        dev.regs[MODEL], dev.regs[SERIAL], dev.regs[FIRMWARE] = model.encode("latin-1"), serial.encode("latin-1"), firmware.encode("latin-1")
+
     def answer(self, addr, code, data):
         """Status and data for one request, or None for no answer."""
         dev = self.devices.get(addr)
@@ -153,9 +159,7 @@ def main():
     a = ap.parse_args()
     bus = Bus()
     for d in a.device:
-        addr, model, serial, firmware = d.split(":", 3)
-        dev = bus.devices.setdefault(int(addr), Device())
-        dev.regs[MODEL], dev.regs[SERIAL], dev.regs[FIRMWARE] = model.encode("latin-1"), serial.encode("latin-1"), firmware.encode("latin-1")
+        bus.add(d)
     for r in a.reg:
         addr, code, data = r.split(":")
         bus.devices[int(addr)].regs[int(code, 16)] = bytes.fromhex(data)
