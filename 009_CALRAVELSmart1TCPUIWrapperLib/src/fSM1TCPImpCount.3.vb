@@ -168,6 +168,8 @@ Partial Public Class fSM1TCPImpCount
                         Return
                     Else
                         _writeVariable = "RTC"
+                        _initTime = Now
+                        _dws.MonitorEnabled = True
                     End If
                 End If
 
@@ -363,6 +365,7 @@ Partial Public Class fSM1TCPImpCount
                 ' The device time is shown only once a polled VAR_DL_TIME value has been acquired.
                 If _service.Var_GetPolledValueAcquired(_address, "VAR_DL_TIME") Then
                     AggiornaDeviceTime(CDate(_service.Var_GetValue(_address, "VAR_DL_TIME")))
+                    _initTime = Now
                 End If
 
 

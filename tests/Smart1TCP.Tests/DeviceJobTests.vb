@@ -331,10 +331,17 @@ Public Class SdDataloggerTests
 
     <Fact>
     Public Sub TheChannelListIsReadFromTheCard()
+        ' The second channel gets a sampling time and an address above 127.
+        Dim file = IO.Path.Combine(DeviceStandIn.SdFolder(_device.First), "FileChSMART1.dat")
+        Dim records = IO.File.ReadAllBytes(file)
+        records(128) = 180
+        records(128 + 61) = 200
+        IO.File.WriteAllBytes(file, records)
         Dim dev = Open(_nodes, _device.Ip(0), "DM_D9019", 7945, "VAR_SETUP_PARAMS")
         Dim channels = CType(Read(dev, "VAR_SETUP_PARAMS"), D9019Channel())
         Assert.Equal({"Temperature", "Humidity"}, channels.Select(Function(c) c.CHANNEL_NAME).ToArray())
-        Assert.Equal(2, channels(1).ADDRESS)
+        Assert.Equal(180, channels(1).SAMP_TIME)
+        Assert.Equal(200, channels(1).ADDRESS)
         Assert.Equal("%", channels(1).UnitMis)
     End Sub
 

@@ -9,7 +9,7 @@ Imports CALRAVEL.Controls
 ''' </summary>
 Public Class WindowTests
     Implements IDisposable
-    Private ReadOnly _device As New DeviceStandIn(101, "WD,PROBEETH,METEO,D9050,D9018,IMPCOUNT,D9019,WD")
+    Private ReadOnly _device As New DeviceStandIn(101, "WD,PROBEETH,METEO,D9050,D9018,IMPCOUNT,D9019,XYZ9")
     Private ReadOnly _nodes As New Nodes
     Private ReadOnly _messages As New List(Of String)
     Private _answer As Action(Of Form)
@@ -206,12 +206,21 @@ Public Class WindowTests
         f.Close()
     End Sub
 
+    ''' <summary>
+    ''' Back on the datalogger page, the device clock runs again and past the window's 60 s wait:
+    ''' that wait is moved to 20 s from its end, and 25 s pass with no timeout box.
+    ''' </summary>
     <Fact>
     Public Sub TheCountersDataloggerAndPrinterPagesReadTheirSettings()
         Dim f = ShowCounterPage("tpDatalogger", "ctlPPDatalogger")
         Assert.True(Pump(Function() Ctl(Of TextBox)(f, "tbSetCount1").Text = "0" AndAlso f.Enabled), String.Join(";", _messages))
         Ctl(Of TabControl)(f, "ctlTabs").SelectedTab = Ctl(Of TabPage)(f, "tpPrinter")
         Assert.True(Pump(Function() Ctl(Of TextBox)(f, "tbText1").Text.Trim() = "CALRAVEL" AndAlso f.Enabled), String.Join(";", _messages))
+        Ctl(Of TabControl)(f, "ctlTabs").SelectedTab = Ctl(Of TabPage)(f, "tpDatalogger")
+        GetType(DeviceWindowPlus).GetField("_initTime", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(f, Date.Now.AddSeconds(-40))
+        Dim clock = Ctl(Of Label)(f, "lblTimeDevice").Text
+        Pump(Function() _messages.Count > 0, 25000)
+        Assert.NotEqual(clock, Ctl(Of Label)(f, "lblTimeDevice").Text)
         Assert.Empty(_messages)
         f.Close()
     End Sub
@@ -242,13 +251,8 @@ Public Class WindowTests
 
     <Fact>
     Public Sub TheUnknownDevicesWindowShowsItsModel()
-        Dim v = _nodes.Add(Address(_device.Ip(7) & ":1001", "DM_UNKNOWN", "VAR_MODEL"))
-        _nodes.Online = True
-        Done(v.Read(New ArrayList))
-        Dim w = v.Parent.DeviceWindow
-        w.Show()
-        Dim f = CType(w, Form)
-        Assert.True(Pump(Function() Ctl(Of Label)(f, "lblInfo").Text.Contains("Model: WATCHDOG")))
+        Dim f = Show(7, "DM_UNKNOWN", id:="VAR_MODEL")
+        Assert.Equal(String.Format("Model: XYZ9{0}Serial number: SN00000108{0}Firmware version: 1.0.0", vbCrLf), Ctl(Of Label)(f, "lblInfo").Text)
         f.Close()
     End Sub
 

@@ -233,9 +233,9 @@ Public Class DeviceSM1TCPD9019
             SM1TCP.Disconnect()
         End If
 
-        ' The channel file is encoded as ASCII before decoding, so any non-ASCII character arrives
-        ' as "?".
-        Dim ch() As D9019Channel = RalravikTCPD9019.DecodeChannles(New System.Text.ASCIIEncoding().GetBytes(filedat))
+        ' Code page 28591 turns the channel file's text back into its bytes unchanged, those above
+        ' 127 (sampling times, addresses) included.
+        Dim ch() As D9019Channel = RalravikTCPD9019.DecodeChannles(System.Text.Encoding.GetEncoding(28591).GetBytes(filedat))
 
         Channels = ch
         Me.SetVarValueByNetRequestEx(cmd.Var, Channels)

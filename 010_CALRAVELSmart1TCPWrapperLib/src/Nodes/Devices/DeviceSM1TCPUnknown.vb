@@ -268,7 +268,7 @@ Namespace Nodes.Devices
         End Sub
 
         Public Overrides Function ExecuteVarRead(ByVal VarName As String) As TaskAsyncResult
-            Return Nothing
+            Return Vars.ItemFromID(VarName).Read(New ArrayList)
         End Function
 
         Public Overrides Function ExecuteVarWrite(ByVal VarName As String, ByVal Value As Object) As TaskAsyncResult

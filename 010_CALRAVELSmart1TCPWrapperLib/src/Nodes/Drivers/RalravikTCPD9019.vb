@@ -334,10 +334,10 @@ Namespace Nodes.Drivers
                     'normal response
                     Dim payloadLength As Integer = rec(2) + (rec(3) * 256)
 
-                    intfilecontent &= ae.GetString(rec, 4, payloadLength)
+                    intfilecontent &= Text.Encoding.GetEncoding(28591).GetString(rec, 4, payloadLength)
 
                     ' Percentage of the announced size received so far. For example, 2500
-                    ' characters of a 10000-byte file gives 25. ASCII decoding yields one
+                    ' characters of a 10000-byte file gives 25. Code page 28591 decodes one
                     ' character per byte, so the string length counts bytes.
                     _DownloadProgress = (intfilecontent.Length * 100L) / size
 
@@ -458,7 +458,7 @@ Namespace Nodes.Drivers
                     'normal response
                     Dim payloadLength As Integer = rec(2) + (rec(3) * 256)
 
-                    intfilecontent &= ae.GetString(rec, 4, payloadLength)
+                    intfilecontent &= Text.Encoding.GetEncoding(28591).GetString(rec, 4, payloadLength)
 
                     ' stream is updated after every chunk, so a caller keeps the records read so
                     ' far even when a later step returns False.
