@@ -279,6 +279,9 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                     }
                     break;
                 case "VARS_FD_SAMPLING_TRANSMISSION":    // **************************************************************************************
+                    // As the cases around it, the values are taken once the read has completed.
+                    if (!_dws.Vars["VARS_FD_SAMPLING_TRANSMISSION"].ValueIsAcquired)
+                        break;
                     // Lora_SamplTrans_AfterW marks this read as a write check. It is cleared
                     // first, so a later plain read repopulates the controls instead of checking
                     // them again.

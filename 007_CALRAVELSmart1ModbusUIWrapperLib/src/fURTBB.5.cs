@@ -224,7 +224,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				switch (ActionNow)
 				{
 				case Action.CalWizard:
-					ucCalWIZ_Urt.lbUrtReadingValue.Text = ((object)_service.GetVarProp(_address, "VAR_UR_OUT", "Value")).ToString();
+					ucCalWIZ_Urt.lbUrtReadingValue.Text = Convert.ToString(_service.GetVarProp(_address, "VAR_UR_OUT", "Value"), CultureInfo.InvariantCulture);
 					_initTime = DateTime.Now;
 					monitoredVar.ReadIfNotBusy();
 					break;
@@ -272,7 +272,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					switch (ActionNow)
 					{
 					case Action.CalWizard:
-						ucCalWIZ_PT100.lbTempReadingValue.Text = ((object)_service.GetVarProp(_address, "VAR_PT100_OUT", "Value")).ToString();
+						ucCalWIZ_PT100.lbTempReadingValue.Text = Convert.ToString(_service.GetVarProp(_address, "VAR_PT100_OUT", "Value"), CultureInfo.InvariantCulture);
 						_initTime = DateTime.Now;
 						monitoredVar.ReadIfNotBusy();
 						break;
@@ -329,7 +329,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				case Action.CalWizard:
 					// Temperature is shown in the humidity reading label of the wizard, the same
 					// label used for the humidity value.
-					ucCalWIZ_Urt.lbUrtReadingValue.Text = ((object)_service.GetVarProp(_address, "VAR_T_OUT", "Value")).ToString();
+					ucCalWIZ_Urt.lbUrtReadingValue.Text = Convert.ToString(_service.GetVarProp(_address, "VAR_T_OUT", "Value"), CultureInfo.InvariantCulture);
 					_initTime = DateTime.Now;
 					monitoredVar.ReadIfNotBusy();
 					break;

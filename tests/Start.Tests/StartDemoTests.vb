@@ -48,9 +48,33 @@ Public Class StartDemoTests
         Try
             Assert.Equal({listed}, StartTests.Found(f))
             OpenAndSeeValuesChange(f, varId)
+            If deviceType = "SMART1_MODBUS" Then SeeTheRealTimePageChange()
         Finally
             f.Close()
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Smart1 Modbus: the simulated RTD-BB-A's window shows its model, and its Real Time page reads the
+    ''' simulated temperature, read again until the simulator has moved it.
+    ''' </summary>
+    Private Shared Sub SeeTheRealTimePageChange()
+        Dim w As Object = Application.OpenForms.Cast(Of Form)().Single(Function(x) x.GetType().Name = "fURTBB")
+        ' The installer's menu, as the Login page opens it after the installer's password; it reads the Overview.
+        w.GetType().GetMethod("LoginInstaller", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(w, Nothing)
+        Assert.True(StartTests.PumpUntil(Function() w.ucOverView.lModuloNameValue.Text = "RTD-BB-A" AndAlso Not CStr(w.ucOverView.lDeviceID_Value.Text).StartsWith("-"), 20), CStr(w.ucOverView.lModuloNameValue.Text))
+        Dim tree = CType(CType(w, Form).Controls.Find("tvMenu", True)(0), TreeView)
+        tree.SelectedNode = tree.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "Data Acquisition").Nodes(0)
+        Dim page = Function(name As String) CType(w.ucRealTime, Control).Controls.Find(name, True)(0)
+        Assert.Equal("PT100", page("lSensorTypeValue").Text)
+        Dim read = Function() As String
+                       CType(page("bReadRealTime"), Button).PerformClick()
+                       Dim value As Single
+                       Assert.True(StartTests.PumpUntil(Function() Single.TryParse(page("lTempValue").Text, value) AndAlso CType(w, Form).Enabled, 20), page("lTempValue").Text)
+                       Return page("lTempValue").Text
+                   End Function
+        Dim first = read()
+        Assert.True(StartTests.PumpUntil(Function() read() <> first, 40), "the Real Time temperature stayed " & first)
     End Sub
 
     <Fact>

@@ -76,7 +76,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 }
                 if (float.TryParse(this.txtTempDes.Text, out PT100_OUT_Point1_ValueDes))
                 {
-                    PT100_OUT_Point1_ValueDes = (float.Parse(this.txtTempDes.Text, CultureInfo.InvariantCulture));
+                    PT100_OUT_Point1_ValueDes = (float.Parse(this.txtTempDes.Text.Replace(',', '.'), CultureInfo.InvariantCulture));
                 }
                 else
                 {
@@ -119,7 +119,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             }
             if (float.TryParse(this.txtTempDes.Text, out PT100_OUT_Point2_ValueDes))
             {
-                PT100_OUT_Point2_ValueDes = (float.Parse(this.txtTempDes.Text, CultureInfo.InvariantCulture));
+                PT100_OUT_Point2_ValueDes = (float.Parse(this.txtTempDes.Text.Replace(',', '.'), CultureInfo.InvariantCulture));
             }
             else
             {
@@ -137,12 +137,12 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             {
                 MessageBox.Show("Errore nel Calcolo Valori di Calibrazione.", "Attenzione",
                             MessageBoxButtons.OK, MessageBoxIcon.Error);
+                return;
             }
 
-            // The result is written both to the form value and to the text boxes of ucCalPT100.
-            this.thisformInvoke.PT100_GAIN_Value = PT100_Gain;
+            // The result goes to the text boxes of ucCalPT100 only: the form values keep what the
+            // device holds, so Set Parameters sees the change and writes it.
             this.thisformInvoke.ucCalPT100.tbGain_PT100.Text = PT100_Gain.ToString();
-            this.thisformInvoke.PT100_OFFSET_Value = PT100_Offset;
             this.thisformInvoke.ucCalPT100.tbOffset_PT100.Text = PT100_Offset.ToString();
 
             this.SendToBack();
@@ -151,8 +151,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
         /// <summary>
         /// Filter for the desired value. It blocks '0' straight after a lone '-' and blocks ',' as
-        /// the first character or right after '-'. It accepts one ',' and one '-'. Otherwise only
-        /// keys passing IsNumeric, plus Backspace, are kept.
+        /// the first character or right after '-'. It accepts one ',' or '.' and one '-'. Otherwise
+        /// only keys passing IsNumeric, plus Backspace, are kept.
         /// </summary>
         private void txtTempDes_KeyPress(object sender, KeyPressEventArgs e)
         {
@@ -175,7 +175,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             {
                 return;
             }
-            if (e.KeyChar == ',' && txtTempDes.Text.IndexOf(',') < 0)
+            if ((e.KeyChar == ',' || e.KeyChar == '.') && txtTempDes.Text.IndexOfAny(new[] { ',', '.' }) < 0)
             {
                 return;
             }

@@ -100,7 +100,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 if (
                     float.TryParse(txtTempDes.Text, out UR_OUT_Point1_ValueDES))
                 {
-                    UR_OUT_Point1_ValueDES = float.Parse(txtTempDes.Text, System.Globalization.CultureInfo.InvariantCulture);
+                    UR_OUT_Point1_ValueDES = float.Parse(txtTempDes.Text.Replace(',', '.'), System.Globalization.CultureInfo.InvariantCulture);
                 }
                 else
                 {
@@ -129,7 +129,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 if (
                     float.TryParse(txtTempDes.Text, out UR_OUT_Point2_ValueDES))
                 {
-                    UR_OUT_Point2_ValueDES = float.Parse(txtTempDes.Text, System.Globalization.CultureInfo.InvariantCulture);
+                    UR_OUT_Point2_ValueDES = float.Parse(txtTempDes.Text.Replace(',', '.'), System.Globalization.CultureInfo.InvariantCulture);
                 }
                 else
                 {
@@ -137,8 +137,17 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                     return;
                 }
 
-                // After humidity point 2 the wizard moves on to temperature point 1. Skip is
-                // disabled so the flow cannot jump again.
+                string gainEOffsetString = null;
+                if (!thisformInvoke.CalcolaGainEOffset(ref UR_Gain, ref UR_Offset, UR_OUT_Point1_Reading, UR_OUT_Point1_ValueDES,
+                    UR_OUT_Point2_Reading, UR_OUT_Point2_ValueDES, ref gainEOffsetString))
+                {
+                    MessageBox.Show("Errore nel Calcolo Valori di Calibrazione.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                    return;
+                }
+
+                // After humidity point 2 the wizard moves on to temperature point 1, with the
+                // humidity result in the calibration boxes. Skip is disabled so the flow cannot
+                // jump again.
                 gbSignal.Text = "Point 1 Signal";
                 lTipoSensore.Text = "SENSORE TEMPERATURA";
                 txtTempDes.Text = string.Empty;
@@ -167,7 +176,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 if (
                     float.TryParse(txtTempDes.Text, out T_OUT_Point1_ValueDES))
                 {
-                    T_OUT_Point1_ValueDES = float.Parse(txtTempDes.Text, System.Globalization.CultureInfo.InvariantCulture);
+                    T_OUT_Point1_ValueDES = float.Parse(txtTempDes.Text.Replace(',', '.'), System.Globalization.CultureInfo.InvariantCulture);
                 }
                 else
                 {
@@ -236,7 +245,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 if (
                     float.TryParse(txtTempDes.Text, out UR_OUT_Point2_ValueDES))
                 {
-                    UR_OUT_Point2_ValueDES = float.Parse(txtTempDes.Text, System.Globalization.CultureInfo.InvariantCulture);
+                    UR_OUT_Point2_ValueDES = float.Parse(txtTempDes.Text.Replace(',', '.'), System.Globalization.CultureInfo.InvariantCulture);
                 }
                 else
                 {
@@ -248,6 +257,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                     UR_OUT_Point2_Reading, UR_OUT_Point2_ValueDES, ref gainEOffsetString))
                 {
                     MessageBox.Show("Errore nel Calcolo Valori di Calibrazione.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                    return;
                 }
 
                 // Bounds are inclusive. Exactly -100 or 100 is accepted; anything beyond stops
@@ -288,7 +298,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 if (
                     float.TryParse(txtTempDes.Text, out T_OUT_Point2_ValueDES))
                 {
-                    T_OUT_Point2_ValueDES = float.Parse(txtTempDes.Text, System.Globalization.CultureInfo.InvariantCulture);
+                    T_OUT_Point2_ValueDES = float.Parse(txtTempDes.Text.Replace(',', '.'), System.Globalization.CultureInfo.InvariantCulture);
                 }
                 else
                 {
@@ -300,6 +310,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                     T_OUT_Point2_Reading, T_OUT_Point2_ValueDES, ref gainEOffsetString))
                 {
                     MessageBox.Show("Errore nel Calcolo Valori di Calibrazione.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                    return;
                 }
 
                 if (T_Gain < -100 || T_Gain > 100)
@@ -344,7 +355,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             else if (e.KeyChar == '-' && txtTempDes.Text.IndexOf('-') < 0 && txtTempDes.Text.Length == 0 && txtTempDes.Text.IndexOf(',') >= 0)
             {
             }
-            else if (e.KeyChar == ',' && txtTempDes.Text.IndexOf(',') < 0)
+            else if ((e.KeyChar == ',' || e.KeyChar == '.') && txtTempDes.Text.IndexOfAny(new[] { ',', '.' }) < 0)
             {
             }
             else if (e.KeyChar == '-' && txtTempDes.Text.IndexOf('-') < 0)

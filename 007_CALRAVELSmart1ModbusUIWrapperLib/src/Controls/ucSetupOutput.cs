@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.Windows.Forms;
 using System.Drawing;
 
@@ -599,8 +600,9 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
         /// <summary>
         /// Filters keys typed into output 1's threshold box. ',' is refused on an empty text or a
-        /// lone "-", and passes when the text holds no ',' yet. '-' passes whenever the text has no
-        /// '-', at any position. Other keys pass only if IsNumeric accepts them or they are
+        /// lone "-"; ',' or '.' passes when the text holds neither yet, typed as the current
+        /// culture's decimal separator, the one the box parses with. '-' passes whenever the text
+        /// has no '-', at any position. Other keys pass only if IsNumeric accepts them or they are
         /// backspace (8).
         /// </summary>
         private void nuUpDownThreshold_Output1_KeyPress(object sender, KeyPressEventArgs e)
@@ -619,8 +621,9 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             {
                 return;
             }
-            else if (e.KeyChar == ',' && nuUpDownThreshold_Output1.Text.IndexOf(',') < 0)
+            else if ((e.KeyChar == ',' || e.KeyChar == '.') && nuUpDownThreshold_Output1.Text.IndexOfAny(new[] { ',', '.' }) < 0)
             {
+                e.KeyChar = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator[0];
                 return;
             }
             else if (e.KeyChar == '-' && nuUpDownThreshold_Output1.Text.IndexOf('-') < 0)
@@ -654,8 +657,9 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             {
                 return;
             }
-            else if (e.KeyChar == ',' && nuUpDownHysteresis_Output1.Text.IndexOf(',') < 0)
+            else if ((e.KeyChar == ',' || e.KeyChar == '.') && nuUpDownHysteresis_Output1.Text.IndexOfAny(new[] { ',', '.' }) < 0)
             {
+                e.KeyChar = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator[0];
                 return;
             }
             else if (e.KeyChar == '-' && nuUpDownHysteresis_Output1.Text.IndexOf('-') < 0)
@@ -688,8 +692,9 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             {
                 return;
             }
-            else if (e.KeyChar == ',' && nuUpDownThreshold_Output2.Text.IndexOf(',') < 0)
+            else if ((e.KeyChar == ',' || e.KeyChar == '.') && nuUpDownThreshold_Output2.Text.IndexOfAny(new[] { ',', '.' }) < 0)
             {
+                e.KeyChar = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator[0];
                 return;
             }
             else if (e.KeyChar == '-' && nuUpDownThreshold_Output2.Text.IndexOf('-') < 0)
@@ -719,8 +724,9 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             {
                 return;
             }
-            else if (e.KeyChar == ',' && nuUpDownHysteresis_Output2.Text.IndexOf(',') < 0)
+            else if ((e.KeyChar == ',' || e.KeyChar == '.') && nuUpDownHysteresis_Output2.Text.IndexOfAny(new[] { ',', '.' }) < 0)
             {
+                e.KeyChar = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator[0];
                 return;
             }
             else if (e.KeyChar == '-' && nuUpDownHysteresis_Output2.Text.IndexOf('-') < 0)

@@ -958,20 +958,31 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
             var.ProtocolConfig.GetValuesFrom(shortOperation);
             var.Name = "Valore di temperatura PT100 calibrata";
 
-            // When simulating, the device's vars are the core's simulated ones, with the same
-            // settings, so that the node's simulator generates them.
+            // When simulating, the device's measured vars are the core's simulated ones, with the
+            // same settings, so that the node's simulator generates them. The others hold what the
+            // simulated model, an RTD-BB-A, reports: a PT100 sensor with its loops off.
             if (TheVarAddress.NetConfig.Simulating)
             {
                 CALRAVEL.Vars.Vars plain = _vars;
                 _vars = new CALRAVEL.Vars.Vars();
+                VARS_MODBUS_URTBB[] measured = { VARS_MODBUS_URTBB.VAR_UR_OUT, VARS_MODBUS_URTBB.VAR_T_OUT, VARS_MODBUS_URTBB.VAR_DP_OUT,
+                    VARS_MODBUS_URTBB.VAR_PT100_RAW, VARS_MODBUS_URTBB.VAR_PT100_OUT, VARS_MODBUS_URTBB.VAR_LOOP1_MA, VARS_MODBUS_URTBB.VAR_LOOP2_MA };
                 foreach (Var v in plain)
                 {
+                    if (Array.IndexOf(measured, (VARS_MODBUS_URTBB)v.Address.EnumID) < 0)
+                    {
+                        _vars.Add(v);
+                        continue;
+                    }
                     CALRAVEL.Simulate.Vars.SimVarAnalog simulated = new CALRAVEL.Simulate.Vars.SimVarAnalog(this, v.Address);
                     simulated.ProtocolConfig.GetValuesFrom(v.ProtocolConfig);
                     simulated.Name = v.Name;
                     ((iVarToDriver)simulated).SetVarValueBehaviour(v.ValueBehaviour);
                     _vars.Add(simulated);
                 }
+                SetVarValueByNetRequestEx((int)VARS_MODBUS_URTBB.VAR_HW_MODEL, "RTD-BB-A");
+                SetVarValueByNetRequestEx((int)VARS_MODBUS_URTBB.VAR_SENSOR_TYPE, "PT100");
+                SetVarValueByNetRequestEx((int)VARS_MODBUS_URTBB.VAR_LOOP_ENABLED, "Disattiva");
             }
 		}
 
