@@ -121,7 +121,10 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
             Write("VARS_FD_SETTINGS_WRITE", BinSerializeEx.ObjectToBytes(new ushort[] { (ushort)DeviceID, fURTBB.Code(fURTBB.BaudRates, BaudRate), (ushort)DataBits, (ushort)fURTBB.ParityCode(Parity), ushort.Parse(StopBit), (ushort)TerminalResistor }));
         }
 
-        /// <summary>One output (type, threshold, hysteresis: registers 300 or 304), values in tenths.</summary>
+        /// <summary>
+        /// One output (type, threshold, hysteresis: registers 300 or 304) or the loop (type, 4 mA,
+        /// 20 mA, break: 204), values in tenths.
+        /// </summary>
         public void WriteOutput1_2(string varId)
         {
             ushort[] data;
@@ -129,6 +132,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
             {
                 case "VARS_FD_SETUP_OUTPUT1_WRITE": data = new[] { fURTBB.Code(fURTBB.DoTypes, DO1_TYPE_Value), fURTBB.Word(DO1_THRESHOLD_Value), fURTBB.Word(DO1_HYSTERESIS_Value) }; break;
                 case "VARS_FD_SETUP_OUTPUT2_WRITE": data = new[] { fURTBB.Code(fURTBB.DoTypes, DO2_TYPE_Value), fURTBB.Word(DO2_THRESHOLD_Value), fURTBB.Word(DO2_HYSTERESIS_Value) }; break;
+                case "VARS_FD_SETUP_LOOP_WRITE": data = new[] { fURTBB.Code(fURTBB.LoopTypes, LOOP1_TYPE_Value), fURTBB.Word(LOOP1_LOW_Value), fURTBB.Word(LOOP1_HIGH_Value), fURTBB.Code(fURTBB.LoopBreaks, LOOP1_BREAK_Value) }; break;
                 default: return;
             }
             Write(varId, BinSerializeEx.ObjectToBytes(data));
@@ -191,6 +195,22 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
             Write("VARS_FD_DIGITAL_INPUT_OUTPUT_WRITE", BinSerializeEx.ObjectToBytes(Array.ConvertAll(flags, c => (ushort)(c.Checked ? 1 : 0))));
         }
 
+        /// <summary>The sampling and transmission times (registers 352-353).</summary>
+        public void Write_SamplingTransmission()
+        {
+            Write("VARS_FD_SAMPLING_TRANSMISSION_WRITE", BinSerializeEx.ObjectToBytes(new ushort[] { (ushort)ucLoRaTx_Lora.nudSampTime.Value, (ushort)ucLoRaTx_Lora.nudTransTime.Value }));
+        }
+
+        /// <summary>
+        /// The sensor's transmit enable: a PT100's, else the URT's, whose completion writes the dew
+        /// point's next; the digital I/O flags follow.
+        /// </summary>
+        public void Write_TxEnable()
+        {
+            if (SensorType == "PT100") Write("VAR_PT100_TX_ENABLE_WRITE", ucLoRaTx_Lora.cbPt100Value.Checked ? 1f : 0f);
+            else Write("VAR_URT_TX_ENABLE_WRITE", ucLoRaTx_Lora.cbUrtValue.Checked ? 1f : 0f);
+        }
+
         /// <summary>The ACK flag; its completion writes the retries next.</summary>
         public void Write_LORA_ACK()
         {
@@ -210,6 +230,41 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
         public void Write_LORA_FACTORY_RESET()
         {
             Write("VAR_LORA_FACTORY_RESET", 1f);
+        }
+
+        public void Write_DEVICE_RESET()
+        {
+            Write("VAR_DEVICE_RESET", 1f);
+        }
+
+        public void Write_DEVICE_FACTORY_RESET()
+        {
+            Write("VAR_DEVICE_FACTORY_RESET", 1f);
+        }
+
+        public void Write_DELETE_STORED_DATA()
+        {
+            Write("VAR_DELETE_STORED_DATA", 1f);
+        }
+
+        /// <summary>The LoRa type (register 1113).</summary>
+        public void Write_LORA_TYPE()
+        {
+            Write("VAR_LORA_TYPE", (float)ucManufactorerAdv_Lora.nudLoraType.Value);
+        }
+
+        /// <summary>
+        /// The first step of the LoRa module write: the key, eight words each shown as four hex
+        /// digits low byte first, and the network security (registers 400-408). Its completion
+        /// writes the output power, then Write_ModuleTransmission3.
+        /// </summary>
+        public void Write_ModuleTransmission()
+        {
+            string key = ucLoRaModule_Lora.tbLoRaEncryptKey.Text.Replace(" ", "");
+            var data = new ushort[9];
+            for (int i = 0; i < 8; i++) data[i] = Convert.ToUInt16(key.Substring(i * 4 + 2, 2) + key.Substring(i * 4, 2), 16);
+            data[8] = (ushort)(ucLoRaModule_Lora.cbNetworkSecurityID.SelectedIndex + 1);
+            Write("VARS_FD_LORA_MODULE_WRITE", BinSerializeEx.ObjectToBytes(data));
         }
 
         /// <summary>The last step of the LoRa module write: auto-join and adaptive rate (registers 416-417).</summary>

@@ -39,6 +39,8 @@ def smart1_maps(model, address):
     hold.update({200: 1, 201: 0, 202: 100, 203: 0, 204: 2, 205: 0, 206: 50, 207: 1})  # loops
     hold.update({300: 1, 301: 600, 302: 20, 303: 0, 304: 2, 305: 300, 306: 10})       # outputs
     hold.update({352: 10, 353: 60, 354: 1, 360: 1, 363: 0, 365: 1, 411: 14, 416: 1, 417: 1, 419: 3})
+    for i, w in enumerate([0x7E2B, 0x1615, 0xAE28, 0xA6D2, 0xF7AB, 0x8815, 0xCF09, 0x3C4F, 1]):
+        hold[400 + i] = w                                     # LoRa module key (each word low byte first), security
     hold[1000] = SENSOR_TYPE[model]
     for i, ch in enumerate("SN%08d" % (4000 + address)):
         hold[1001 + i] = ord(ch)

@@ -5,7 +5,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 {
     /// <summary>
     /// LoRa Module page: encryption key, network security, output power, auto-join, adaptive rate.
-    /// Its Set writes auto-join and adaptive rate, the module write the form holds.
+    /// Its Set writes them in the module write's three steps: key and security, output power, then
+    /// auto-join and adaptive rate.
     /// </summary>
     public class ucLoRaModule_LoRa : UserControl
     {
@@ -41,7 +42,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
         private void bSetModule_Click(object sender, EventArgs e)
         {
             thisformInvoke.bTimeOutErrShown = false;
-            thisformInvoke.Write_ModuleTransmission3();
+            thisformInvoke.Write_ModuleTransmission();
         }
     }
 }

@@ -1,10 +1,12 @@
+using System;
 using System.Windows.Forms;
 
 namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 {
     /// <summary>
     /// LoRa Tx page: sampling and transmission time, the values sent, and the transmit and edge
-    /// flags of the digital inputs and outputs (written by ucLoRaTx_Adv_LoRa's Set I/O).
+    /// flags of the digital inputs and outputs (written by ucLoRaTx_Adv_LoRa's Set I/O, and after
+    /// the values sent).
     /// </summary>
     public class ucLoRaTx_LoRa : UserControl
     {
@@ -28,9 +30,11 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             nudSampTime = Build.Add(this, new NumericUpDown { Maximum = 65535 }, "nudSampTime", "", 175, 58, 80);
             Build.Add(this, new Label(), "lTransTime", "Transmission time", 290, 60, 140);
             nudTransTime = Build.Add(this, new NumericUpDown { Maximum = 65535 }, "nudTransTime", "", 435, 58, 80);
+            Build.Add(this, new Button(), "bSetSamplTrans", "Set", 530, 56, 40).Click += bSetSamplTrans_Click;
             cbUrtValue = Build.Add(this, new CheckBox(), "cbUrtValue", "URT", 40, 100, 100);
             cbDpValue = Build.Add(this, new CheckBox(), "cbDpValue", "Dew Point", 175, 100, 100);
             cbPt100Value = Build.Add(this, new CheckBox(), "cbPt100Value", "PT100", 310, 100, 100);
+            Build.Add(this, new Button(), "bSetTxEnable", "Set", 435, 98, 80).Click += bSetTxEnable_Click;
             string[] io = { "DI1", "DI2", "DO1", "DO2" };
             var boxes = new CheckBox[12];
             for (int i = 0; i < 4; i++)
@@ -46,6 +50,18 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             cb_DO1_TX_ENABLE = boxes[6]; cb_DO1_RISE_EDGE = boxes[7]; cb_DO1_FALLING_EDGE = boxes[8];
             cb_DO2_TX_ENABLE = boxes[9]; cb_DO2_RISE_EDGE = boxes[10]; cb_DO2_FALLING_EDGE = boxes[11];
             ResumeLayout(false);
+        }
+
+        private void bSetSamplTrans_Click(object sender, EventArgs e)
+        {
+            thisformInvoke.bTimeOutErrShown = false;
+            thisformInvoke.Write_SamplingTransmission();
+        }
+
+        private void bSetTxEnable_Click(object sender, EventArgs e)
+        {
+            thisformInvoke.bTimeOutErrShown = false;
+            thisformInvoke.Write_TxEnable();
         }
     }
 }

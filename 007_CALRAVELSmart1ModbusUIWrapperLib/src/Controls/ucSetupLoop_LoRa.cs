@@ -1,3 +1,4 @@
+using System;
 using System.Windows.Forms;
 
 namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
@@ -35,7 +36,20 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             lbMenoInNumCtlr1 = Build.Dash(nuUpDown4mA_Loop1);
             lbMenoInNumCtlr2 = Build.Dash(nuUpDown20mA_Loop1);
             lbMenoInNumCtlr3 = Build.Dash(cbAlarmLoop1);
+            Build.Add(this, new Button(), "bSetLoop1", "Set", 135, 200, 90).Click += bSetLoop1_Click;
             ResumeLayout(false);
+        }
+
+        /// <summary>As ucSetupLoop's: the values in tenths, checked against the loop read back.</summary>
+        private void bSetLoop1_Click(object sender, EventArgs e)
+        {
+            thisformInvoke.bTimeOutErrShown = false;
+            thisformInvoke.ActionNow = fLoRaWAN.Action.Setup1Writing;
+            thisformInvoke.LOOP1_TYPE_Value = cbTypeLoop1.Text;
+            thisformInvoke.LOOP1_LOW_Value = Convert.ToInt32(nuUpDown4mA_Loop1.Value * 10);
+            thisformInvoke.LOOP1_HIGH_Value = Convert.ToInt32(nuUpDown20mA_Loop1.Value * 10);
+            thisformInvoke.LOOP1_BREAK_Value = cbAlarmLoop1.Text;
+            thisformInvoke.WriteOutput1_2("VARS_FD_SETUP_LOOP_WRITE");
         }
     }
 }

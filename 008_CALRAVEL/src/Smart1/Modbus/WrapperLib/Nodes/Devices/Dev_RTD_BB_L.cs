@@ -1033,8 +1033,11 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_TX_TIME:
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_ACK:
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_URT_TX_ENABLE:
+                case URTBB.VARS_MODBUS_LoRaWAN.VAR_URT_TX_ENABLE_WRITE:
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_DP_TX_ENABLE_WRITE:
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_TX_ENABLE:
+                case URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_TX_ENABLE_WRITE:
+                case URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_TYPE:
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_RETRIES:
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_SEND_DATA:
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_RESET:
