@@ -3,8 +3,8 @@
 ' panel.
 
 ''' <summary>
-''' The base of the Smart1 Wired windows: shows the model and address the device reports, as the
-''' Smart1 TCP windows do once the model is read.
+''' The base of the Smart1 Wired windows: shows the model and address the device reports, and names
+''' the model in the title and header, as the Smart1 TCP and Modbus windows do once the model is read.
 ''' </summary>
 Public Class DeviceWindowSM1W
     Inherits CALRAVEL.Nodes.Devices.DeviceWindowPlus
@@ -13,6 +13,9 @@ Public Class DeviceWindowSM1W
         MyBase.LoadAfterModelDetecting()
         lModel.Text = _model
         lAddress.Text = _addressDriver
+        _modelVerbose = _model
+        _title = "CALRAVEL Driver for Smart1 Wired " & _model
+        _dws.Title = _title
     End Sub
 End Class
 

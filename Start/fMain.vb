@@ -83,12 +83,12 @@ Public Class fMain
             _scan.deviceType = CType([Enum].Parse(GetType(Scan.DEVTYPE_ENUM), CStr(cmbDeviceType.SelectedItem)), Scan.DEVTYPE_ENUM)
             _scan.portType = CType([Enum].Parse(GetType(PORT_TYPE), CStr(cmbPortType.SelectedItem)), PORT_TYPE)
             _scan.address = txtAddress.Text
-            _scan.baudRate = CInt(nudBaudRate.Value)
-            _scan.fromAddress = CInt(nudFrom.Value)
-            _scan.toAddress = CInt(nudTo.Value)
+            _scan.baudRate = CInt(nudBaudRate.Text)
+            _scan.fromAddress = CInt(nudFrom.Text)
+            _scan.toAddress = CInt(nudTo.Text)
             _scan.baseIP = txtBaseIP.Text
-            _scan.timeout = CInt(nudTimeout.Value)
-            _scan.retry = CShort(nudRetry.Value)
+            _scan.timeout = CInt(nudTimeout.Text)
+            _scan.retry = CShort(nudRetry.Text)
             _scan.demoMode = chkDemo.Checked
             _scan.simulatingSettings = txtSimulating.Text
             _scan.filePath = txtFilePath.Text

@@ -99,6 +99,8 @@ Public Class DeviceSM1WC116
 
         Select Case cmd.Action
             Case TASK_ACTION.READ, TASK_ACTION.POLL
+                ' When simulating, a read sends nothing and leaves the value the node's simulator gave the var.
+                If cmd.Var.Address.NetConfig.Simulating Then Exit Sub
                 Select Case CType(cmd.Var.Address.EnumID, VARS_SM1W)
                     Case VARS_SM1W.VAR_MODEL
                         Dim model As String = String.Empty

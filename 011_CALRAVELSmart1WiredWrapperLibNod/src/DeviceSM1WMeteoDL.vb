@@ -906,14 +906,14 @@ Public Class DeviceSM1WMeteoDL
     End Sub
 
     ''' <summary>
-    ''' Only the clock and temperature can be read this way, and a temperature read is linked
-    ''' with the other six meteo reads. Other vars return Nothing.
+    ''' Only firmware, serial number, the clock and temperature can be read this way, and a
+    ''' temperature read is linked with the other six meteo reads. Other vars return Nothing.
     ''' </summary>
     Public Overrides Function ExecuteVarRead(ByVal VarName As String) As ZabutLegacy.Calcara.TaskAsyncResult
         Dim theVar As Vars.Var = MyBase.Vars.ItemFromID(VarName)
         Dim reg As VARS_SM1W = theVar.Address.EnumID
         Select Case reg
-            Case VARS_SM1W.VAR_DL_TIME, VARS_SM1W.VAR_METEO_TEMPERATURE
+            Case VARS_SM1W.VAR_FIRMWARE_VERSION, VARS_SM1W.VAR_SERIAL_NUMBER, VARS_SM1W.VAR_DL_TIME, VARS_SM1W.VAR_METEO_TEMPERATURE
                 Return theVar.Read(New ArrayList)
             Case Else
                 Return Nothing
@@ -1419,10 +1419,6 @@ Public Class DeviceSM1WMeteoDL
         ' Fixed serial settings: 9600 baud, 8 data bits, no parity, one stop bit.
         ComInfo2 = New COMMSettings(9600, 8, Parity.None, StopBits.One)
         theNetConfig.Port.Settings = ComInfo2.ToString
-
-        Dim port As PORT_TYPE = PORT_TYPE.COM
-
-        theNetConfig.Port.Type = port
 
         ' The port settings are stored on the address before InitBase receives it.
         TheVarAddress.NetConfig = theNetConfig

@@ -563,12 +563,12 @@ Public Class DeviceSM1WPT100DL
     End Sub
 
     ''' <summary>
-    ''' Only temperature and mean interval can be read here. Others return Nothing.
+    ''' Only firmware, serial number, temperature and mean interval can be read here. Others return Nothing.
     ''' </summary>
     Public Overrides Function ExecuteVarRead(ByVal VarName As String) As TaskAsyncResult
         Dim var = Me.Vars.ItemFromID(VarName)
         Select Case CType(var.Address.EnumID, VARS_SM1W)
-            Case VARS_SM1W.VAR_TEMPERATURE, VARS_SM1W.VAR_MEAN_INTERVAL_SECS
+            Case VARS_SM1W.VAR_FIRMWARE_VERSION, VARS_SM1W.VAR_SERIAL_NUMBER, VARS_SM1W.VAR_TEMPERATURE, VARS_SM1W.VAR_MEAN_INTERVAL_SECS
                 Return var.Read(New ArrayList)
         End Select
         Return Nothing
@@ -815,8 +815,8 @@ Public Class DeviceSM1WPT100DL
     End Sub
 
     ''' <summary>
-    ''' Forces a COM port at 9600 baud, 8N1, overwriting any configured port settings. This is
-    ''' done before InitBase so the base initialisation sees it.
+    ''' Forces 9600 baud, 8N1, overwriting any configured port settings; the port type stays the
+    ''' one the device is added on. This is done before InitBase so the base initialisation sees it.
     ''' </summary>
     Public Overrides Sub Init(ByVal TheParent As CALRAVEL.Nodes.Devices.Devices, ByVal TheVarAddress As VarAddress)
         _deviceType = CALRAVEL.Nodes.Devices.DEVICE_TYPE.DT_DATALOGGER
@@ -828,7 +828,6 @@ Public Class DeviceSM1WPT100DL
         Dim NetCfg As NetConfig = TheVarAddress.NetConfig
         Dim cs As COMMSettings = New COMMSettings(BaudRate.Baud9600, DataBits.Eight, Parity.None, StopBits.One)
         NetCfg.Port.Settings = cs.ToString
-        NetCfg.Port.Type = PORT_TYPE.PT_COM
         TheVarAddress.NetConfig = NetCfg
 
         MyBase.InitBase(TheParent, TheVarAddress)

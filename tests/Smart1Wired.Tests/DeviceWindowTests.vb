@@ -12,15 +12,19 @@ Public Class DeviceWindowTests
         Return form.Controls.Find(name, True).Single().Text
     End Function
 
-    ''' <summary>Each device class answers the window's model, address, firmware and serial reads itself.</summary>
+    ''' <summary>
+    ''' Each device class, added on the var the scan hands the start, answers the window's model,
+    ''' address, firmware and serial reads itself; the title and header name the model.
+    ''' </summary>
     <Theory>
-    <InlineData("CLF485", "DM_CLF485", "SM1WCLF485")>
-    <InlineData("RT", "DM_URT_232", "SM1WURT232")>
-    <InlineData("C116", "DM_C116_232", "SM1WC116")>
-    Public Sub TheWindowShowsModelAddressFirmwareAndSerialReadFromTheDevice(standIn As String, model As String, shown As String)
+    <InlineData("CLF485", "DM_CLF485", "VAR_REALTIME_PARAMS", "SM1WCLF485")>
+    <InlineData("RT", "DM_URT_232", "VAR_URT_TEMPERATURE", "SM1WURT232")>
+    <InlineData("C116", "DM_C116_232", "VAR_PRESSURE", "SM1WC116")>
+    <InlineData("PWPT100", "DM_PT100DL", "VAR_TEMPERATURE", "SM1WPT100DL")>
+    Public Sub TheWindowShowsModelAddressFirmwareAndSerialReadFromTheDevice(standIn As String, model As String, scanned As String, shown As String)
         DeviceStandIn.LetTheCoreFindTheWindows()
         Using dev As New DeviceStandIn("--device 5:" & standIn & ":SN00000005:1.02"), nodes As New Nodes
-            Dim v = nodes.Add(dev.Address(5, model, "VAR_SERIAL_NUMBER"))
+            Dim v = nodes.Add(dev.Address(5, model, scanned))
             nodes.Online = True
             Dim window = v.Parent.DeviceWindow
             Dim form = CType(window, Form)
@@ -35,6 +39,8 @@ Public Class DeviceWindowTests
             Assert.Equal("5", Label(form, "lAddress"))
             Assert.Equal("1.02", Label(form, "lFirmwareVersion"))
             Assert.Equal("SN00000005", Label(form, "lSN"))
+            Assert.Equal("CALRAVEL Driver for Smart1 Wired " & shown, form.Text)
+            Assert.Equal(shown, Label(form, "lblHeader"))
             window.Close()
             nodes.Online = False
         End Using

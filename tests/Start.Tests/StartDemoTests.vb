@@ -42,6 +42,7 @@ Public Class StartDemoTests
     ''' <summary>Smart1 Wired: the probe the settings name; Smart1 Modbus: no serial port is opened (the link named does not exist).</summary>
     <Theory>
     <InlineData("SMART1_WIRED", "ASYMETRIC_SERIAL_PORT", "COM21", "DM_URT_232", "Smart1 URT Probe@1", "VAR_URT_TEMPERATURE")>
+    <InlineData("SMART1_WIRED", "ASYMETRIC_SERIAL_PORT", "COM21", "", "Smart1 C116 Pressure Transmitter@1", "VAR_PRESSURE")>
     <InlineData("SMART1_MODBUS", "RS485_PORT", "/tmp/ttyCALRAVEL_demo_none", "", "RTD-BB-A@1", "VAR_PT100_OUT")>
     Public Sub Demo_ADeviceIsListedAndItsValuesChange(deviceType As String, portType As String, port As String, simulating As String, listed As String, varId As String)
         Dim f = DemoScan(deviceType, portType, port, simulating)
