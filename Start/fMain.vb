@@ -83,12 +83,14 @@ Public Class fMain
             _scan.deviceType = CType([Enum].Parse(GetType(Scan.DEVTYPE_ENUM), CStr(cmbDeviceType.SelectedItem)), Scan.DEVTYPE_ENUM)
             _scan.portType = CType([Enum].Parse(GetType(PORT_TYPE), CStr(cmbPortType.SelectedItem)), PORT_TYPE)
             _scan.address = txtAddress.Text
-            _scan.baudRate = CInt(nudBaudRate.Text)
-            _scan.fromAddress = CInt(nudFrom.Text)
-            _scan.toAddress = CInt(nudTo.Text)
+            ' A box reads as it shows (Mono keeps the old Value for some typed text); an emptied one gives its value.
+            Dim number = Function(n As NumericUpDown) If(n.Text = "", n.Value, CDec(n.Text))
+            _scan.baudRate = CInt(number(nudBaudRate))
+            _scan.fromAddress = CInt(number(nudFrom))
+            _scan.toAddress = CInt(number(nudTo))
             _scan.baseIP = txtBaseIP.Text
-            _scan.timeout = CInt(nudTimeout.Text)
-            _scan.retry = CShort(nudRetry.Text)
+            _scan.timeout = CInt(number(nudTimeout))
+            _scan.retry = CShort(number(nudRetry))
             _scan.demoMode = chkDemo.Checked
             _scan.simulatingSettings = txtSimulating.Text
             _scan.filePath = txtFilePath.Text

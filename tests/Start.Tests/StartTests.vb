@@ -38,6 +38,8 @@ Public Class StartTests
         f.nudFrom.Value = from
         f.nudTo.Value = [to]
         f.nudTimeout.Value = 1000
+        ' The To box emptied in its text box, as select all and Delete leave it: the scan takes its value.
+        f.nudTo.Controls.OfType(Of TextBox)().Single().Text = ""
         f.btnScan.PerformClick()
         Assert.True(PumpUntil(Function() ScanDone(f), 60), "scan did not complete")
         Return Found(f)
