@@ -261,7 +261,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
         public void Write_ModuleTransmission()
         {
             string key = ucLoRaModule_Lora.tbLoRaEncryptKey.Text.Replace(" ", "");
-            if (!System.Text.RegularExpressions.Regex.IsMatch(key, "^[0-9a-fA-F]{32}$"))
+            if (!System.Text.RegularExpressions.Regex.IsMatch(key, "^[0-9a-fA-F]{32}"))
             { MessageBox.Show("Valore Non Valido per Encryption key: servono 32 cifre esadecimali.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error); return; }
             var data = new ushort[9];
             for (int i = 0; i < 8; i++) data[i] = Convert.ToUInt16(key.Substring(i * 4 + 2, 2) + key.Substring(i * 4, 2), 16);
