@@ -273,11 +273,9 @@ Public MustInherit Class DeviceSM1W
       .DriverRequest(e)
       Dim thRtn() As Byte = .RtnArgs(0)
       ' The start date is the six EEPROM bytes at address 0: seconds, minutes, hours, day, month,
-      ' years since 2000, with no weekday byte. The text is built day/month/year and converted to
-      ' Date by VB's implicit conversion, which parses with the current culture.
-      rtnDate = CStr(thRtn(3)) & "/" & CStr(thRtn(4)) & "/" & _
-             CStr(thRtn(5) + 2000) & " " & CStr(thRtn(2)) & ":" & _
-             CStr(thRtn(1)) & ":" & CStr(thRtn(0))
+      ' years since 2000, with no weekday byte, built into a Date as ReadDLTime does.
+      rtnDate = New Date(thRtn(5) + 2000, thRtn(4), thRtn(3), _
+             thRtn(2), thRtn(1), thRtn(0))
     End With
   End Sub
 

@@ -8,8 +8,10 @@ bcc_in is the XOR of n..data, bcc_out the XOR of LEN..bcc_in. Bytes before a 1D 
 
 A request without data reads the register of its code (a known write code without data is a
 plain command and is acknowledged; any other unset register gets a NAK); a request with data
-stores it in the register(s) its code writes (the read code of the same variable, as the
-driver's ReadCommands/WriteCommands tables pair them, else the code below it) and is acknowledged.
+stores it over the first bytes of the register(s) its code writes (the read code of the same
+variable, as the driver's ReadCommands/WriteCommands tables pair them, else the code below it),
+the bytes past it staying as they were (the clock's next event after a 7-byte clock write), and is
+acknowledged.
 The relay board keeps one state byte: 0100 (state, monostable, relay number, time) sets or
 clears the relay's bit, 0101 returns the byte. The datalogger memory answers 0A04 (with a 3-byte
 address/length payload: that slice; without: the first stored record) and 0A0D (the next record),
@@ -53,6 +55,10 @@ class Device:
         self.eeprom = b""
         self.ended = False
 
+    def write(self, targets, data):
+        for target in targets:
+            self.regs[target] = bytes(data) + self.regs.get(target, b"")[len(data):]
+
 
 class Bus:
     def __init__(self):
@@ -73,7 +79,7 @@ class Bus:
         with self.lock:
             ended, dev.ended = dev.ended, False
             if code == DL_CLOCK_WRITE and data and ended:
-                dev.regs[code - 1] = dev.regs[code] = bytes(data)
+                dev.write((code - 1, code), data)
                 return True, bytes([DL_SYNCHRONISED])
             if code == DL_READ and len(data) == 3:
                 start = data[0] + data[1] * 256
@@ -93,9 +99,7 @@ class Bus:
                 dev.regs[RELAY_READ] = bytes([state | bit if data[0] else state & ~bit & 0xFF])
                 return True, b""
             if data:
-                for target in PAIRS.get(code, [code - 1]):
-                    dev.regs[target] = bytes(data)
-                dev.regs[code] = bytes(data)
+                dev.write(PAIRS.get(code, [code - 1]) + [code], data)
                 return True, b""
             if code in dev.regs:
                 return True, dev.regs[code]

@@ -161,6 +161,53 @@ Public Class DeviceJobsTests
     End Sub
 
     <Fact>
+    Public Sub PT100DataloggerDownloadTimesTheSamplesFromTheStartDateUnderAMonthFirstCulture()
+        ' EEPROM: the start date 15/12/2026 08:30:00 (seconds, minutes, hours, day, month, years
+        ' since 2000), then three samples in tenths offset by 32768, low byte first: 23.2, -10.0, 25.0
+        Dim start As New Date(2026, 12, 15, 8, 30, 0)
+        Dim eeprom = Hex({0, 30, 8, 15, 12, 26}, {&HE8, &H80, &H9C, &H7F, &HFA, &H80})
+        ' clock (0A00): 01/01/2026 12:00:00, weekday, next event; trigger time (0A02): one minute;
+        ' last address (0A05): 12
+        Dim clock = Hex({0, 0, 12, 5, 1, 1, 26, 0, 0, 0, 0})
+        Dim culture = Globalization.CultureInfo.DefaultThreadCurrentCulture
+        Globalization.CultureInfo.DefaultThreadCurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            Using dev As New DeviceStandIn("--device 20:PWPT100:SN00000020:1.00", "--eeprom 20:" & eeprom,
+                                           "--reg 20:0A00:" & clock, "--reg 20:0A02:000100", "--reg 20:0A05:0C0000"), nodes As New Nodes
+                Dim v = nodes.Add(dev.Address(20, "DM_PT100DL", "VAR_TEMPERATURE"))
+                v.Interval = 60
+                ' the device clock is far from the PC's: each download ends by setting it (0A01),
+                ' and the next download reads it again
+                v.Datalogger.SyncDeviceWithPCAfterDownload = True
+                v.Datalogger.Enabled = True
+                nodes.Online = True
+                v.VarMon = VAR_MON.VM_POLL
+                v.PolledValueIsOld = True
+                Dim entries As New List(Of StruttureDati.Datalogger.DLEntry)
+                Dim until = Date.Now.AddSeconds(30)
+                Do While entries.Count < 6 AndAlso Date.Now < until
+                    Do While v.Datalogger.Blocks.Read()
+                        Dim block = v.Datalogger.Blocks.Dequeue()
+                        Do While block.Read()
+                            entries.Add(block.Dequeue())
+                        Loop
+                    Loop
+                    Threading.Thread.Sleep(50)
+                Loop
+                v.VarMon = VAR_MON.VM_NONE
+                Assert.Equal(6, entries.Count)
+                For Each i In {0, 3}
+                    Assert.Equal({start, start.AddMinutes(1), start.AddMinutes(2)}, entries.Skip(i).Take(3).Select(Function(e) e.Time))
+                    Assert.Equal({23.2, -10.0, 25.0}, entries.Skip(i).Take(3).Select(Function(e) Math.Round(CDbl(e.Value), 3)))
+                Next
+                nodes.Online = False
+            End Using
+        Finally
+            Globalization.CultureInfo.DefaultThreadCurrentCulture = culture
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub D9050SetupTableIsWrittenAndReadBack()
         Using dev As New DeviceStandIn("--device 11:D9050:SN00000011:1.00"), nodes As New Nodes
             Dim v = nodes.Add(dev.Address(11, "DM_D9050", "VAR_SETUP_PARAMS"))
