@@ -67,6 +67,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                                 // The message key is built from the control's Name plus a suffix.
                                 // Renaming the control changes which confirmation is looked up.
                                 Warning_Error_Messages(ucManufactorerAdv_Lora.Name + "_LoraType", string.Empty, false);
+                                this.Enabled = true;
                             }
                         }
                         break;
