@@ -92,6 +92,7 @@ namespace CALRAVEL.Smart1.HTTP.UI.WrapperLib
             this.sep = null;
             this.WEb_S_DB = null;
 
+            base.Dispose();
             GC.Collect();
         }
 
