@@ -124,6 +124,7 @@ namespace CALRAVEL.Smart1.HTTP.UI.WrapperLib
             this.gatewayID = null;
             this.deviceID = null;
 
+            base.Dispose();
             GC.Collect();
         }
         #endregion
