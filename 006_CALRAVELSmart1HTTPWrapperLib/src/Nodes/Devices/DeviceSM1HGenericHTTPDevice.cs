@@ -168,7 +168,7 @@ namespace CALRAVEL.Smart1.HTTP.WrapperLib.Nodes.Devices
 
 									SqlCommand cmd2 = new SqlCommand(command, MyCnn);
 									// Only variables with data from the last year are listed.
-									cmd2.Parameters.Add("@Data", SqlDbType.VarChar).Value = DateTime.Now.AddYears(-1);
+									cmd2.Parameters.Add("@Data", SqlDbType.DateTime).Value = DateTime.Now.AddYears(-1);
 
 									SqlDataReader rdr = cmd2.ExecuteReader();
 
