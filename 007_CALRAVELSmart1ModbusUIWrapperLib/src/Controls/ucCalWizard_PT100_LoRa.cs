@@ -61,7 +61,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 else
                 { MessageBox.Show("Valore Non Valido per il Calcolo della Calibrazione.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error); return; }
 
-                if (Single.TryParse(txtTempDes.Text, out PT100_OUT_Point1_ValueDes)) { PT100_OUT_Point1_ValueDes = Single.Parse(txtTempDes.Text, CultureInfo.InvariantCulture); }
+                if (Single.TryParse(txtTempDes.Text, out PT100_OUT_Point1_ValueDes)) { PT100_OUT_Point1_ValueDes = Single.Parse(txtTempDes.Text.Replace(',', '.'), CultureInfo.InvariantCulture); }
                 else
                 { MessageBox.Show("Valore Non Valido per il Calcolo della Calibrazione.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error); return; }
 
@@ -92,13 +92,13 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             else
             { MessageBox.Show("Valore Non Valido per il Calcolo della Calibrazione.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error); return; }
 
-            if (Single.TryParse(txtTempDes.Text, out PT100_OUT_Point2_ValueDes)) { PT100_OUT_Point2_ValueDes = Single.Parse(txtTempDes.Text, CultureInfo.InvariantCulture); }
+            if (Single.TryParse(txtTempDes.Text, out PT100_OUT_Point2_ValueDes)) { PT100_OUT_Point2_ValueDes = Single.Parse(txtTempDes.Text.Replace(',', '.'), CultureInfo.InvariantCulture); }
             else
             { MessageBox.Show("Valore Non Valido per il Calcolo della Calibrazione.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error); return; }
 
             // Gain and offset come back by ref; ris is not read here.
             if (!thisformInvoke.CalcolaGainEOffset(ref PT100_Gain, ref PT100_Offset, PT100_OUT_Point1_Reading, PT100_OUT_Point1_ValueDes, PT100_OUT_Point2_Reading, PT100_OUT_Point2_ValueDes, ref ris))
-            { MessageBox.Show("Errore nel Calcolo Valori di Calibrazione.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error); }
+            { MessageBox.Show("Errore nel Calcolo Valori di Calibrazione.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error); return; }
 
             thisformInvoke.PT100_GAIN_Value = PT100_Gain;
             thisformInvoke.ucCalPT100_Lora.tbGain_PT100.Text = PT100_Gain.ToString();
