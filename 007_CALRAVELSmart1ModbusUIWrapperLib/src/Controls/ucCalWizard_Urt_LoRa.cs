@@ -104,7 +104,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
                 if (float.TryParse(txtTempDes.Text, out UR_OUT_Point1_ValueDES) == true)
                 {
-                    UR_OUT_Point1_ValueDES = float.Parse(txtTempDes.Text, System.Globalization.CultureInfo.InvariantCulture);
+                    UR_OUT_Point1_ValueDES = float.Parse(txtTempDes.Text.Replace(',', '.'), System.Globalization.CultureInfo.InvariantCulture);
                 }
                 else
                 {
@@ -134,11 +134,18 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
                 if (float.TryParse(txtTempDes.Text, out UR_OUT_Point2_ValueDES) == true)
                 {
-                    UR_OUT_Point2_ValueDES = float.Parse(txtTempDes.Text, System.Globalization.CultureInfo.InvariantCulture);
+                    UR_OUT_Point2_ValueDES = float.Parse(txtTempDes.Text.Replace(',', '.'), System.Globalization.CultureInfo.InvariantCulture);
                 }
                 else
                 {
                     MessageBox.Show("Valore Non Valido per il Calcolo della Calibrazione.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                    return;
+                }
+
+                string ERRORE_Log = null;
+                if (thisformInvoke.CalcolaGainEOffset(ref UR_Gain, ref UR_Offset, UR_OUT_Point1_Reading, UR_OUT_Point1_ValueDES, UR_OUT_Point2_Reading, UR_OUT_Point2_ValueDES, ref ERRORE_Log) == false)
+                {
+                    MessageBox.Show("Errore nel Calcolo Valori di Calibrazione.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error);
                     return;
                 }
 
@@ -149,7 +156,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 lTipoSensore.Text = "SENSORE TEMPERATURA";
                 txtTempDes.Text = string.Empty;
                 lbUrtReadingValue.Text = "-----------------------";
-                bOK.Enabled = true;
+                bOK.Enabled = false;
 
                 // This is the same call pair Skip makes, so both ways into the temperature step
                 // leave the device reads in the same state.
@@ -176,7 +183,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
                 if (float.TryParse(txtTempDes.Text, out T_OUT_Point1_ValueDES) == true)
                 {
-                    T_OUT_Point1_ValueDES = float.Parse(txtTempDes.Text, System.Globalization.CultureInfo.InvariantCulture);
+                    T_OUT_Point1_ValueDES = float.Parse(txtTempDes.Text.Replace(',', '.'), System.Globalization.CultureInfo.InvariantCulture);
                 }
                 else
                 {
@@ -244,7 +251,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
                 if (float.TryParse(txtTempDes.Text, out UR_OUT_Point2_ValueDES) == true)
                 {
-                    UR_OUT_Point2_ValueDES = float.Parse(txtTempDes.Text, System.Globalization.CultureInfo.InvariantCulture);
+                    UR_OUT_Point2_ValueDES = float.Parse(txtTempDes.Text.Replace(',', '.'), System.Globalization.CultureInfo.InvariantCulture);
                 }
                 else
                 {
@@ -258,6 +265,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 if (thisformInvoke.CalcolaGainEOffset(ref UR_Gain, ref UR_Offset, UR_OUT_Point1_Reading, UR_OUT_Point1_ValueDES, UR_OUT_Point2_Reading, UR_OUT_Point2_ValueDES, ref ERRORE_Log) == false)
                 {
                     MessageBox.Show("Errore nel Calcolo Valori di Calibrazione.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                    return;
                 }
 
                 // Both bounds are inclusive. A gain of 100 passes and 100.5 is refused. On refusal
