@@ -76,6 +76,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
         private void bSettings_Click(object sender, EventArgs e)
         {
             // SelectedItem is null until a type is chosen, and ToString on it would then throw.
+            if (cbSensorType.SelectedItem == null)
+                return;
             if (fURTBB_formInvoke.previousSensorType == cbSensorType.SelectedItem.ToString())
             {
                 fURTBB_formInvoke.ValoriNonCambiati(true);
