@@ -41,7 +41,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
         /// <summary>
         /// Fills the type lists for formInvoke's sensor type, adds the overlay labels, records the
-        /// current box values and hooks the inner edit boxes. Each call adds four more labels and
+        /// current box values and hooks the inner edit boxes. Each call replaces the four labels and
         /// attaches the text handlers again, on top of those from any earlier call.
         /// </summary>
         public void LoadAfterReading(fURTBB formInvoke)
@@ -95,6 +95,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
             // Overlay that covers the edit area with "-" until a type other than DISABLED is
             // picked.
+            if (lbMenoIn_nuUpDownThreshold_Output1 != null) lbMenoIn_nuUpDownThreshold_Output1.Dispose();
             lbMenoIn_nuUpDownThreshold_Output1 = new Label();
             lbMenoIn_nuUpDownThreshold_Output1.Text = "-";
             lbMenoIn_nuUpDownThreshold_Output1.AutoSize = false;
@@ -117,6 +118,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             #endregion
 
             #region lbMenoIn_nuUpDownHysteresis_Output1
+            if (lbMenoIn_nuUpDownHysteresis_Output1 != null) lbMenoIn_nuUpDownHysteresis_Output1.Dispose();
             lbMenoIn_nuUpDownHysteresis_Output1 = new Label();
             lbMenoIn_nuUpDownHysteresis_Output1.Text = "-";
             lbMenoIn_nuUpDownHysteresis_Output1.AutoSize = false;
@@ -134,6 +136,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
             #region lbMenoIn_nuUpDownThreshold_Output2
 
+            if (lbMenoIn_nuUpDownThreshold_Output2 != null) lbMenoIn_nuUpDownThreshold_Output2.Dispose();
             lbMenoIn_nuUpDownThreshold_Output2 = new Label();
             lbMenoIn_nuUpDownThreshold_Output2.Text = "-";
             lbMenoIn_nuUpDownThreshold_Output2.AutoSize = false;
@@ -151,6 +154,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             #endregion
 
             #region lbMenoIn_nuUpDownHysteresis_Output2
+            if (lbMenoIn_nuUpDownHysteresis_Output2 != null) lbMenoIn_nuUpDownHysteresis_Output2.Dispose();
             lbMenoIn_nuUpDownHysteresis_Output2 = new Label();
             lbMenoIn_nuUpDownHysteresis_Output2.Text = "-";
             lbMenoIn_nuUpDownHysteresis_Output2.AutoSize = false;
