@@ -182,13 +182,14 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
         }
 
         /// <summary>
-        /// This only drops the references to the child controls and cached strings and then forces
-        /// a collection. It disposes nothing itself, and any exception is swallowed.
+        /// This disposes the base form, then drops the references to the child controls and cached
+        /// strings and forces a collection. Any exception is swallowed.
         /// </summary>
         public void Dispose()
         {
             try
             {
+                base.Dispose();
                 _SensorType = null;
                 _LoopEnabled = null;
                 ucManufacturer_Lora = null;
@@ -268,10 +269,11 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                 ucSettings_Lora.lbPcTime.Text = string.Empty;
                 ucSettings_Lora.lbDevTime.Text = "--/--/---- --:--:--";
 
-                // The timer is held only in a local variable, so this form never stops or disposes
-                // it.
+                // The timer is held only in a local variable and is disposed when this form is
+                // disposed.
                 Timer TimerPC = new Timer { Interval = 1000 };
                 TimerPC.Tick += TimerPC_Tick;
+                Disposed += (s, ev) => TimerPC.Dispose();
                 TimerPC.Start();
             }
             catch (Exception)
