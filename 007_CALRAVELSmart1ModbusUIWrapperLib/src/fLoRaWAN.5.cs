@@ -394,11 +394,12 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
         }
 
         /// <summary>
-        /// Only the LoopEnabled0 panel's timer is driven, whichever panel is in use.
+        /// Drives the timer of the panel in use according to LoopEnabled; the other panel's timer is stopped.
         /// </summary>
         private void ResetRealTimerX(bool enable)
         {
-            ucRealTime_Lora_LoopEnabled0.timerX.Enabled = enable;
+            ucRealTime_Lora_LoopEnabled1.timerX.Enabled = enable && (LoopEnabled == "Attiva");
+            ucRealTime_Lora_LoopEnabled0.timerX.Enabled = enable && (LoopEnabled != "Attiva");
         }
 
         private void PollingRT()
@@ -445,9 +446,9 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
         /// Reading the enabled state of the read button as the mode: enabled means idle, so
         /// monitoring and the timer stop; otherwise polling restarts.
         /// </summary>
-        public void ResetTimerX_ActionTime()
+        public async void ResetTimerX_ActionTime()
         {
-            if (ucRealTime_Lora_LoopEnabled0.bReadRealTime.Enabled)
+            if (LoopEnabled == "Attiva" ? ucRealTime_Lora_LoopEnabled1.bReadRealTime.Enabled : ucRealTime_Lora_LoopEnabled0.bReadRealTime.Enabled)
             {
                 _dws.MonitorEnabled = false;
                 ResetRealTimerX(false);
@@ -455,9 +456,13 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
             else
             {
                 _dws.MonitorEnabled = false;
-                // Blocks the calling thread for 15 s; on the UI thread the window freezes for that
-                // time.
-                Thread.Sleep(15000);
+                // Waits 15 s without blocking the UI thread; the timer is paused meanwhile.
+                ResetRealTimerX(false);
+                await System.Threading.Tasks.Task.Delay(15000);
+                if (!_polling || IsDisposed)
+                {
+                    return;
+                }
                 // Restarts as a single read: with _writeArg null the handler no longer re-reads on
                 // each result.
                 _writeArg = null;
