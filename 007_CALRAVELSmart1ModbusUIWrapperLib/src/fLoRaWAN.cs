@@ -398,8 +398,9 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 			
 			//se sono in scrittura aggiungi come fattore che influenza il tempo di attesa 
 			// il tempo richiesto dalla scrittura moltiplicato per il numero di letture
-			long xts = ts.Seconds - AddSecWriting;
-			// The writing delay in AddSecWriting is subtracted from the seconds only once, on this
+			ts = ts - TimeSpan.FromSeconds(AddSecWriting);
+			long xts = ts.Seconds;
+			// The writing delay in AddSecWriting is subtracted from the remaining time only once, on this
 			// call, and then cleared, so a write shortens just one tick. For example, with 4 min 7
 			// s left and AddSecWriting = 3, xts is 4 and the label reads "04:04".
 			if( AddSecWriting > 0)
@@ -739,7 +740,10 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				    
 			    }
 			    else 
+			    {
 				    bTimeOutErrShown = false; 
+				    SetUpdating(false);
+			    }
 						
 				
                 if (ActionNow == Action.ManufLogin)
@@ -760,6 +764,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 			}
 			catch
 			{
+				SetUpdating(false);
 				Enabled = true;
 			}
 		}
