@@ -455,6 +455,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                                 // at the end, so that the box really holds keyboard focus once the
                                 // tab becomes visible.
                                 SetUcVisible(ucManufLogOn.Name);
+                                Tabs[selectedTab].Visible = false;
                                 selectedTab = 8;
                                 Tabs[selectedTab].Visible = true;
                                 Tabs[selectedTab].Enabled = true;
@@ -668,8 +669,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 
                         {
                             SetUcVisible("ucSetupOutput");
-                            selectedTab = 3;
                             Tabs[selectedTab].Visible = false;
+                            selectedTab = 3;
                             ucLoop.Visible = false;
                             ucOutput.Visible = true;
                             ucOutput.Enabled = true;
