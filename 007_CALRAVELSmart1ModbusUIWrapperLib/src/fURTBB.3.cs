@@ -63,6 +63,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                             // text form must be kept as returned.
                             _SensorType = _service.GetVarProp(_address, "VAR_SENSOR_TYPE", "Value").ToString(); //sensor type
                             SensorType = _SensorType;
+                            monitorCalLoaded = true;
 
                         }
                         break;
