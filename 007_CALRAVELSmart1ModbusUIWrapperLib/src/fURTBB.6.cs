@@ -439,8 +439,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 
     /// <summary>
     /// Called from the timer action. If single reads are enabled (polling is off), monitoring
-    /// stops. Otherwise the UI thread is blocked for 15 s, monitoring restarts in single-read mode
-    /// (_writeArg null), and the timer is re-armed.
+    /// stops. Otherwise, after a 15 s wait that keeps the UI responsive, monitoring restarts in
+    /// single-read mode (_writeArg null) while polling is still on, and the timer is re-armed.
     /// </summary>
     public void ResetTimerX_ActionTime()
     {
@@ -452,11 +452,19 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
       else
       {
         _dws.MonitorEnabled = false; // Probably redundant
-        System.Threading.Thread.Sleep(15000);
-        _writeArg = null;
-        _initTime = DateTime.Now;
-        _dws.MonitorEnabled = true;
-        ResetRealTimerX(true);
+        ResetRealTimerX(false);
+        var delay = new System.Windows.Forms.Timer { Interval = 15000 };
+        delay.Tick += (s, e) =>
+        {
+          delay.Stop();
+          delay.Dispose();
+          if (IsDisposed || !_polling) return;
+          _writeArg = null;
+          _initTime = DateTime.Now;
+          _dws.MonitorEnabled = true;
+          ResetRealTimerX(true);
+        };
+        delay.Start();
       }
     }
     #endregion
