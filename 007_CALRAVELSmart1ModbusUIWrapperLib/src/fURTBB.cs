@@ -426,6 +426,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                 else
                 {
                     bTimeOutErrShown = false;
+                    this.SetUpdating(false);
                 }
 
 
@@ -929,6 +930,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
         {
             try
             {
+                timerUrtBB.Stop();
+                timerUrtBB.Enabled = false;
                 _SensorType = null;
                 _LoopEnabled = null;
                 ucManufacturer = null;
@@ -962,6 +965,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
             {
                 GC.Collect();
             }
+
+            base.Dispose();
         }
 
         #endregion
