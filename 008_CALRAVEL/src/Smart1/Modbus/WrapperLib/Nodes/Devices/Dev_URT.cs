@@ -1382,10 +1382,10 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                     case URTBB.VARS_MODBUS_URTBB.VAR_DO1_HYSTERESIS:
                     case URTBB.VARS_MODBUS_URTBB.VAR_DO2_THRESHOLD:
                     case URTBB.VARS_MODBUS_URTBB.VAR_DO2_HYSTERESIS:
-                        // The Int16 value is divided by the integer 10, which truncates toward
-                        // zero. 235 gives 23 and -235 gives -23.
+                        // The Int16 value is divided by 10 as a float, which keeps the fraction.
+                        // 235 gives 23.5 and -235 gives -23.5.
                         sintValue = (Int16)RegistersValues[0];
-                        return (sintValue / 10);
+                        return (sintValue / 10f);
                     default:
                         retValue = RegistersValues[0];
                         return retValue;
