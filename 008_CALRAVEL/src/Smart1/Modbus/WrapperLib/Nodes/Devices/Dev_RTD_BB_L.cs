@@ -2952,9 +2952,9 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                     case URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_HYSTERESIS:
                     case URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_THRESHOLD:
                     case URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_HYSTERESIS:
-                        // signed / 10 is an integer division, so 235 gives 23, not 23.5.
+                        // signed / 10f keeps the fraction, so 235 gives 23.5.
                         signed = (Int16)RegistersValues[0];
-                        return (float)(signed / 10);
+                        return (signed / 10f);
 
                     default:
                         retval = RegistersValues[0];
