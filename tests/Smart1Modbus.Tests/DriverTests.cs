@@ -101,6 +101,8 @@ namespace Smart1Modbus.Tests
             Read(urt, "VARS_FD_SETUP_OUTPUT");
             Assert.Equal(450, Convert.ToInt32(urt.GetVarProp("VAR_DO2_THRESHOLD", "Value")));
             Assert.Equal(15, Convert.ToInt32(urt.GetVarProp("VAR_DO2_HYSTERESIS", "Value")));
+            // A read of the single register gives units, the tenths kept: 15 is 1.5.
+            Assert.Equal(1.5f, Convert.ToSingle(Read(urt, "VAR_DO2_HYSTERESIS")));
         }
 
         [Fact]
