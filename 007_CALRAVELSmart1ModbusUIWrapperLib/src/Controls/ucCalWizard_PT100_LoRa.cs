@@ -57,7 +57,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             {
                 // A failed TryParse sets the out field to 0, and the step then stops without
                 // advancing to point 2.
-                if (Single.TryParse(lbTempReadingValue.Text, out PT100_OUT_Point1_Reading)) { PT100_OUT_Point1_Reading = Single.Parse(lbTempReadingValue.Text, CultureInfo.InvariantCulture); }
+                if (Single.TryParse(lbTempReadingValue.Text, out PT100_OUT_Point1_Reading)) { PT100_OUT_Point1_Reading = Single.Parse(lbTempReadingValue.Text.Replace(',', '.'), CultureInfo.InvariantCulture); }
                 else
                 { MessageBox.Show("Valore Non Valido per il Calcolo della Calibrazione.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error); return; }
 
@@ -88,7 +88,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             thisformInvoke.Read_PT100_OUT(true);
             Application.DoEvents();
 
-            if (Single.TryParse(lbTempReadingValue.Text, out PT100_OUT_Point2_Reading)) { PT100_OUT_Point2_Reading = Single.Parse(lbTempReadingValue.Text, CultureInfo.InvariantCulture); }
+            if (Single.TryParse(lbTempReadingValue.Text, out PT100_OUT_Point2_Reading)) { PT100_OUT_Point2_Reading = Single.Parse(lbTempReadingValue.Text.Replace(',', '.'), CultureInfo.InvariantCulture); }
             else
             { MessageBox.Show("Valore Non Valido per il Calcolo della Calibrazione.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error); return; }
 

@@ -94,7 +94,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 {
                     // The value kept is the invariant-culture parse. The stored reading therefore
                     // uses '.' as its decimal separator, whatever the current culture is.
-                    UR_OUT_Point1_Reading = float.Parse(lbUrtReadingValue.Text, System.Globalization.CultureInfo.InvariantCulture);
+                    UR_OUT_Point1_Reading = float.Parse(lbUrtReadingValue.Text.Replace(',', '.'), System.Globalization.CultureInfo.InvariantCulture);
                 }
                 else
                 {
@@ -124,7 +124,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             {
                 if (float.TryParse(lbUrtReadingValue.Text, out UR_OUT_Point2_Reading) == true)
                 {
-                    UR_OUT_Point2_Reading = float.Parse(lbUrtReadingValue.Text, System.Globalization.CultureInfo.InvariantCulture);
+                    UR_OUT_Point2_Reading = float.Parse(lbUrtReadingValue.Text.Replace(',', '.'), System.Globalization.CultureInfo.InvariantCulture);
                 }
                 else
                 {
@@ -173,7 +173,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             {
                 if (float.TryParse(lbUrtReadingValue.Text, out T_OUT_Point1_Reading) == true)
                 {
-                    T_OUT_Point1_Reading = float.Parse(lbUrtReadingValue.Text, System.Globalization.CultureInfo.InvariantCulture);
+                    T_OUT_Point1_Reading = float.Parse(lbUrtReadingValue.Text.Replace(',', '.'), System.Globalization.CultureInfo.InvariantCulture);
                 }
                 else
                 {
@@ -241,7 +241,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             {
                 if (float.TryParse(lbUrtReadingValue.Text, out UR_OUT_Point2_Reading) == true)
                 {
-                    UR_OUT_Point2_Reading = float.Parse(lbUrtReadingValue.Text, System.Globalization.CultureInfo.InvariantCulture);
+                    UR_OUT_Point2_Reading = float.Parse(lbUrtReadingValue.Text.Replace(',', '.'), System.Globalization.CultureInfo.InvariantCulture);
                 }
                 else
                 {
@@ -293,7 +293,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             {
                 if (float.TryParse(lbUrtReadingValue.Text, out T_OUT_Point2_Reading) == true)
                 {
-                    T_OUT_Point2_Reading = float.Parse(lbUrtReadingValue.Text, System.Globalization.CultureInfo.InvariantCulture);
+                    T_OUT_Point2_Reading = float.Parse(lbUrtReadingValue.Text.Replace(',', '.'), System.Globalization.CultureInfo.InvariantCulture);
                 }
                 else
                 {
