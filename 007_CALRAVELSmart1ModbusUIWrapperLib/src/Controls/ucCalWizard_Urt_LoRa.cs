@@ -303,7 +303,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
                 if (float.TryParse(txtTempDes.Text, out T_OUT_Point2_ValueDES) == true)
                 {
-                    T_OUT_Point2_ValueDES = float.Parse(txtTempDes.Text, System.Globalization.CultureInfo.InvariantCulture);
+                    T_OUT_Point2_ValueDES = float.Parse(txtTempDes.Text.Replace(',', '.'), System.Globalization.CultureInfo.InvariantCulture);
                 }
                 else
                 {
@@ -314,6 +314,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 if (thisformInvoke.CalcolaGainEOffset(ref T_Gain, ref T_Offset, T_OUT_Point1_Reading, T_OUT_Point1_ValueDES, T_OUT_Point2_Reading, T_OUT_Point2_ValueDES, ref ERRORE_Log) == false)
                 {
                     MessageBox.Show("Errore nel Calcolo Valori di Calibrazione.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                    return;
                 }
 
                 if (T_Gain < -100 || T_Gain > 100)
