@@ -152,7 +152,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 lTipoSensore.Text = "SENSORE TEMPERATURA";
                 txtTempDes.Text = string.Empty;
                 lbUrtReadingValue.Text = "-----------------------";
-                bOK.Enabled = true;
+                bOK.Enabled = false;
                 thisformInvoke.Read_UR_OUT(true);
                 thisformInvoke.Read_T_OUT(false);
                 bSkip.Enabled = false;
@@ -203,6 +203,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             lTipoSensore.Text = "SENSORE TEMPERATURA";
             gbSignal.Text = "Point 1 Signal";
             bSkip.Enabled = false;
+            bOK.Enabled = false;
             lbUrtReadingValue.Text = "-----------------------";
             txtTempDes.Text = string.Empty;
 

@@ -213,6 +213,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             lTipoSensore.Text = "SENSORE TEMPERATURA";
             gbSignal.Text = "Point 1 Signal";
             bSkip.Enabled = false;
+            bOK.Enabled = false;
             lbUrtReadingValue.Text = "-----------------------";
             txtTempDes.Text = string.Empty;
 
