@@ -2132,7 +2132,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                             ActionNow = Action.Calibration;
                             // The temperature check compares against _URT_T_* fields, while the
                             // read below assigns URT_T_* properties.
-                            if ((ucCalURT_Lora.tbUrGain.Text == URT_UR_GAIN_Value.ToString()) && (ucCalURT_Lora.tbOffsetUR.Text == URT_UR_OFFSET_Value.ToString()) && (ucCalURT_Lora.tbTempGain.Text == _URT_T_GAIN_Value.ToString()) && (ucCalURT_Lora.tbTempOffset.Text == _URT_T_OFFSET_Value.ToString()))
+                            if ((ucCalURT_Lora.tbUrGain.Text.Replace(',', '.') == URT_UR_GAIN_Value.ToString(System.Globalization.CultureInfo.InvariantCulture)) && (ucCalURT_Lora.tbOffsetUR.Text.Replace(',', '.') == URT_UR_OFFSET_Value.ToString(System.Globalization.CultureInfo.InvariantCulture)) && (ucCalURT_Lora.tbTempGain.Text.Replace(',', '.') == _URT_T_GAIN_Value.ToString(System.Globalization.CultureInfo.InvariantCulture)) && (ucCalURT_Lora.tbTempOffset.Text.Replace(',', '.') == _URT_T_OFFSET_Value.ToString(System.Globalization.CultureInfo.InvariantCulture)))
                             {
                                 MessageBox.Show("Calibrazione Sensore Umidità e Sensore Temperatura eseguita correttamente.", string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Information);
                             }
@@ -2150,7 +2150,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                         if (ActionNow == Action.SetCalUrt_UR)
                         {
                             ActionNow = Action.Calibration;
-                            if ((ucCalURT_Lora.tbUrGain.Text == URT_UR_GAIN_Value.ToString()) && (ucCalURT_Lora.tbOffsetUR.Text == URT_UR_OFFSET_Value.ToString()))
+                            if ((ucCalURT_Lora.tbUrGain.Text.Replace(',', '.') == URT_UR_GAIN_Value.ToString(System.Globalization.CultureInfo.InvariantCulture)) && (ucCalURT_Lora.tbOffsetUR.Text.Replace(',', '.') == URT_UR_OFFSET_Value.ToString(System.Globalization.CultureInfo.InvariantCulture)))
                             {
                                 MessageBox.Show("Calibrazione Sensore Umidità eseguita correttamente.", string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Information);
                             }
@@ -2168,7 +2168,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                         if (ActionNow == Action.SetCalUrt_T)
                         {
                             ActionNow = Action.Calibration;
-                            if ((ucCalURT_Lora.tbTempGain.Text == _URT_T_GAIN_Value.ToString()) && (ucCalURT_Lora.tbTempOffset.Text == _URT_T_OFFSET_Value.ToString()))
+                            if ((ucCalURT_Lora.tbTempGain.Text.Replace(',', '.') == _URT_T_GAIN_Value.ToString(System.Globalization.CultureInfo.InvariantCulture)) && (ucCalURT_Lora.tbTempOffset.Text.Replace(',', '.') == _URT_T_OFFSET_Value.ToString(System.Globalization.CultureInfo.InvariantCulture)))
                             {
                                 MessageBox.Show("Calibrazione Sensore Temperatura eseguita correttamente.", string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Information);
                             }
