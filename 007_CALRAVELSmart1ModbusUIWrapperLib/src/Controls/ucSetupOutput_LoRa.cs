@@ -92,6 +92,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
             // A "-" label is laid over each field and shown while the type is DISABLED, hiding the
             // numeric value. It starts visible, so the fields read "-" until a type is picked.
+            if (lbMenoIn_nuUpDownThreshold_Output1 != null) lbMenoIn_nuUpDownThreshold_Output1.Dispose();
             lbMenoIn_nuUpDownThreshold_Output1 = new Label();
             lbMenoIn_nuUpDownThreshold_Output1.Text = "-";
             lbMenoIn_nuUpDownThreshold_Output1.AutoSize = false;
@@ -124,6 +125,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
 
 
+            if (lbMenoIn_nuUpDownHysteresis_Output1 != null) lbMenoIn_nuUpDownHysteresis_Output1.Dispose();
             lbMenoIn_nuUpDownHysteresis_Output1 = new Label();
             lbMenoIn_nuUpDownHysteresis_Output1.Text = "-";
             lbMenoIn_nuUpDownHysteresis_Output1.AutoSize = false;
@@ -149,6 +151,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             lbMenoIn_nuUpDownHysteresis_Output1.BringToFront();
 
 
+            if (lbMenoIn_nuUpDownThreshold_Output2 != null) lbMenoIn_nuUpDownThreshold_Output2.Dispose();
             lbMenoIn_nuUpDownThreshold_Output2 = new Label();
             lbMenoIn_nuUpDownThreshold_Output2.Text = "-";
             lbMenoIn_nuUpDownThreshold_Output2.AutoSize = false;
@@ -175,6 +178,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
 
 
+            if (lbMenoIn_nuUpDownHysteresis_Output2 != null) lbMenoIn_nuUpDownHysteresis_Output2.Dispose();
             lbMenoIn_nuUpDownHysteresis_Output2 = new Label();
             lbMenoIn_nuUpDownHysteresis_Output2.Text = "-";
             lbMenoIn_nuUpDownHysteresis_Output2.AutoSize = false;
