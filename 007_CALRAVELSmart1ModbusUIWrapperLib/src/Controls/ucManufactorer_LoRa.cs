@@ -28,6 +28,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
         private void bSettings_Click(object sender, EventArgs e)
         {
+            if (cbSensorType.SelectedItem == null)
+                return;
             // The type is written only when the choice differs from the type last read; otherwise
             // the form reports the value as unchanged.
             if (fURTBB_formInvoke.previousSensorType == cbSensorType.SelectedItem.ToString())
