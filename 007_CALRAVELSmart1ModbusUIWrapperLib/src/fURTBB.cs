@@ -535,10 +535,10 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
             DateTime adessoPlus10 = DateTime.Now;
 
             TimeSpan diff1 = finoa_piuCinqueMinuti.Subtract(adessoPlus10);
-            // AddSecWriting is taken off the seconds only once, because it is reset to zero right
-            // after. This can push seconds below zero, and the expiry check below treats that as
-            // expired.
-            long seconds = diff1.Seconds - AddSecWriting;
+            // AddSecWriting is taken off the remaining time only once, because it is reset to zero
+            // right after.
+            diff1 = diff1 - TimeSpan.FromSeconds(AddSecWriting);
+            long seconds = diff1.Seconds;
 
             if (AddSecWriting > 0)
             {
