@@ -447,6 +447,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
             }
             catch
             {
+                this.SetUpdating(false);
                 base.Enabled = true;
             }
         }
