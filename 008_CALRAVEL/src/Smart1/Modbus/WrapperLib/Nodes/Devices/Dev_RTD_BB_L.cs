@@ -81,7 +81,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
             // URTBB.VARS_MODBUS_LoRaWAN, so each EnumID must equal the value of the enum member
             // named in ID, or lookups land on the wrong case.
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETUP_LOOP_WRITE.ToString();
-            TheVarAddress.EnumID = 6039;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETUP_LOOP_WRITE;
             // Group variables with a _WRITE suffix only carry outgoing blocks. The ON_WRITE
             // behaviour ties their value to writes rather than to polling.
             CALRAVEL.Vars.Var VVARS_FD_SETUP_LOOP_WRITE = _vars.Add(this, TheVarAddress);
@@ -90,20 +90,20 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
             ((iVarToDriver)VVARS_FD_SETUP_LOOP_WRITE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETUP_LOOP.ToString();
-            TheVarAddress.EnumID = 6038;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETUP_LOOP;
             CALRAVEL.Vars.Var VVARS_FD_SETUP_LOOP = _vars.Add(this, TheVarAddress);
             VVARS_FD_SETUP_LOOP.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_FD_SETUP_LOOP.Name = "FD Setup Loop";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_CAL_PT100_WRITE.ToString();
-            TheVarAddress.EnumID = 6012;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_CAL_PT100_WRITE;
             CALRAVEL.Vars.Var VVARS_FD_CAL_PT100_WRITE = _vars.Add(this, TheVarAddress);
             VVARS_FD_CAL_PT100_WRITE.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_FD_CAL_PT100_WRITE.Name = "FD Scrittura Valori CAL PT100";
             ((iVarToDriver)VVARS_FD_CAL_PT100_WRITE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_PASSWORD_CTRL.ToString();
-            TheVarAddress.EnumID = 42001;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_PASSWORD_CTRL;
             CALRAVEL.Vars.Var VVAR_PASSWORD_CTRL = _vars.Add(this, TheVarAddress);
             VVAR_PASSWORD_CTRL.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_PASSWORD_CTRL.Name = "Registro Scrittura Password";
@@ -112,7 +112,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
             // Calibration block read as word pairs. NetRequest splits it into VAR_PT100_GAIN
             // (41109) and VAR_PT100_OFFSET (41111).
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_CAL_PT100.ToString();
-            TheVarAddress.EnumID = 6009;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_CAL_PT100;
             CALRAVEL.Vars.Var VARS_FD_CAL_PT100 = _vars.Add(this, TheVarAddress);
             VARS_FD_CAL_PT100.ProtocolConfig.GetValuesFrom(classicProto);
             VARS_FD_CAL_PT100.Name = "FD Valori CAL PT100";
@@ -122,14 +122,14 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
             // Calibration block read as four word pairs. NetRequest splits it into the UR and T
             // gain and offset variables (41101 to 41107).
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_CAL_URT.ToString();
-            TheVarAddress.EnumID = 6010;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_CAL_URT;
             CALRAVEL.Vars.Var VARS_FD_CAL_URT = _vars.Add(this, TheVarAddress);
             VARS_FD_CAL_URT.ProtocolConfig.GetValuesFrom(classicProto);
             VARS_FD_CAL_URT.Name = "FD Valori CAL PT100";
             ((iVarToDriver)VARS_FD_CAL_URT).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_CAL_URT_WRITE.ToString();
-            TheVarAddress.EnumID = 6011;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_CAL_URT_WRITE;
             CALRAVEL.Vars.Var VVARS_FD_CAL_URT_WRITE = _vars.Add(this, TheVarAddress);
             VVARS_FD_CAL_URT_WRITE.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_FD_CAL_URT_WRITE.Name = "FD Scrittura Valori CAL URT";
@@ -138,7 +138,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
             // Read-only device clock. NetRequest decodes two words as seconds since 1970 into a
             // DateTime.
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_RTC.ToString();
-            TheVarAddress.EnumID = 6029;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_RTC;
             CALRAVEL.Vars.Var VAR_LORA_RTC = _vars.Add(this, TheVarAddress);
             VAR_LORA_RTC.ProtocolConfig.GetValuesFrom(classicProto);
             VAR_LORA_RTC.Name = "FD VAR_LORA_RTC";
@@ -146,73 +146,73 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
             // Group read of the serial settings. NetRequest fans it out to 40101 to 40106 and then
             // sets this variable to 0.
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETTINGS.ToString();
-            TheVarAddress.EnumID = 6008;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETTINGS;
             CALRAVEL.Vars.Var VVARS_FD_SETTINGS = _vars.Add(this, TheVarAddress);
             VVARS_FD_SETTINGS.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_FD_SETTINGS.Name = "FD Settings";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETUP_OUTPUT.ToString();
-            TheVarAddress.EnumID = 6005;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETUP_OUTPUT;
             CALRAVEL.Vars.Var VVARS_FD_SETUP_OUTPUT = _vars.Add(this, TheVarAddress);
             VVARS_FD_SETUP_OUTPUT.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_FD_SETUP_OUTPUT.Name = "FD Setup Output";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SAMPLING_TRANSMISSION.ToString();
-            TheVarAddress.EnumID = 6021;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SAMPLING_TRANSMISSION;
             CALRAVEL.Vars.Var VVARS_FD_SAMPLING_TRANSMISSION = _vars.Add(this, TheVarAddress);
             VVARS_FD_SAMPLING_TRANSMISSION.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_FD_SAMPLING_TRANSMISSION.Name = "FD Sampling Transmission";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_ANALOG_INPUT.ToString();
-            TheVarAddress.EnumID = 6018;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_ANALOG_INPUT;
             CALRAVEL.Vars.Var VVARS_FD_ANALOG_INPUT = _vars.Add(this, TheVarAddress);
             VVARS_FD_ANALOG_INPUT.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_FD_ANALOG_INPUT.Name = "FD Digital Input/Output";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_LORA_MODULE.ToString();
-            TheVarAddress.EnumID = 6023;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_LORA_MODULE;
             CALRAVEL.Vars.Var VVARS_FD_LORA_MODULE = _vars.Add(this, TheVarAddress);
             VVARS_FD_LORA_MODULE.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_FD_LORA_MODULE.Name = "FD Registri LoRa Module";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_LORA_MODULE2.ToString();
-            TheVarAddress.EnumID = 6024;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_LORA_MODULE2;
             CALRAVEL.Vars.Var VARS_FD_LORA_MODULE2 = _vars.Add(this, TheVarAddress);
             VARS_FD_LORA_MODULE2.ProtocolConfig.GetValuesFrom(classicProto);
             VARS_FD_LORA_MODULE2.Name = "FD Registri LoRa Module2";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_LORA_MODULE3.ToString();
-            TheVarAddress.EnumID = 6025;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_LORA_MODULE3;
             CALRAVEL.Vars.Var VARS_FD_LORA_MODULE3 = _vars.Add(this, TheVarAddress);
             VARS_FD_LORA_MODULE3.ProtocolConfig.GetValuesFrom(classicProto);
             VARS_FD_LORA_MODULE3.Name = "FD Registri LoRa Module3";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_DIGITAL_INPUT_OUTPUT.ToString();
-            TheVarAddress.EnumID = 6019;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_DIGITAL_INPUT_OUTPUT;
             CALRAVEL.Vars.Var VVARS_FD_DIGITAL_INPUT_OUTPUT = _vars.Add(this, TheVarAddress);
             VVARS_FD_DIGITAL_INPUT_OUTPUT.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_FD_DIGITAL_INPUT_OUTPUT.Name = "FD Analog Input";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_TYPE.ToString();
-            TheVarAddress.EnumID = 40205;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_TYPE;
             CALRAVEL.Vars.Var VVAR_LOOP_TYPE = _vars.Add(this, TheVarAddress);
             VVAR_LOOP_TYPE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_LOOP_TYPE.Name = "Loop Type";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DI1_ST_URT.ToString();
-            TheVarAddress.EnumID = 30116;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI1_ST_URT;
             CALRAVEL.Vars.Var VAR_DI1_ST_URT = _vars.Add(this, TheVarAddress);
             VAR_DI1_ST_URT.ProtocolConfig.GetValuesFrom(classicProto);
             VAR_DI1_ST_URT.Name = "Stato Ingresso 1";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DI2_ST_URT.ToString();
-            TheVarAddress.EnumID = 30117;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI2_ST_URT;
             CALRAVEL.Vars.Var VAR_DI2_ST_URT = _vars.Add(this, TheVarAddress);
             VAR_DI2_ST_URT.ProtocolConfig.GetValuesFrom(classicProto);
             VAR_DI2_ST_URT.Name = "Stato Ingresso 2";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_HW_UUID.ToString();
-            TheVarAddress.EnumID = 30026;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_HW_UUID;
             CALRAVEL.Vars.Var VVAR_HW_UUID = _vars.Add(this, TheVarAddress);
             VVAR_HW_UUID.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_HW_UUID.Name = "Unique ID hardware (UUID microcontrollore)";
@@ -220,7 +220,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_OVERVIEW.ToString();
             // Group read whose word 0 feeds 30001, word 4 feeds 30005 and words 5 to 14 feed the
             // model string 30006.
-            TheVarAddress.EnumID = 6000;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_OVERVIEW;
             CALRAVEL.Vars.Var VVARS_FD_OVERVIEW = _vars.Add(this, TheVarAddress);
             VVARS_FD_OVERVIEW.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_FD_OVERVIEW.Name = "FD Overwiew";
@@ -230,49 +230,49 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
             // Group read of radio information. NetRequest fans out words 0 to 18 to 30051 to
             // 30069.
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_LORA_INFORMATION.ToString();
-            TheVarAddress.EnumID = 7000;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_LORA_INFORMATION;
             CALRAVEL.Vars.Var VVARS_LORA_INFORMATION = _vars.Add(this, TheVarAddress);
             VVARS_LORA_INFORMATION.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_LORA_INFORMATION.Name = "FD LoRa Information";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_LORA_FW_REVISION.ToString();
-            TheVarAddress.EnumID = 30051;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_LORA_FW_REVISION;
             CALRAVEL.Vars.Var VVARS_LORA_FW_REVISION = _vars.Add(this, TheVarAddress);
             VVARS_LORA_FW_REVISION.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_LORA_FW_REVISION.Name = "Advanced LoRa Information FM Revision";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_LORA_DEVEUI.ToString();
-            TheVarAddress.EnumID = 30053;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_LORA_DEVEUI;
             CALRAVEL.Vars.Var VVARS_LORA_DEVEUI = _vars.Add(this, TheVarAddress);
             VVARS_LORA_DEVEUI.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_LORA_DEVEUI.Name = "Advanced LoRa Information DEVEUI";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_LORA_APPEUI.ToString();
-            TheVarAddress.EnumID = 30061;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_LORA_APPEUI;
             CALRAVEL.Vars.Var VVARS_LORA_APPEUI = _vars.Add(this, TheVarAddress);
             VVARS_LORA_APPEUI.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_LORA_APPEUI.Name = "Advanced LoRa Information APPEUI";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_LORA_NET_ID.ToString();
-            TheVarAddress.EnumID = 30065;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_LORA_NET_ID;
             CALRAVEL.Vars.Var VVARS_LORA_NET_ID = _vars.Add(this, TheVarAddress);
             VVARS_LORA_NET_ID.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_LORA_NET_ID.Name = "Advanced LoRa Information NET ID";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_LORA_DEV_STATUS.ToString();
-            TheVarAddress.EnumID = 30067;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_LORA_DEV_STATUS;
             CALRAVEL.Vars.Var VVARS_LORA_DEV_STATUS = _vars.Add(this, TheVarAddress);
             VVARS_LORA_DEV_STATUS.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_LORA_DEV_STATUS.Name = "Advanced LoRa Information DEV Status";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_LORA_RSSI.ToString();
-            TheVarAddress.EnumID = 30068;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_LORA_RSSI;
             CALRAVEL.Vars.Var VVARS_LORA_RSSI = _vars.Add(this, TheVarAddress);
             VVARS_LORA_RSSI.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_LORA_RSSI.Name = "Advanced LoRa Information RSSI";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_LORA_EXEC_STATUS.ToString();
-            TheVarAddress.EnumID = 30069;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_LORA_EXEC_STATUS;
             CALRAVEL.Vars.Var VVARS_LORA_EXEC_STATUS = _vars.Add(this, TheVarAddress);
             VVARS_LORA_EXEC_STATUS.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_LORA_EXEC_STATUS.Name = "Advanced LoRa Information Exec Status";
@@ -280,13 +280,13 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
             // Group read of live values. NetRequest fans out words 0, 4, 5 and 7 as tenths and
             // words 9 to 12 as ON/OFF.
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_REALTIME1.ToString();
-            TheVarAddress.EnumID = 6001;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_REALTIME1;
             CALRAVEL.Vars.Var VVARS_FD_REALTIME1 = _vars.Add(this, TheVarAddress);
             VVARS_FD_REALTIME1.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_FD_REALTIME1.Name = "FD RealTime1";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_REALTIME2.ToString();
-            TheVarAddress.EnumID = 6002;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_REALTIME2;
             CALRAVEL.Vars.Var VVARS_FD_REALTIME2 = _vars.Add(this, TheVarAddress);
             VVARS_FD_REALTIME2.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_FD_REALTIME2.Name = "FD RealTime2";
@@ -294,56 +294,56 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
             // Command variables for send, reset, factory reset and delete. NetRequest always
             // writes the constant 1 for them, whatever value was passed.
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_SEND_DATA.ToString();
-            TheVarAddress.EnumID = 40451;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_SEND_DATA;
             CALRAVEL.Vars.Var VVAR_LORA_SEND_DATA = _vars.Add(this, TheVarAddress);
             VVAR_LORA_SEND_DATA.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_LORA_SEND_DATA.Name = "FD LoRa TX Advanced Send Data";
             ((iVarToDriver)VVAR_LORA_SEND_DATA).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DELETE_STORED_DATA.ToString();
-            TheVarAddress.EnumID = 6033;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DELETE_STORED_DATA;
             CALRAVEL.Vars.Var VVAR_DELETE_STORED_DATA = _vars.Add(this, TheVarAddress);
             VVAR_DELETE_STORED_DATA.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DELETE_STORED_DATA.Name = "FD LoRa DEV ADVANCED DELETE_STORED_DATA";
             ((iVarToDriver)VVAR_DELETE_STORED_DATA).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DEVICE_FACTORY_RESET.ToString();
-            TheVarAddress.EnumID = 6032;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DEVICE_FACTORY_RESET;
             CALRAVEL.Vars.Var VVAR_DEVICE_FACTORY_RESET = _vars.Add(this, TheVarAddress);
             VVAR_DEVICE_FACTORY_RESET.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DEVICE_FACTORY_RESET.Name = "FD LoRa DEV ADVANCED DEVICE_FACTORY_RESET";
             ((iVarToDriver)VVAR_DEVICE_FACTORY_RESET).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DEVICE_RESET.ToString();
-            TheVarAddress.EnumID = 6031;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DEVICE_RESET;
             CALRAVEL.Vars.Var VVAR_DEVICE_RESET = _vars.Add(this, TheVarAddress);
             VVAR_DEVICE_RESET.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DEVICE_RESET.Name = "FD LoRa DEV ADVANCED DEVICE_RESET";
             ((iVarToDriver)VVAR_DEVICE_RESET).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_RTC_WRITE.ToString();
-            TheVarAddress.EnumID = 6030;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_RTC_WRITE;
             CALRAVEL.Vars.Var VVAR_LORA_RTC_WRITE = _vars.Add(this, TheVarAddress);
             VVAR_LORA_RTC_WRITE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_LORA_RTC_WRITE.Name = "FD Device Time Write";
             ((iVarToDriver)VVAR_LORA_RTC_WRITE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_RESET.ToString();
-            TheVarAddress.EnumID = 40452;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_RESET;
             CALRAVEL.Vars.Var VVAR_LORA_RESET = _vars.Add(this, TheVarAddress);
             VVAR_LORA_RESET.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_LORA_RESET.Name = "FD LoRa TX Advanced LORA_RESET";
             ((iVarToDriver)VVAR_LORA_RESET).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_FACTORY_RESET.ToString();
-            TheVarAddress.EnumID = 40453;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_FACTORY_RESET;
             CALRAVEL.Vars.Var VVAR_LORA_FACTORY_RESET = _vars.Add(this, TheVarAddress);
             VVAR_LORA_FACTORY_RESET.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_LORA_FACTORY_RESET.Name = "FD LoRa TX Advanced FACTORY_RESET";
             ((iVarToDriver)VVAR_LORA_FACTORY_RESET).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_SENSOR_SN.ToString();
-            TheVarAddress.EnumID = 41002;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_SENSOR_SN;
             CALRAVEL.Vars.Var VVAR_SENSOR_SN = _vars.Add(this, TheVarAddress);
             VVAR_SENSOR_SN.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_SENSOR_SN.Name = "Sensor Serial Number";
@@ -351,7 +351,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
 
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_ACK.ToString();
-            TheVarAddress.EnumID = 40355;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_ACK;
             CALRAVEL.Vars.Var VVAR_LORA_ACK = _vars.Add(this, TheVarAddress);
             VVAR_LORA_ACK.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_LORA_ACK.Name = "FD LoRa TX Advanced LORA_ACK";
@@ -359,77 +359,77 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
 
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_RETRIES.ToString();
-            TheVarAddress.EnumID = 40420;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_RETRIES;
             CALRAVEL.Vars.Var VVAR_LORA_RETRIES = _vars.Add(this, TheVarAddress);
             VVAR_LORA_RETRIES.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_LORA_RETRIES.Name = "VAR_LORA_RETRIES";
             ((iVarToDriver)VVAR_LORA_RETRIES).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_TYPE.ToString();
-            TheVarAddress.EnumID = 6037;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_TYPE;
             CALRAVEL.Vars.Var VVAR_LORA_TYPE = _vars.Add(this, TheVarAddress);
             VVAR_LORA_TYPE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_LORA_TYPE.Name = "VAR_LORA_TYPE";
             ((iVarToDriver)VVAR_LORA_TYPE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_URT_TX_ENABLE_WRITE.ToString();
-            TheVarAddress.EnumID = 6034;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_URT_TX_ENABLE_WRITE;
             CALRAVEL.Vars.Var VVAR_URT_TX_ENABLE_WRITE = _vars.Add(this, TheVarAddress);
             VVAR_URT_TX_ENABLE_WRITE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_URT_TX_ENABLE_WRITE.Name = "VAR_URT_TX_ENABLE_WRITE";
             ((iVarToDriver)VVAR_URT_TX_ENABLE_WRITE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DP_TX_ENABLE_WRITE.ToString();
-            TheVarAddress.EnumID = 6035;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DP_TX_ENABLE_WRITE;
             CALRAVEL.Vars.Var VVAR_DP_TX_ENABLE_WRITE = _vars.Add(this, TheVarAddress);
             VVAR_DP_TX_ENABLE_WRITE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DP_TX_ENABLE_WRITE.Name = "VAR_DP_TX_ENABLE_WRITE";
             ((iVarToDriver)VVAR_DP_TX_ENABLE_WRITE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_TX_ENABLE_WRITE.ToString();
-            TheVarAddress.EnumID = 6036;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_TX_ENABLE_WRITE;
             CALRAVEL.Vars.Var VVAR_PT100_TX_ENABLE_WRITE = _vars.Add(this, TheVarAddress);
             VVAR_PT100_TX_ENABLE_WRITE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_PT100_TX_ENABLE_WRITE.Name = "VAR_PT100_TX_ENABLE_WRITE";
             ((iVarToDriver)VVAR_PT100_TX_ENABLE_WRITE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_ENCRYPT_KEY.ToString();
-            TheVarAddress.EnumID = 40401;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_ENCRYPT_KEY;
             CALRAVEL.Vars.Var VVAR_LORA_ENCRYPT_KEY = _vars.Add(this, TheVarAddress);
             VVAR_LORA_ENCRYPT_KEY.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_LORA_ENCRYPT_KEY.Name = "VAR_LORA_ENCRYPT_KEY";
             ((iVarToDriver)VVAR_LORA_ENCRYPT_KEY).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_NET_SECURITY.ToString();
-            TheVarAddress.EnumID = 40409;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_NET_SECURITY;
             CALRAVEL.Vars.Var VVAR_LORA_NET_SECURITY = _vars.Add(this, TheVarAddress);
             VVAR_LORA_NET_SECURITY.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_LORA_NET_SECURITY.Name = "VAR_LORA_NET_SECURITY";
             ((iVarToDriver)VVAR_LORA_NET_SECURITY).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_OUT_PWR.ToString();
-            TheVarAddress.EnumID = 40412;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_OUT_PWR;
             CALRAVEL.Vars.Var VVAR_LORA_OUT_PWR = _vars.Add(this, TheVarAddress);
             VVAR_LORA_OUT_PWR.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_LORA_OUT_PWR.Name = "VAR_LORA_OUT_PWR";
             ((iVarToDriver)VVAR_LORA_OUT_PWR).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_AUTO_JOIN.ToString();
-            TheVarAddress.EnumID = 40417;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_AUTO_JOIN;
             CALRAVEL.Vars.Var VVAR_LORA_AUTO_JOIN = _vars.Add(this, TheVarAddress);
             VVAR_LORA_AUTO_JOIN.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_LORA_AUTO_JOIN.Name = "VAR_LORA_AUTO_JOIN";
             ((iVarToDriver)VVAR_LORA_AUTO_JOIN).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_ADAPTIVE_RATE.ToString();
-            TheVarAddress.EnumID = 40418;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_ADAPTIVE_RATE;
             CALRAVEL.Vars.Var VVAR_LORA_ADAPTIVE_RATE = _vars.Add(this, TheVarAddress);
             VVAR_LORA_ADAPTIVE_RATE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_LORA_ADAPTIVE_RATE.Name = "VAR_LORA_ADAPTIVE_RATE";
             ((iVarToDriver)VVAR_LORA_ADAPTIVE_RATE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_ADAPTIVE_RATE.ToString();
-            TheVarAddress.EnumID = 40418;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_ADAPTIVE_RATE;
             CALRAVEL.Vars.Var VAR_LORA_ADAPTIVE_RATE = _vars.Add(this, TheVarAddress);
             VAR_LORA_ADAPTIVE_RATE.ProtocolConfig.GetValuesFrom(classicProto);
             VAR_LORA_ADAPTIVE_RATE.Name = "VAR_LORA_ADAPTIVE_RATE";
@@ -441,46 +441,46 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
             // Single-register variables. Several are also filled as a side effect of the group
             // reads above, so they can update without being polled themselves.
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_FW_REVISION.ToString();
-            TheVarAddress.EnumID = 30001;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_FW_REVISION;
             CALRAVEL.Vars.Var VVAR_FW_REVISION = _vars.Add(this, TheVarAddress);
             VVAR_FW_REVISION.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_FW_REVISION.Name = "Firmware Revision";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_HW_REVISION.ToString();
-            TheVarAddress.EnumID = 30005;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_HW_REVISION;
             CALRAVEL.Vars.Var VVAR_HW_REVISION = _vars.Add(this, TheVarAddress);
             VVAR_HW_REVISION.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_HW_REVISION.Name = "Hardware Revision";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_HW_MODEL.ToString();
-            TheVarAddress.EnumID = 30006;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_HW_MODEL;
             CALRAVEL.Vars.Var VVAR_HW_MODEL = _vars.Add(this, TheVarAddress);
             VVAR_HW_MODEL.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_HW_MODEL.Name = "Modello di hardware. Stringa alfanumerica (20 char)";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_SLAVE_ADDR.ToString();
-            TheVarAddress.EnumID = 40101;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_SLAVE_ADDR;
             CALRAVEL.Vars.Var VVAR_RS485_SLAVE_ADDR = _vars.Add(this, TheVarAddress);
             VVAR_RS485_SLAVE_ADDR.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_RS485_SLAVE_ADDR.Name = "Device ID";
             ((iVarToDriver)VVAR_RS485_SLAVE_ADDR).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_TERM_EN.ToString();
-            TheVarAddress.EnumID = 40106;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_TERM_EN;
             CALRAVEL.Vars.Var VVAR_RS485_TERM_EN = _vars.Add(this, TheVarAddress);
             VVAR_RS485_TERM_EN.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_RS485_TERM_EN.Name = "Abilitazione resistenza di terminazione";
             ((iVarToDriver)VVAR_RS485_TERM_EN).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_SENSOR_TYPE.ToString();
-            TheVarAddress.EnumID = 41001;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_SENSOR_TYPE;
             CALRAVEL.Vars.Var VVAR_SENSOR_TYPE = _vars.Add(this, TheVarAddress);
             VVAR_SENSOR_TYPE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_SENSOR_TYPE.Name = "Tipo Sensore";
             ((iVarToDriver)VVAR_SENSOR_TYPE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_UR_OUT_URT.ToString();
-            TheVarAddress.EnumID = 30104;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_UR_OUT_URT;
             CALRAVEL.Vars.Var VVAR_UR_OUT_URT = _vars.Add(this, TheVarAddress);
             VVAR_UR_OUT_URT.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_UR_OUT_URT.Name = "Valore di umidità media calibrata";
@@ -488,50 +488,50 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
             // Output and input state. A REALTIME1 read overwrites these with "ON"/"OFF" strings,
             // while a direct read stores the raw number.
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_ST_RTD.ToString();
-            TheVarAddress.EnumID = 30114;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_ST_RTD;
             CALRAVEL.Vars.Var VVAR_DO1_ST_RTD = _vars.Add(this, TheVarAddress);
             VVAR_DO1_ST_RTD.ProtocolConfig.GetValuesFrom(classicProto);
 
             VVAR_DO1_ST_RTD.Name = "Stato dell'Uscita 1";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DI1_ST_URT.ToString();
-            TheVarAddress.EnumID = 30116;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI1_ST_URT;
             CALRAVEL.Vars.Var VVAR_DI1_ST_URT = _vars.Add(this, TheVarAddress);
             VVAR_DI1_ST_URT.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DI1_ST_URT.Name = "VAR_DI1_ST_URT";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DI2_ST_URT.ToString();
-            TheVarAddress.EnumID = 30117;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI2_ST_URT;
             CALRAVEL.Vars.Var VVAR_DI2_ST_URT = _vars.Add(this, TheVarAddress);
             VVAR_DI2_ST_URT.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DI2_ST_URT.Name = "VAR_DI2_ST_URT";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_ST_RTD.ToString();
-            TheVarAddress.EnumID = 30115;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_ST_RTD;
             CALRAVEL.Vars.Var VVAR_DO2_ST_RTD = _vars.Add(this, TheVarAddress);
             VVAR_DO2_ST_RTD.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DO2_ST_RTD.Name = "Stato dell'Uscita 2";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_T_OUT_URT.ToString();
-            TheVarAddress.EnumID = 30108;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_T_OUT_URT;
             CALRAVEL.Vars.Var VVAR_T_OUT_URT = _vars.Add(this, TheVarAddress);
             VVAR_T_OUT_URT.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_T_OUT_URT.Name = "Valore di temperatura media calibrata";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DP_OUT_URT.ToString();
-            TheVarAddress.EnumID = 30109;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DP_OUT_URT;
             CALRAVEL.Vars.Var VVAR_DP_OUT_URT = _vars.Add(this, TheVarAddress);
             VVAR_DP_OUT_URT.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DP_OUT_URT.Name = "Valore Dew Point calcolato su UR_OUT e T_OUT";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_RAW.ToString();
-            TheVarAddress.EnumID = 30110;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_RAW;
             CALRAVEL.Vars.Var VVAR_PT100_RAW = _vars.Add(this, TheVarAddress);
             VVAR_PT100_RAW.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_PT100_RAW.Name = "Valore di temperatura letto dal sensore PT100";
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP1_MA.ToString();
-            TheVarAddress.EnumID = 30112;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP1_MA;
             CALRAVEL.Vars.Var VVAR_LOOP1_MA = _vars.Add(this, TheVarAddress);
             VVAR_LOOP1_MA.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_LOOP1_MA.Name = "Valore scalato in mA del Loop1";
@@ -539,14 +539,14 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
             #region CONFIGURATION Read Variabiles
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_TYPE.ToString();
-            TheVarAddress.EnumID = 40301;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_TYPE;
             CALRAVEL.Vars.Var VVAR_DO1_TYPE = _vars.Add(this, TheVarAddress);
             VVAR_DO1_TYPE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DO1_TYPE.Name = "Tipo di soglia 1";
             ((iVarToDriver)VVAR_DO1_TYPE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_TYPE.ToString();
-            TheVarAddress.EnumID = 40305;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_TYPE;
             CALRAVEL.Vars.Var VVAR_DO2_TYPE = _vars.Add(this, TheVarAddress);
             VVAR_DO2_TYPE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DO2_TYPE.Name = "Tipo di soglia 1";
@@ -555,147 +555,147 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
             // VAR_PASSWORD_CTRL is declared a second time here with the same ID and EnumID as
             // earlier in this method.
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_PASSWORD_CTRL.ToString();
-            TheVarAddress.EnumID = 42001;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_PASSWORD_CTRL;
             CALRAVEL.Vars.Var var = _vars.Add(this, TheVarAddress);
             var.ProtocolConfig.GetValuesFrom(classicProto);
             var.Name = "Registro Scrittura Password";
             ((iVarToDriver)var).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_THRESHOLD.ToString();
-            TheVarAddress.EnumID = 40302;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_THRESHOLD;
             CALRAVEL.Vars.Var VVAR_DO1_THRESHOLD = _vars.Add(this, TheVarAddress);
             VVAR_DO1_THRESHOLD.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DO1_THRESHOLD.Name = "Valore della Soglia associata all’Uscita 1";
             ((iVarToDriver)VVAR_DO1_THRESHOLD).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_LOW.ToString();
-            TheVarAddress.EnumID = 40206;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_LOW;
             CALRAVEL.Vars.Var VVAR_LOOP_LOW = _vars.Add(this, TheVarAddress);
             VVAR_LOOP_LOW.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_LOOP_LOW.Name = "VAR_LOOP_LOW";
             ((iVarToDriver)VVAR_LOOP_LOW).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_HIGH.ToString();
-            TheVarAddress.EnumID = 40207;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_HIGH;
             CALRAVEL.Vars.Var VVAR_LOOP_HIGH = _vars.Add(this, TheVarAddress);
             VVAR_LOOP_HIGH.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_LOOP_HIGH.Name = "VAR_LOOP_HIGH";
             ((iVarToDriver)VVAR_LOOP_HIGH).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_BREAK.ToString();
-            TheVarAddress.EnumID = 40208;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_BREAK;
             CALRAVEL.Vars.Var VVAR_LOOP_BREAK = _vars.Add(this, TheVarAddress);
             VVAR_LOOP_BREAK.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_LOOP_BREAK.Name = "VAR_LOOP_BREAK";
             ((iVarToDriver)VVAR_LOOP_BREAK).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_HYSTERESIS.ToString();
-            TheVarAddress.EnumID = 40303;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_HYSTERESIS;
             CALRAVEL.Vars.Var VVAR_DO1_HYSTERESIS = _vars.Add(this, TheVarAddress);
             VVAR_DO1_HYSTERESIS.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DO1_HYSTERESIS.Name = "Valore della Isteresi associata all’Uscita 1";
             ((iVarToDriver)VVAR_DO1_HYSTERESIS).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_TYPE.ToString();
-            TheVarAddress.EnumID = 40305;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_TYPE;
             CALRAVEL.Vars.Var VAR_DO2_TYPE = _vars.Add(this, TheVarAddress);
             VAR_DO2_TYPE.ProtocolConfig.GetValuesFrom(classicProto);
             VAR_DO2_TYPE.Name = "Tipo di soglia 2";
             ((iVarToDriver)VAR_DO2_TYPE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_THRESHOLD.ToString();
-            TheVarAddress.EnumID = 40306;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_THRESHOLD;
             CALRAVEL.Vars.Var VVAR_DO2_THRESHOLD = _vars.Add(this, TheVarAddress);
             VVAR_DO2_THRESHOLD.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DO2_THRESHOLD.Name = "Valore della Soglia associata all’Uscita 1";
             ((iVarToDriver)VVAR_DO2_THRESHOLD).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_HYSTERESIS.ToString();
-            TheVarAddress.EnumID = 40307;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_HYSTERESIS;
             CALRAVEL.Vars.Var VVAR_DO2_HYSTERESIS = _vars.Add(this, TheVarAddress);
             VVAR_DO2_HYSTERESIS.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DO2_HYSTERESIS.Name = "Valore della Isteresi associata all’Uscita 1";
             ((iVarToDriver)VVAR_DO2_HYSTERESIS).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_BAUDRATE.ToString();
-            TheVarAddress.EnumID = 40102;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_BAUDRATE;
             CALRAVEL.Vars.Var VVAR_RS485_BAUDRATE = _vars.Add(this, TheVarAddress);
             VVAR_RS485_BAUDRATE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_RS485_BAUDRATE.Name = "RS485 BAUDRATE";
             ((iVarToDriver)VVAR_RS485_BAUDRATE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_DATABITS.ToString();
-            TheVarAddress.EnumID = 40103;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_DATABITS;
             CALRAVEL.Vars.Var VVAR_RS485_DATABITS = _vars.Add(this, TheVarAddress);
             VVAR_RS485_DATABITS.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_RS485_DATABITS.Name = "Bits per dato";
             ((iVarToDriver)VVAR_RS485_DATABITS).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_PARITY.ToString();
-            TheVarAddress.EnumID = 40104;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_PARITY;
             CALRAVEL.Vars.Var VVAR_RS485_PARITY = _vars.Add(this, TheVarAddress);
             VVAR_RS485_PARITY.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_RS485_PARITY.Name = "Parità";
             ((iVarToDriver)VVAR_RS485_PARITY).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_STOPBIT.ToString();
-            TheVarAddress.EnumID = 40105;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_STOPBIT;
             CALRAVEL.Vars.Var VVAR_RS485_STOPBIT = _vars.Add(this, TheVarAddress);
             VVAR_RS485_STOPBIT.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_RS485_STOPBIT.Name = "Bit di stop";
             ((iVarToDriver)VVAR_RS485_STOPBIT).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_PASSWORD_SET.ToString();
-            TheVarAddress.EnumID = 41999;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_PASSWORD_SET;
             CALRAVEL.Vars.Var VVAR_PASSWORD_SET = _vars.Add(this, TheVarAddress);
             VVAR_PASSWORD_SET.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_PASSWORD_SET.Name = "Password Sblocco Registri Protetti";
             ((iVarToDriver)VVAR_PASSWORD_SET).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_UR_GAIN.ToString();
-            TheVarAddress.EnumID = 41101;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_UR_GAIN;
             CALRAVEL.Vars.Var VVAR_UR_GAIN = _vars.Add(this, TheVarAddress);
             VVAR_UR_GAIN.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_UR_GAIN.Name = "Guadagno per il calcolo di UR_OUT";
             ((iVarToDriver)VVAR_UR_GAIN).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_ENABLED.ToString();
-            TheVarAddress.EnumID = 41113;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_ENABLED;
             CALRAVEL.Vars.Var VVAR_LOOP_ENABLED = _vars.Add(this, TheVarAddress);
             VVAR_LOOP_ENABLED.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_LOOP_ENABLED.Name = "Abilitazione uscite 4-20 mA";
             ((iVarToDriver)VVAR_LOOP_ENABLED).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_UR_OFFSET.ToString();
-            TheVarAddress.EnumID = 41103;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_UR_OFFSET;
             CALRAVEL.Vars.Var VVAR_UR_OFFSET = _vars.Add(this, TheVarAddress);
             VVAR_UR_OFFSET.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_UR_OFFSET.Name = "Offset per il calcolo di UR_OUT";
             ((iVarToDriver)VVAR_UR_OFFSET).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_T_GAIN.ToString();
-            TheVarAddress.EnumID = 41105;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_T_GAIN;
             CALRAVEL.Vars.Var VVAR_T_GAIN = _vars.Add(this, TheVarAddress);
             VVAR_T_GAIN.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_T_GAIN.Name = "Guadagno per il calcolo di T_OUT";
             ((iVarToDriver)VVAR_T_GAIN).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_T_OFFSET.ToString();
-            TheVarAddress.EnumID = 41107;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_T_OFFSET;
             CALRAVEL.Vars.Var VVAR_T_OFFSET = _vars.Add(this, TheVarAddress);
             VVAR_T_OFFSET.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_T_OFFSET.Name = "Offset per il calcolo di T_OUT";
             ((iVarToDriver)VVAR_T_OFFSET).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_GAIN.ToString();
-            TheVarAddress.EnumID = 41109;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_GAIN;
             CALRAVEL.Vars.Var VVAR_PT100_GAIN = _vars.Add(this, TheVarAddress);
             VVAR_PT100_GAIN.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_PT100_GAIN.Name = "Guadagno per il calcolo di PT100_OUT";
             ((iVarToDriver)VVAR_PT100_GAIN).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_SYNC_BEFORE_POLL);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_OFFSET.ToString();
-            TheVarAddress.EnumID = 41111;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_OFFSET;
             CALRAVEL.Vars.Var VVAR_PT100_OFFSET = _vars.Add(this, TheVarAddress);
             VVAR_PT100_OFFSET.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_PT100_OFFSET.Name = "Offset per il calcolo di PT100_OUT";
@@ -705,7 +705,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
             // Calibrated PT100 value. The device sends it in tenths, and it is divided by 10 when
             // read.
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_OUT_RTD.ToString();
-            TheVarAddress.EnumID = 30111;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_OUT_RTD;
             CALRAVEL.Vars.Var VVAR_PT100_OUT_RTD = _vars.Add(this, TheVarAddress);
             VVAR_PT100_OUT_RTD.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_PT100_OUT_RTD.Name = "Valore di temperatura PT100 calibrata";
@@ -718,14 +718,14 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
             // take 2, CAL_URT takes 4 floats and CAL_PT100 takes 2 floats. NetRequest copies the
             // values into arrays of exactly these sizes.
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETUP_OUTPUT1_WRITE.ToString();
-            TheVarAddress.EnumID = 6007;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETUP_OUTPUT1_WRITE;
             CALRAVEL.Vars.Var VVARS_FD_SETUP_OUTPUT1_WRITE = _vars.Add(this, TheVarAddress);
             VVARS_FD_SETUP_OUTPUT1_WRITE.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_FD_SETUP_OUTPUT1_WRITE.Name = "FD Registri Scrittura Setup Output1";
             ((iVarToDriver)VVARS_FD_SETUP_OUTPUT1_WRITE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SAMPLING_TRANSMISSION_WRITE.ToString();
-            TheVarAddress.EnumID = 6022;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SAMPLING_TRANSMISSION_WRITE;
             CALRAVEL.Vars.Var VVARS_FD_SAMPLING_TRANSMISSION_WRITE = _vars.Add(this, TheVarAddress);
             VVARS_FD_SAMPLING_TRANSMISSION_WRITE.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_FD_SAMPLING_TRANSMISSION_WRITE.Name = "FD Registri Scrittura VARS_FD_SAMPLING_TRANSMISSION_WRITE";
@@ -733,161 +733,161 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
 
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETUP_OUTPUT2_WRITE.ToString();
-            TheVarAddress.EnumID = 6017;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETUP_OUTPUT2_WRITE;
             CALRAVEL.Vars.Var VVARS_FD_SETUP_OUTPUT2_WRITE = _vars.Add(this, TheVarAddress);
             VVARS_FD_SETUP_OUTPUT2_WRITE.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_FD_SETUP_OUTPUT2_WRITE.Name = "FD Registri Scrittura Setup Output1";
             ((iVarToDriver)VVARS_FD_SETUP_OUTPUT2_WRITE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETTINGS_WRITE.ToString();
-            TheVarAddress.EnumID = 6013;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETTINGS_WRITE;
             CALRAVEL.Vars.Var VVARS_FD_SETTINGS_WRITE = _vars.Add(this, TheVarAddress);
             VVARS_FD_SETTINGS_WRITE.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_FD_SETTINGS_WRITE.Name = "FD Scrittura Valori Settings";
             ((iVarToDriver)VVARS_FD_SETTINGS_WRITE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_DIGITAL_INPUT_OUTPUT_WRITE.ToString();
-            TheVarAddress.EnumID = 6020;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_DIGITAL_INPUT_OUTPUT_WRITE;
             CALRAVEL.Vars.Var VVARS_FD_DIGITAL_INPUT_OUTPUT_WRITE = _vars.Add(this, TheVarAddress);
             VVARS_FD_DIGITAL_INPUT_OUTPUT_WRITE.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_FD_DIGITAL_INPUT_OUTPUT_WRITE.Name = "FD Registri Scrittura Digital I/O";
             ((iVarToDriver)VVARS_FD_DIGITAL_INPUT_OUTPUT_WRITE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_LORA_MODULE_WRITE.ToString();
-            TheVarAddress.EnumID = 6026;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_LORA_MODULE_WRITE;
             CALRAVEL.Vars.Var VVARS_FD_LORA_MODULE_WRITE = _vars.Add(this, TheVarAddress);
             VVARS_FD_LORA_MODULE_WRITE.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_FD_LORA_MODULE_WRITE.Name = "FD Registri Scrittura Module 1";
             ((iVarToDriver)VVARS_FD_LORA_MODULE_WRITE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_LORA_MODULE_WRITE2.ToString();
-            TheVarAddress.EnumID = 6027;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_LORA_MODULE_WRITE2;
             CALRAVEL.Vars.Var VVARS_FD_LORA_MODULE_WRITE2 = _vars.Add(this, TheVarAddress);
             VVARS_FD_LORA_MODULE_WRITE2.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_FD_LORA_MODULE_WRITE2.Name = "FD Registri Scrittura Module 2";
             ((iVarToDriver)VVARS_FD_LORA_MODULE_WRITE2).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_LORA_MODULE_WRITE3.ToString();
-            TheVarAddress.EnumID = 6028;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_LORA_MODULE_WRITE3;
             CALRAVEL.Vars.Var VVARS_FD_LORA_MODULE_WRITE3 = _vars.Add(this, TheVarAddress);
             VVARS_FD_LORA_MODULE_WRITE3.ProtocolConfig.GetValuesFrom(classicProto);
             VVARS_FD_LORA_MODULE_WRITE3.Name = "FD Registri Scrittura Module 3";
             ((iVarToDriver)VVARS_FD_LORA_MODULE_WRITE3).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_URT_TX_ENABLE.ToString();
-            TheVarAddress.EnumID = 40361;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_URT_TX_ENABLE;
             CALRAVEL.Vars.Var VVAR_URT_TX_ENABLE = _vars.Add(this, TheVarAddress);
             VVAR_URT_TX_ENABLE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_URT_TX_ENABLE.Name = "Invio Dati URT sincrono";
             ((iVarToDriver)VVAR_URT_TX_ENABLE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_SAMPLING_TIME.ToString();
-            TheVarAddress.EnumID = 40353;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_SAMPLING_TIME;
             CALRAVEL.Vars.Var VVAR_LORA_SAMPLING_TIME = _vars.Add(this, TheVarAddress);
             VVAR_LORA_SAMPLING_TIME.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_LORA_SAMPLING_TIME.Name = "LORA_SAMPLING_TIME";
             ((iVarToDriver)VVAR_LORA_SAMPLING_TIME).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_TX_TIME.ToString();
-            TheVarAddress.EnumID = 40354;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_TX_TIME;
             CALRAVEL.Vars.Var VVAR_LORA_TX_TIME = _vars.Add(this, TheVarAddress);
             VVAR_LORA_TX_TIME.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_LORA_TX_TIME.Name = "LORA_TX_TIME";
             ((iVarToDriver)VVAR_LORA_TX_TIME).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DP_TX_ENABLE.ToString();
-            TheVarAddress.EnumID = 40364;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DP_TX_ENABLE;
             CALRAVEL.Vars.Var VVAR_DP_TX_ENABLE = _vars.Add(this, TheVarAddress);
             VVAR_DP_TX_ENABLE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DP_TX_ENABLE.Name = "Abilitazione Invio Sensore Virtuale URT";
             ((iVarToDriver)VVAR_DP_TX_ENABLE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_TX_ENABLE.ToString();
-            TheVarAddress.EnumID = 40366;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_TX_ENABLE;
             CALRAVEL.Vars.Var VVAR_PT100_TX_ENABLE = _vars.Add(this, TheVarAddress);
             VVAR_PT100_TX_ENABLE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_PT100_TX_ENABLE.Name = "Abilitazione Invio Sensore PT100";
             ((iVarToDriver)VVAR_PT100_TX_ENABLE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DI1_TX_ENABLE.ToString();
-            TheVarAddress.EnumID = 40380;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI1_TX_ENABLE;
             CALRAVEL.Vars.Var VVAR_DI1_TX_ENABLE = _vars.Add(this, TheVarAddress);
             VVAR_DI1_TX_ENABLE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DI1_TX_ENABLE.Name = "Abilitazione Invio Stato Ingresso 1 Asincrona";
             ((iVarToDriver)VVAR_DI1_TX_ENABLE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DI1_RISE_EDGE.ToString();
-            TheVarAddress.EnumID = 40381;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI1_RISE_EDGE;
             CALRAVEL.Vars.Var VVAR_DI1_RISE_EDGE = _vars.Add(this, TheVarAddress);
             VVAR_DI1_RISE_EDGE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DI1_RISE_EDGE.Name = "Abilitazione Invio Stato Ingresso 1 Asincrono Fronte Salita";
             ((iVarToDriver)VVAR_DI1_RISE_EDGE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DI1_FALLING_EDGE.ToString();
-            TheVarAddress.EnumID = 40382;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI1_FALLING_EDGE;
             CALRAVEL.Vars.Var VVAR_DI1_FALLING_EDGE = _vars.Add(this, TheVarAddress);
             VVAR_DI1_FALLING_EDGE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DI1_FALLING_EDGE.Name = "Abilitazione Invio Stato Ingresso 1 Asincrono Fronte Discesa";
             ((iVarToDriver)VVAR_DI1_FALLING_EDGE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DI2_TX_ENABLE.ToString();
-            TheVarAddress.EnumID = 40383;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI2_TX_ENABLE;
             CALRAVEL.Vars.Var VVAR_DI2_TX_ENABLE = _vars.Add(this, TheVarAddress);
             VVAR_DI2_TX_ENABLE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DI2_TX_ENABLE.Name = "Abilitazione Invio Stato Ingresso 2 Asincrona";
             ((iVarToDriver)VVAR_DI2_TX_ENABLE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DI2_RISE_EDGE.ToString();
-            TheVarAddress.EnumID = 40384;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI2_RISE_EDGE;
             CALRAVEL.Vars.Var VVAR_DI2_RISE_EDGE = _vars.Add(this, TheVarAddress);
             VVAR_DI2_RISE_EDGE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DI2_RISE_EDGE.Name = "Abilitazione Invio Stato Ingresso 1 Asincrono Fronte Salita";
             ((iVarToDriver)VVAR_DI2_RISE_EDGE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DI2_FALLING_EDGE.ToString();
-            TheVarAddress.EnumID = 40385;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI2_FALLING_EDGE;
             CALRAVEL.Vars.Var VVAR_DI2_FALLING_EDGE = _vars.Add(this, TheVarAddress);
             VVAR_DI2_FALLING_EDGE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DI2_FALLING_EDGE.Name = "Abilitazione Invio Stato Ingresso 2 Asincrono Fronte Discesa";
             ((iVarToDriver)VVAR_DI2_FALLING_EDGE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_TX_ENABLE.ToString();
-            TheVarAddress.EnumID = 40386;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_TX_ENABLE;
             CALRAVEL.Vars.Var VVAR_DO1_TX_ENABLE = _vars.Add(this, TheVarAddress);
             VVAR_DO1_TX_ENABLE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DO1_TX_ENABLE.Name = "Abilitazione Invio Stato Uscita 1 Asincrona";
             ((iVarToDriver)VVAR_DO1_TX_ENABLE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_RISE_EDGE.ToString();
-            TheVarAddress.EnumID = 40387;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_RISE_EDGE;
             CALRAVEL.Vars.Var VVAR_DO1_RISE_EDGE = _vars.Add(this, TheVarAddress);
             VVAR_DO1_RISE_EDGE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DO1_RISE_EDGE.Name = "Abilitazione Invio Stato Uscita 1 Asincrono Fronte Salita";
             ((iVarToDriver)VVAR_DO1_RISE_EDGE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_FALLING_EDGE.ToString();
-            TheVarAddress.EnumID = 40388;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_FALLING_EDGE;
             CALRAVEL.Vars.Var VVAR_DO1_FALLING_EDGE = _vars.Add(this, TheVarAddress);
             VVAR_DO1_FALLING_EDGE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DO1_FALLING_EDGE.Name = "Abilitazione Invio Stato Uscita 2 Asincrono Fronte Discesa";
             ((iVarToDriver)VVAR_DO1_FALLING_EDGE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_TX_ENABLE.ToString();
-            TheVarAddress.EnumID = 40389;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_TX_ENABLE;
             CALRAVEL.Vars.Var VVAR_DO2_TX_ENABLE = _vars.Add(this, TheVarAddress);
             VVAR_DO2_TX_ENABLE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DO2_TX_ENABLE.Name = "Abilitazione Invio Stato Uscita 2 Asincrono";
             ((iVarToDriver)VVAR_DO2_TX_ENABLE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_RISE_EDGE.ToString();
-            TheVarAddress.EnumID = 40390;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_RISE_EDGE;
             CALRAVEL.Vars.Var VVAR_DO2_RISE_EDGE = _vars.Add(this, TheVarAddress);
             VVAR_DO2_RISE_EDGE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DO2_RISE_EDGE.Name = "Abilitazione Invio Stato Uscita 2 Asincrono Fronte Salita";
             ((iVarToDriver)VVAR_DO2_RISE_EDGE).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VAR_VALUE_ON_WRITE);
 
             TheVarAddress.ID = URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_FALLING_EDGE.ToString();
-            TheVarAddress.EnumID = 40391;
+            TheVarAddress.EnumID = (int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_FALLING_EDGE;
             CALRAVEL.Vars.Var VVAR_DO2_FALLING_EDGE = _vars.Add(this, TheVarAddress);
             VVAR_DO2_FALLING_EDGE.ProtocolConfig.GetValuesFrom(classicProto);
             VVAR_DO2_FALLING_EDGE.Name = "Abilitazione Invio Stato Uscita 2 Asincrono Fronte Discesa";
@@ -1414,12 +1414,12 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                             ReadProcessValue(_thisCommand, varID, OutPutshort);
                             VAR_DO1_TYPEvalue = ReturnURT_StringValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_TYPE, OutPutshort[0]);
                             VAR_DO2_TYPEvalue = ReturnURT_StringValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_TYPE, OutPutshort[4]);
-                            SetVarValueByNetRequestEx(40301, VAR_DO1_TYPEvalue);
-                            SetVarValueByNetRequestEx(40305, VAR_DO2_TYPEvalue);
-                            SetVarValueByNetRequestEx(40302, OutPutshort[1]);
-                            SetVarValueByNetRequestEx(40306, OutPutshort[5]);
-                            SetVarValueByNetRequestEx(40303, OutPutshort[2]);
-                            SetVarValueByNetRequestEx(40307, OutPutshort[6]);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_TYPE, VAR_DO1_TYPEvalue);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_TYPE, VAR_DO2_TYPEvalue);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_THRESHOLD, OutPutshort[1]);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_THRESHOLD, OutPutshort[5]);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_HYSTERESIS, OutPutshort[2]);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_HYSTERESIS, OutPutshort[6]);
                             // Once the fan-out is done, the group variable itself is set to 0,
                             // which marks it as a trigger rather than a value holder.
                             SetVarValueByNetRequestEx((Int32)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETUP_OUTPUT, 0);
@@ -1434,10 +1434,10 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                             // The break value is stored as its number in string form.
                             ReadProcessValue(_thisCommand, varID, OutPutshort);
                             VAR_LOOPTYPEvalue = ReturnURT_StringValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_TYPE, OutPutshort[0]);
-                            SetVarValueByNetRequestEx(40205, VAR_LOOPTYPEvalue);
-                            SetVarValueByNetRequestEx(40206, Math.Round((double)OutPutshort[1]));
-                            SetVarValueByNetRequestEx(40207, Math.Round((double)OutPutshort[2]));
-                            SetVarValueByNetRequestEx(40208, ReturnURT_StringValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_BREAK, OutPutshort[3]));
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_TYPE, VAR_LOOPTYPEvalue);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_LOW, Math.Round((double)OutPutshort[1]));
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_HIGH, Math.Round((double)OutPutshort[2]));
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_BREAK, ReturnURT_StringValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_BREAK, OutPutshort[3]));
                             SetVarValueByNetRequestEx((Int32)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETUP_LOOP, 0);
 
                             break;
@@ -1455,7 +1455,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                                 VAR_IDvalue = VAR_IDvalue + OutPutshort[i].ToString() + ".";
                             }
                             VAR_IDvalue = VAR_IDvalue.Substring(0, VAR_IDvalue.LastIndexOf("."));
-                            SetVarValueByNetRequestEx(30026, VAR_IDvalue);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_HW_UUID, VAR_IDvalue);
 
                             break;
                         case URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP1_MA:
@@ -1463,7 +1463,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                             ReadProcessValue(_thisCommand, varID, OutPutValue);
                             // The register holds hundredths of a mA, for example 1234 becomes
                             // 12.34.
-                            SetVarValueByNetRequestEx(30112, Math.Round(OutPutValue[0] / 100.0, 2));
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP1_MA, Math.Round(OutPutValue[0] / 100.0, 2));
 
                             break;
 
@@ -1472,12 +1472,12 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                             // are stored as display strings, while the address, data bits and
                             // termination are stored as raw words.
                             ReadProcessValue(_thisCommand, varID, OutPutshort);
-                            SetVarValueByNetRequestEx(40101, OutPutshort[0]);
-                            SetVarValueByNetRequestEx(40102, ReturnURT_StringValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_BAUDRATE, OutPutshort[1]));
-                            SetVarValueByNetRequestEx(40103, OutPutshort[2]);
-                            SetVarValueByNetRequestEx(40104, ReturnURT_StringValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_PARITY, OutPutshort[3]));
-                            SetVarValueByNetRequestEx(40105, ReturnURT_StringValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_STOPBIT, OutPutshort[4]));
-                            SetVarValueByNetRequestEx(40106, OutPutshort[5]);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_SLAVE_ADDR, OutPutshort[0]);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_BAUDRATE, ReturnURT_StringValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_BAUDRATE, OutPutshort[1]));
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_DATABITS, OutPutshort[2]);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_PARITY, ReturnURT_StringValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_PARITY, OutPutshort[3]));
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_STOPBIT, ReturnURT_StringValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_STOPBIT, OutPutshort[4]));
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_TERM_EN, OutPutshort[5]);
                             SetVarValueByNetRequestEx((Int32)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETTINGS, 0);
                             break;
                         case URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_PARITY:
@@ -1510,9 +1510,9 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                             for (int i = 5; i <= 14; i++) {
                                 VAR_IDstring = VAR_IDstring + Convert.ToChar(OutPutshort[i]).ToString();
                             }
-                            SetVarValueByNetRequestEx(30001, OutPutshort[0]);
-                            SetVarValueByNetRequestEx(30005, OutPutshort[4]);
-                            SetVarValueByNetRequestEx(30006, VAR_IDstring);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_FW_REVISION, OutPutshort[0]);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_HW_REVISION, OutPutshort[4]);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_HW_MODEL, VAR_IDstring);
 
                             SetVarValueByNetRequestEx((Int32)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_OVERVIEW, 0);
                             break;
@@ -1534,7 +1534,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                                 VAR_IDstring_VARS_LORA_INFORMATION = VAR_IDstring_VARS_LORA_INFORMATION + Convert.ToString(OutPutshort[i]);
                             }
 
-                            SetVarValueByNetRequestEx(30051, VAR_IDstring_VARS_LORA_INFORMATION);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VARS_LORA_FW_REVISION, VAR_IDstring_VARS_LORA_INFORMATION);
 
                             VAR_IDstring_VARS_LORA_DEVEUI = "";
                             string dla;
@@ -1554,7 +1554,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                                 dla = dla.ToString().Substring(2, 2) + dla.ToString().Substring(0, 2);
                                 VAR_IDstring_VARS_LORA_DEVEUI = VAR_IDstring_VARS_LORA_DEVEUI + dla + " ";
                             }
-                            SetVarValueByNetRequestEx(30053, VAR_IDstring_VARS_LORA_DEVEUI);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VARS_LORA_DEVEUI, VAR_IDstring_VARS_LORA_DEVEUI);
                             VAR_IDstring_VARS_LORA_APPEUI = "";
 
                             // APPEUI is made from words 10 to 13 joined in decimal with no
@@ -1563,19 +1563,19 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                                 VAR_IDstring_VARS_LORA_APPEUI = VAR_IDstring_VARS_LORA_APPEUI + Convert.ToString(OutPutshort[i]);
                             }
 
-                            SetVarValueByNetRequestEx(30061, VAR_IDstring_VARS_LORA_APPEUI);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VARS_LORA_APPEUI, VAR_IDstring_VARS_LORA_APPEUI);
                             VAR_IDstring_VARS_LORA_APPEUI = "";
                             VAR_IDstring_VARS_LORA_NET_ID = "";
                             for (int i = 14; i <= 15; i++) {
                                 VAR_IDstring_VARS_LORA_NET_ID = VAR_IDstring_VARS_LORA_NET_ID + Convert.ToString(OutPutshort[i]);
                             }
 
-                            SetVarValueByNetRequestEx(30065, VAR_IDstring_VARS_LORA_NET_ID);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VARS_LORA_NET_ID, VAR_IDstring_VARS_LORA_NET_ID);
                             // The block needs at least 19 words, since status, RSSI and exec
                             // status come from words 16 to 18.
-                            SetVarValueByNetRequestEx(30067, OutPutshort[16]);
-                            SetVarValueByNetRequestEx(30068, OutPutshort[17]);
-                            SetVarValueByNetRequestEx(30069, OutPutshort[18]);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VARS_LORA_DEV_STATUS, OutPutshort[16]);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VARS_LORA_RSSI, OutPutshort[17]);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VARS_LORA_EXEC_STATUS, OutPutshort[18]);
 
                             SetVarValueByNetRequestEx((Int32)URTBB.VARS_MODBUS_LoRaWAN.VARS_LORA_INFORMATION, 0);
 
@@ -1587,26 +1587,26 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                             ReadProcessValue(_thisCommand, varID, OutPutValue);
                             // A direct read stores the raw number, while REALTIME1 stores
                             // "ON"/"OFF" in the same variable.
-                            SetVarValueByNetRequestEx(30114, OutPutValue[0]);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_ST_RTD, OutPutValue[0]);
 
                             break;
 
                         case URTBB.VARS_MODBUS_LoRaWAN.VAR_DI1_ST_URT:
 
                             ReadProcessValue(_thisCommand, varID, OutPutValue);
-                            SetVarValueByNetRequestEx(30116, OutPutValue[0]);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI1_ST_URT, OutPutValue[0]);
 
                             break;
                         case URTBB.VARS_MODBUS_LoRaWAN.VAR_DI2_ST_URT:
 
                             ReadProcessValue(_thisCommand, varID, OutPutValue);
-                            SetVarValueByNetRequestEx(30117, OutPutValue[0]);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI2_ST_URT, OutPutValue[0]);
 
                             break;
                         case URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_ST_RTD:
 
                             ReadProcessValue(_thisCommand, varID, OutPutValue);
-                            SetVarValueByNetRequestEx(30115, OutPutValue[0]);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_ST_RTD, OutPutValue[0]);
 
                             break;
 
@@ -1616,16 +1616,16 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                             // first, then cast to Int16 and divided by 10, for example 235 becomes
                             // 23.5.
                             ReadProcessValue(_thisCommand, varID, OutPutValue);
-                            SetVarValueByNetRequestEx(30104, ReturnURT_FloatValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_UR_OUT_URT, OutPutValue[0]));
-                            SetVarValueByNetRequestEx(30108, ReturnURT_FloatValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_T_OUT_URT, OutPutValue[4]));
-                            SetVarValueByNetRequestEx(30109, ReturnURT_FloatValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_DP_OUT_URT, OutPutValue[5]));
-                            SetVarValueByNetRequestEx(30111, ReturnURT_FloatValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_OUT_RTD, OutPutValue[7]));
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_UR_OUT_URT, ReturnURT_FloatValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_UR_OUT_URT, OutPutValue[0]));
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_T_OUT_URT, ReturnURT_FloatValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_T_OUT_URT, OutPutValue[4]));
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DP_OUT_URT, ReturnURT_FloatValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_DP_OUT_URT, OutPutValue[5]));
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_OUT_RTD, ReturnURT_FloatValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_OUT_RTD, OutPutValue[7]));
 
                             // Any non-zero word counts as ON.
-                            if (OutPutValue[10] > 0) SetVarValueByNetRequestEx(30114, "ON"); else SetVarValueByNetRequestEx(30114, "OFF");
-                            if (OutPutValue[11] > 0) SetVarValueByNetRequestEx(30115, "ON"); else SetVarValueByNetRequestEx(30115, "OFF");
-                            if (OutPutValue[12] > 0) SetVarValueByNetRequestEx(30116, "ON"); else SetVarValueByNetRequestEx(30116, "OFF");
-                            if (OutPutValue[13] > 0) SetVarValueByNetRequestEx(30117, "ON"); else SetVarValueByNetRequestEx(30117, "OFF");
+                            if (OutPutValue[10] > 0) SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_ST_RTD, "ON"); else SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_ST_RTD, "OFF");
+                            if (OutPutValue[11] > 0) SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_ST_RTD, "ON"); else SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_ST_RTD, "OFF");
+                            if (OutPutValue[12] > 0) SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI1_ST_URT, "ON"); else SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI1_ST_URT, "OFF");
+                            if (OutPutValue[13] > 0) SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI2_ST_URT, "ON"); else SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI2_ST_URT, "OFF");
 
                             SetVarValueByNetRequestEx((Int32)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_REALTIME1, 0);
                             break;
@@ -1635,15 +1635,15 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                             // The block needs at least 5 words, since only words 0 and 4 are used
                             // here.
                             ReadProcessValue(_thisCommand, varID, OutPutshort);
-                            SetVarValueByNetRequestEx(40301, ReturnURT_StringValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_TYPE, OutPutshort[0]));
-                            SetVarValueByNetRequestEx(40305, ReturnURT_StringValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_TYPE, OutPutshort[4]));
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_TYPE, ReturnURT_StringValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_TYPE, OutPutshort[0]));
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_TYPE, ReturnURT_StringValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_TYPE, OutPutshort[4]));
                             SetVarValueByNetRequestEx((Int32)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_REALTIME2, 0);
 
                             break;
                         case URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_TYPE:
 
                             ReadProcessValue(_thisCommand, varID, OutPutshort);
-                            SetVarValueByNetRequestEx(40205, ReturnURT_StringValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_TYPE, OutPutshort[0]));
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_TYPE, ReturnURT_StringValuesFromRegisters(URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_TYPE, OutPutshort[0]));
 
                             break;
 
@@ -1652,8 +1652,8 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                             ReadProcessValue(_thisCommand, varID, OutPutshort);
                             // Word 0 is the sampling time and word 1 the transmission time, both
                             // stored raw.
-                            SetVarValueByNetRequestEx(40353, OutPutshort[0]);
-                            SetVarValueByNetRequestEx(40354, OutPutshort[1]);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_SAMPLING_TIME, OutPutshort[0]);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_TX_TIME, OutPutshort[1]);
 
                             SetVarValueByNetRequestEx((Int32)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SAMPLING_TRANSMISSION, 0);
 
@@ -1664,9 +1664,9 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                             // The block needs at least 6 words. Only words 0, 3 and 5 are mapped,
                             // to the URT, DP and PT100 transmit enables.
                             ReadProcessValue(_thisCommand, varID, OutPutshort);
-                            if (OutPutshort[0] > 0) SetVarValueByNetRequestEx(40361, "ON"); else SetVarValueByNetRequestEx(40361, "OFF");
-                            if (OutPutshort[3] > 0) SetVarValueByNetRequestEx(40364, "ON"); else SetVarValueByNetRequestEx(40364, "OFF");
-                            if (OutPutshort[5] > 0) SetVarValueByNetRequestEx(40366, "ON"); else SetVarValueByNetRequestEx(40366, "OFF");
+                            if (OutPutshort[0] > 0) SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_URT_TX_ENABLE, "ON"); else SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_URT_TX_ENABLE, "OFF");
+                            if (OutPutshort[3] > 0) SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DP_TX_ENABLE, "ON"); else SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DP_TX_ENABLE, "OFF");
+                            if (OutPutshort[5] > 0) SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_TX_ENABLE, "ON"); else SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_TX_ENABLE, "OFF");
 
                             SetVarValueByNetRequestEx((Int32)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_ANALOG_INPUT, 0);
 
@@ -1696,8 +1696,8 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                                 VAR_IDstring_VARS_FD_LORA_MODULE = VAR_IDstring_VARS_FD_LORA_MODULE + VAR_IDstring1 + " ";
                             }
 
-                            SetVarValueByNetRequestEx(40401, VAR_IDstring_VARS_FD_LORA_MODULE);
-                            SetVarValueByNetRequestEx(40409, OutPutshort[8]);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_ENCRYPT_KEY, VAR_IDstring_VARS_FD_LORA_MODULE);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_NET_SECURITY, OutPutshort[8]);
 
                             SetVarValueByNetRequestEx((Int32)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_LORA_MODULE, 0);
 
@@ -1707,7 +1707,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
 
                             ReadProcessValue(_thisCommand, varID, OutPutshort);
 
-                            SetVarValueByNetRequestEx(40412, OutPutshort[0]);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_OUT_PWR, OutPutshort[0]);
 
                             SetVarValueByNetRequestEx((Int32)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_LORA_MODULE2, 0);
 
@@ -1719,8 +1719,8 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
 
                             // Word 0 maps to auto join and word 1 to adaptive rate; any non-zero
                             // value is ON.
-                            if (OutPutshort[0] > 0) SetVarValueByNetRequestEx(40417, "ON"); else SetVarValueByNetRequestEx(40417, "OFF");
-                            if (OutPutshort[1] > 0) SetVarValueByNetRequestEx(40418, "ON"); else SetVarValueByNetRequestEx(40418, "OFF");
+                            if (OutPutshort[0] > 0) SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_AUTO_JOIN, "ON"); else SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_AUTO_JOIN, "OFF");
+                            if (OutPutshort[1] > 0) SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_ADAPTIVE_RATE, "ON"); else SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_ADAPTIVE_RATE, "OFF");
 
                             SetVarValueByNetRequestEx((Int32)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_LORA_MODULE3, 0);
 
@@ -1729,14 +1729,14 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                         case URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_ACK:
 
                             ReadProcessValue(_thisCommand, varID, OutPutshort);
-                            if (OutPutshort[0] > 0) SetVarValueByNetRequestEx(40355, "ON"); else SetVarValueByNetRequestEx(40355, "OFF");
+                            if (OutPutshort[0] > 0) SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_ACK, "ON"); else SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_ACK, "OFF");
 
                             break;
 
                         case URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_RETRIES:
 
                             ReadProcessValue(_thisCommand, varID, OutPutshort);
-                            SetVarValueByNetRequestEx(40420, OutPutshort[0]);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_RETRIES, OutPutshort[0]);
 
                             break;
 
@@ -1752,7 +1752,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                             // Word 0 is passed as the low half and word 1 as the high half of the
                             // seconds count.
                             OutputValueDATE = ConvertUShortsToDateTime(wordA, wordB, true);
-                            SetVarValueByNetRequestEx(6029, OutputValueDATE);
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_RTC, OutputValueDATE);
 
                             break;
 
@@ -1761,19 +1761,19 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                             // The block needs at least 12 words, which map in order to 40380 to
                             // 40391.
                             ReadProcessValue(_thisCommand, varID, OutPutshort);
-                            if (OutPutshort[0] > 0) SetVarValueByNetRequestEx(40380, "ON"); else SetVarValueByNetRequestEx(40380, "OFF");
-                            if (OutPutshort[1] > 0) SetVarValueByNetRequestEx(40381, "ON"); else SetVarValueByNetRequestEx(40381, "OFF");
-                            if (OutPutshort[2] > 0) SetVarValueByNetRequestEx(40382, "ON"); else SetVarValueByNetRequestEx(40382, "OFF");
-                            if (OutPutshort[3] > 0) SetVarValueByNetRequestEx(40383, "ON"); else SetVarValueByNetRequestEx(40383, "OFF");
-                            if (OutPutshort[4] > 0) SetVarValueByNetRequestEx(40384, "ON"); else SetVarValueByNetRequestEx(40384, "OFF");
-                            if (OutPutshort[5] > 0) SetVarValueByNetRequestEx(40385, "ON"); else SetVarValueByNetRequestEx(40385, "OFF");
+                            if (OutPutshort[0] > 0) SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI1_TX_ENABLE, "ON"); else SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI1_TX_ENABLE, "OFF");
+                            if (OutPutshort[1] > 0) SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI1_RISE_EDGE, "ON"); else SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI1_RISE_EDGE, "OFF");
+                            if (OutPutshort[2] > 0) SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI1_FALLING_EDGE, "ON"); else SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI1_FALLING_EDGE, "OFF");
+                            if (OutPutshort[3] > 0) SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI2_TX_ENABLE, "ON"); else SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI2_TX_ENABLE, "OFF");
+                            if (OutPutshort[4] > 0) SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI2_RISE_EDGE, "ON"); else SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI2_RISE_EDGE, "OFF");
+                            if (OutPutshort[5] > 0) SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI2_FALLING_EDGE, "ON"); else SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DI2_FALLING_EDGE, "OFF");
 
-                            if (OutPutshort[6] > 0) SetVarValueByNetRequestEx(40386, "ON"); else SetVarValueByNetRequestEx(40386, "OFF");
-                            if (OutPutshort[7] > 0) SetVarValueByNetRequestEx(40387, "ON"); else SetVarValueByNetRequestEx(40387, "OFF");
-                            if (OutPutshort[8] > 0) SetVarValueByNetRequestEx(40388, "ON"); else SetVarValueByNetRequestEx(40388, "OFF");
-                            if (OutPutshort[9] > 0) SetVarValueByNetRequestEx(40389, "ON"); else SetVarValueByNetRequestEx(40389, "OFF");
-                            if (OutPutshort[10] > 0) SetVarValueByNetRequestEx(40390, "ON"); else SetVarValueByNetRequestEx(40390, "OFF");
-                            if (OutPutshort[11] > 0) SetVarValueByNetRequestEx(40391, "ON"); else SetVarValueByNetRequestEx(40391, "OFF");
+                            if (OutPutshort[6] > 0) SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_TX_ENABLE, "ON"); else SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_TX_ENABLE, "OFF");
+                            if (OutPutshort[7] > 0) SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_RISE_EDGE, "ON"); else SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_RISE_EDGE, "OFF");
+                            if (OutPutshort[8] > 0) SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_FALLING_EDGE, "ON"); else SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_FALLING_EDGE, "OFF");
+                            if (OutPutshort[9] > 0) SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_TX_ENABLE, "ON"); else SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_TX_ENABLE, "OFF");
+                            if (OutPutshort[10] > 0) SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_RISE_EDGE, "ON"); else SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_RISE_EDGE, "OFF");
+                            if (OutPutshort[11] > 0) SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_FALLING_EDGE, "ON"); else SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_FALLING_EDGE, "OFF");
 
                             SetVarValueByNetRequestEx((Int32)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_DIGITAL_INPUT_OUTPUT, 0);
 
@@ -1784,10 +1784,10 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                             ReadProcessValue(_thisCommand, varID, OutPutshort);
                             // Each float is built from two words with the first word as the low
                             // half. An example is in ConvertDWord2Single.
-                            SetVarValueByNetRequestEx(41101, ConvertDWord2Single(OutPutshort[0], OutPutshort[1]));
-                            SetVarValueByNetRequestEx(41103, ConvertDWord2Single(OutPutshort[2], OutPutshort[3]));
-                            SetVarValueByNetRequestEx(41105, ConvertDWord2Single(OutPutshort[4], OutPutshort[5]));
-                            SetVarValueByNetRequestEx(41107, ConvertDWord2Single(OutPutshort[6], OutPutshort[7]));
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_UR_GAIN, ConvertDWord2Single(OutPutshort[0], OutPutshort[1]));
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_UR_OFFSET, ConvertDWord2Single(OutPutshort[2], OutPutshort[3]));
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_T_GAIN, ConvertDWord2Single(OutPutshort[4], OutPutshort[5]));
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_T_OFFSET, ConvertDWord2Single(OutPutshort[6], OutPutshort[7]));
 
                             SetVarValueByNetRequestEx((Int32)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_CAL_URT, 0);
 
@@ -1795,8 +1795,8 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
 
                         case URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_CAL_PT100:
                             ReadProcessValue(_thisCommand, varID, OutPutshort);
-                            SetVarValueByNetRequestEx(41109, ConvertDWord2Single(OutPutshort[0], OutPutshort[1]));
-                            SetVarValueByNetRequestEx(41111, ConvertDWord2Single(OutPutshort[2], OutPutshort[3]));
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_GAIN, ConvertDWord2Single(OutPutshort[0], OutPutshort[1]));
+                            SetVarValueByNetRequestEx((int)URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_OFFSET, ConvertDWord2Single(OutPutshort[2], OutPutshort[3]));
                             SetVarValueByNetRequestEx((Int32)URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_CAL_PT100, 0);
                             break;
 
