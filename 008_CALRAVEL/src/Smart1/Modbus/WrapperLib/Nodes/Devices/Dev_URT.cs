@@ -1230,7 +1230,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                         case URTBB.VARS_MODBUS_URTBB.VARS_FD_SETUP_OUTPUT2_WRITE:
                             offset = 0;
                             ptrWriteBuffer = new ushort[3];
-                            foreach (object item in ((ZabutLegacy.Calcara.TaskCommand)command).Args)
+                            foreach (object item in command.Args)
                             {
                                 // The casts require the args to be boxed ushort. ExecuteVarWrite
                                 // supplies them in that form by unpacking a ushort[].
@@ -1247,7 +1247,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                         case URTBB.VARS_MODBUS_URTBB.VARS_FD_SETUP_LOOP2_WRITE:
                             offset = 0;
                             ptrWriteBuffer = new ushort[4];
-                            foreach (object item in ((ZabutLegacy.Calcara.TaskCommand)command).Args)
+                            foreach (object item in command.Args)
                             {
                                 ptrWriteBuffer[offset] = (ushort)item;
                                 offset += 1;
@@ -1258,7 +1258,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                         case URTBB.VARS_MODBUS_URTBB.VARS_FD_CAL_URT_WRITE:
                             offset = 0;
                             ptrWriteFloatBuffer = new float[4];
-                            foreach (object item in ((ZabutLegacy.Calcara.TaskCommand)command).Args)
+                            foreach (object item in command.Args)
                             {
                                 // These args must be boxed float, as unpacked from a float[] in
                                 // ExecuteVarWrite.
@@ -1271,7 +1271,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                         case URTBB.VARS_MODBUS_URTBB.VARS_FD_CAL_PT100_WRITE:
                             offset = 0;
                             ptrWriteFloatBuffer = new float[2];
-                            foreach (object item in ((ZabutLegacy.Calcara.TaskCommand)command).Args)
+                            foreach (object item in command.Args)
                             {
                                 ptrWriteFloatBuffer[offset] = (float)item;
                                 offset += 1;
@@ -1282,7 +1282,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                         case URTBB.VARS_MODBUS_URTBB.VARS_FD_SETTINGS_WRITE:
                             offset = 0;
                             ptrWriteBuffer = new ushort[6];
-                            foreach (object item in ((ZabutLegacy.Calcara.TaskCommand)command).Args)
+                            foreach (object item in command.Args)
                             {
                                 ptrWriteBuffer[offset] = (ushort)item;
                                 offset += 1;
@@ -1293,7 +1293,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
 
                         // The serial number is written as a string rather than a number.
                         case URTBB.VARS_MODBUS_URTBB.VAR_SENSOR_SN:
-                            string strWrite = (string)((ZabutLegacy.Calcara.TaskCommand)command).Args[0];
+                            string strWrite = (string)command.Args[0];
                             WriteOutput(varID, strWrite, command);
                             SetVarValueByNetRequestEx(command.Var, strWrite);
                             break;
@@ -1302,7 +1302,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                             // Convert.ToSingle accepts any numeric or parsable arg type, so
                             // single-register writes arrive here as floats regardless of what the
                             // caller passed.
-                            float writeOutput = Convert.ToSingle(((ZabutLegacy.Calcara.TaskCommand)command).Args[0]);
+                            float writeOutput = Convert.ToSingle(command.Args[0]);
                             WriteOutput(varID, writeOutput, command);
                             SetVarValueByNetRequestEx(command.Var, writeOutput);
                             break;
@@ -1788,32 +1788,32 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
         /// </summary>
         private void WriteOutput(URTBB.VARS_MODBUS_URTBB varID, float Output, TaskCommand cmd)
         {
-            ((ZabutLegacy.Calcara.TaskCommand)cmd).Args.Clear();
-            ((ZabutLegacy.Calcara.TaskCommand)cmd).Args.Add(varID);
-            ((ZabutLegacy.Calcara.TaskCommand)cmd).Args.Add(Output);
+            cmd.Args.Clear();
+            cmd.Args.Add(varID);
+            cmd.Args.Add(Output);
             cmd.DriverRequest(new TaskCommandEventArgs(cmd));   // execute Task
         }
 
         private void WriteOutput(URTBB.VARS_MODBUS_URTBB varID, UInt16[] Output, TaskCommand cmd)
         {
-            ((ZabutLegacy.Calcara.TaskCommand)cmd).Args.Clear();
-            ((ZabutLegacy.Calcara.TaskCommand)cmd).Args.Add(varID);
-            ((ZabutLegacy.Calcara.TaskCommand)cmd).Args.Add(Output);
+            cmd.Args.Clear();
+            cmd.Args.Add(varID);
+            cmd.Args.Add(Output);
             cmd.DriverRequest(new TaskCommandEventArgs(cmd));   // execute Task
         }
         private void WriteOutput(URTBB.VARS_MODBUS_URTBB varID, float[] Output, TaskCommand cmd)
         {
-            ((ZabutLegacy.Calcara.TaskCommand)cmd).Args.Clear();
-            ((ZabutLegacy.Calcara.TaskCommand)cmd).Args.Add(varID);
-            ((ZabutLegacy.Calcara.TaskCommand)cmd).Args.Add(Output);
+            cmd.Args.Clear();
+            cmd.Args.Add(varID);
+            cmd.Args.Add(Output);
             cmd.DriverRequest(new TaskCommandEventArgs(cmd));   // execute Task
         }
 
         private void WriteOutput(URTBB.VARS_MODBUS_URTBB varID, string Output, TaskCommand cmd)
         {
-            ((ZabutLegacy.Calcara.TaskCommand)cmd).Args.Clear();
-            ((ZabutLegacy.Calcara.TaskCommand)cmd).Args.Add(varID);
-            ((ZabutLegacy.Calcara.TaskCommand)cmd).Args.Add(Output);
+            cmd.Args.Clear();
+            cmd.Args.Add(varID);
+            cmd.Args.Add(Output);
             cmd.DriverRequest(new TaskCommandEventArgs(cmd));   // execute Task
         }
         #endregion
@@ -1831,23 +1831,23 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
             {
                 case URTBB.VARS_MODBUS_URTBB.VAR_UR_OUT:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_UR_OUT, cmd);
-                    processValue.Add((UInt16)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((UInt16)cmd.RtnArgs[0]);
                     return;
                 case URTBB.VARS_MODBUS_URTBB.VAR_T_OUT:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_T_OUT, cmd);
-                    processValue.Add((UInt16)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((UInt16)cmd.RtnArgs[0]);
                     return;
                 case URTBB.VARS_MODBUS_URTBB.VAR_DP_OUT:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_DP_OUT, cmd);
-                    processValue.Add((UInt16)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((UInt16)cmd.RtnArgs[0]);
                     return;
                 case URTBB.VARS_MODBUS_URTBB.VAR_DO1_STATUS:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_DO1_STATUS, cmd);
-                    processValue.Add((UInt16)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((UInt16)cmd.RtnArgs[0]);
                     return;
                 case URTBB.VARS_MODBUS_URTBB.VAR_DO2_STATUS:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_DO2_STATUS, cmd);
-                    processValue.Add(((UInt16)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]));
+                    processValue.Add(((UInt16)cmd.RtnArgs[0]));
                     return;
                 case URTBB.VARS_MODBUS_URTBB.VARS_FD_OVERVIEW:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VARS_FD_OVERVIEW, cmd);
@@ -1880,7 +1880,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_HW_UUID, cmd);
                     break;
             }
-            tempValues = (UInt16[])((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0];
+            tempValues = (UInt16[])cmd.RtnArgs[0];
             foreach (UInt16 item in tempValues)
             {
                 processValue.Add(item);
@@ -1898,180 +1898,180 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
             {
                 case URTBB.VARS_MODBUS_URTBB.VAR_PT100_RAW:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_PT100_RAW, cmd);
-                    processValue.Add((float)(short)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)(short)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_HW_MODEL:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_HW_MODEL, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_FW_REVISION:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_FW_REVISION, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_HW_REVISION:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_HW_REVISION, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_HW_UUID:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_HW_UUID, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_SENSOR_SN:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_SENSOR_SN, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_RS485_BAUDRATE:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_RS485_BAUDRATE, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_RS485_SLAVE_ADDR:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_RS485_SLAVE_ADDR, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_RS485_DATABITS:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_RS485_DATABITS, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_RS485_PARITY:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_RS485_PARITY, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_RS485_STOPBIT:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_RS485_STOPBIT, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_RS485_TERM_EN:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_RS485_TERM_EN, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_UR_OUT:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_UR_OUT, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_T_OUT:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_T_OUT, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_DP_OUT:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_DP_OUT, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_DO1_STATUS:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_DO1_STATUS, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_DO2_STATUS:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_DO2_STATUS, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_PT100_OUT:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_PT100_OUT, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_LOOP1_MA:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_LOOP1_MA, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_LOOP1_TYPE:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_LOOP1_TYPE, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_LOOP2_HIGH:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_LOOP2_HIGH, cmd);
-                    processValue.Add((UInt16)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((UInt16)cmd.RtnArgs[0]);
                     break;               
                 case URTBB.VARS_MODBUS_URTBB.VAR_LOOP1_LOW:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_LOOP1_LOW, cmd);
-                    processValue.Add((UInt16)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((UInt16)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_LOOP1_HIGH:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_LOOP1_HIGH, cmd);
-                    processValue.Add((UInt16)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((UInt16)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_LOOP1_BREAK:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_LOOP1_BREAK, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_LOOP2_BREAK:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_LOOP2_BREAK, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_LOOP2_LOW:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_LOOP2_LOW, cmd);
-                    processValue.Add((UInt16)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((UInt16)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_LOOP2_MA:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_LOOP2_MA, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_LOOP2_TYPE:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_LOOP2_TYPE, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_LOOP_ENABLED:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_LOOP_ENABLED, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_PASSWORD_SET:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_PASSWORD_SET, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_PT100_GAIN:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_PT100_GAIN, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_PT100_OFFSET:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_PT100_OFFSET, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_SENSOR_TYPE:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_SENSOR_TYPE, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_T_OFFSET:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_T_OFFSET, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_DO1_HYSTERESIS:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_DO1_HYSTERESIS, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_DO1_THRESHOLD:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_DO1_THRESHOLD, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_DO1_TYPE:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_DO1_TYPE, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_DO2_HYSTERESIS:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_DO2_HYSTERESIS, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_DO2_THRESHOLD:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_DO2_THRESHOLD, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_DO2_TYPE:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_DO2_TYPE, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_UR_OFFSET:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_UR_OFFSET, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_T_GAIN:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_T_GAIN, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VAR_UR_GAIN:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VAR_UR_GAIN, cmd);
-                    processValue.Add((float)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((float)cmd.RtnArgs[0]);
                     break;
                 case URTBB.VARS_MODBUS_URTBB.VARS_FD_REALTIME1:
                     SimpleReadRequest(URTBB.VARS_MODBUS_URTBB.VARS_FD_REALTIME1, cmd);
                     UInt16[] tempArray= null;
-                    tempArray= (UInt16[])((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0];
+                    tempArray= (UInt16[])cmd.RtnArgs[0];
                     foreach (var item in tempArray)
                     {
                         processValue.Add((float)item);
@@ -2091,7 +2091,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                 case URTBB.VARS_MODBUS_URTBB.VAR_LOOP2_BREAK:
                 case URTBB.VARS_MODBUS_URTBB.VAR_HW_MODEL:
                     SimpleReadRequest(VarID, cmd);
-                    processValue.Add((string)((ZabutLegacy.Calcara.TaskCommand)cmd).RtnArgs[0]);
+                    processValue.Add((string)cmd.RtnArgs[0]);
                     break;
             }
 }
@@ -2102,8 +2102,8 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
         /// </summary>
         private void SimpleReadRequest(URTBB.VARS_MODBUS_URTBB varID, TaskCommand cmd)
         {
-            ((ZabutLegacy.Calcara.TaskCommand)cmd).Args.Clear();
-            ((ZabutLegacy.Calcara.TaskCommand)cmd).Args.Add(ReadCommands(varID));
+            cmd.Args.Clear();
+            cmd.Args.Add(ReadCommands(varID));
             cmd.DriverRequest(new TaskCommandEventArgs(cmd));   // execute Task
         }
         #endregion
