@@ -183,7 +183,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 				switch ((CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB)cmd.Var.Address.EnumID)
 				{
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_SENSOR_TYPE:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						// Casting the float argument to ushort drops any fraction. Example: 3.9 is
 						// written as 3. The same cast is used by every single-register setting
 						// below.
@@ -195,7 +195,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 						// 1001. The read side fetches 20 registers from 1001, so at most 20
 						// characters (1001..1020) come back.
 						ushort StartModbusAddress = 1001;
-						TextData = (string)((TaskCommand)cmd).Args[1];
+						TextData = (string)cmd.Args[1];
 						foreach (char TextDataChar in TextData)
 						{
 							WriteStringRegUnicodeRTU(address, StartModbusAddress, System.Convert.ToString(TextDataChar), 1);
@@ -207,108 +207,108 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 						}
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_RS485_SLAVE_ADDR:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 100, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_RS485_BAUDRATE:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 101, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_RS485_DATABITS:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 102, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_RS485_PARITY:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 103, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_RS485_STOPBIT:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 104, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_RS485_TERM_EN:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 105, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_LOOP1_TYPE:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 200, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_LOOP1_LOW:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 201, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_LOOP1_HIGH:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 202, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_LOOP1_BREAK:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 203, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_LOOP2_TYPE:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 204, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_LOOP2_LOW:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 205, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_LOOP2_HIGH:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 206, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_LOOP2_BREAK:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 207, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_DO1_TYPE:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 300, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_DO1_THRESHOLD:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 301, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_DO1_HYSTERESIS:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 302, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_DO2_TYPE:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 304, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_DO2_THRESHOLD:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 305, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_DO2_HYSTERESIS:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 306, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_PASSWORD_SET:
                         TraceNetScanWithTimeStamp("DriverSmart1Modbus.NetRequest - case VARS_MODBUS_URTBB.VAR_PASSWORD_SET");
-                        Data = (float)((TaskCommand)cmd).Args[1];
+                        Data = (float)cmd.Args[1];
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_URTBB.VAR_PASSWORD_SET - OutData: ***");
                         dataToSetSingle = (ushort)Data;
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_URTBB.VAR_PASSWORD_SET - dataToSetSingle: ***");
@@ -318,7 +318,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_PASSWORD_CTRL:
                         TraceNetScanWithTimeStamp("DriverSmart1Modbus.NetRequest - case VARS_MODBUS_URTBB.VAR_PASSWORD_CTRL");
                         ushort[] MultiByteList = new ushort[1];
-						MultiByteList[0] = System.Convert.ToUInt16(((TaskCommand)cmd).Args[1]);
+						MultiByteList[0] = System.Convert.ToUInt16(cmd.Args[1]);
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_URTBB.VAR_PASSWORD_CTRL - MultiByteList[0]: ***");
                         // Password check uses function 16 on register 2000 and keeps the raw
                         // response bytes in RtnArgs. Only slave exception code 2 is turned into
@@ -327,8 +327,8 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
                         try
 						{
 							res = _master.WriteMultipleRegistersWithResponse(address, 2000, MultiByteList);									//OK
-							((TaskCommand)cmd).RtnArgs.Clear();
-							((TaskCommand)cmd).RtnArgs.Add(res);
+							cmd.RtnArgs.Clear();
+							cmd.RtnArgs.Add(res);
                             TraceNetScanWithTimeStamp("Case VARS_MODBUS_URTBB.VAR_PASSWORD_CTRL - WriteMultipleRegistersWithResponse --> After Modbus command");
                             if (res != null)
 							{
@@ -363,20 +363,20 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
                         }
                         break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_LOOP_ENABLED:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 1112, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_PT100_GAIN:
-                        Data = (float)((TaskCommand)cmd).Args[1];
+                        Data = (float)cmd.Args[1];
                         _master.WriteMultipleRegisters(address, 1108, ConvertSingle2DWord(Data));
                         break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_PT100_OFFSET:
-                        Data = (float)((TaskCommand)cmd).Args[1];
+                        Data = (float)cmd.Args[1];
                         _master.WriteMultipleRegisters(address, 1110, ConvertSingle2DWord(Data));
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_UR_GAIN:
-                        Data = (float)((TaskCommand)cmd).Args[1];
+                        Data = (float)cmd.Args[1];
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_URTBB.VAR_UR_GAIN - address: " + address.ToString());
                         _master.WriteMultipleRegisters(address, 1100, ConvertSingle2DWord(Data)); //OK
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_URTBB.VAR_UR_GAIN - ConvertSingle2DWord(OutData): " + ConvertSingle2DWord(Data).ToString());
@@ -385,14 +385,14 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
                         Thread.Sleep(1500);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_UR_OFFSET:
-                        Data = (float)((TaskCommand)cmd).Args[1];
+                        Data = (float)cmd.Args[1];
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_URTBB.VAR_UR_OFFSET - address: " + address.ToString());
                         _master.WriteMultipleRegisters(address, 1102, ConvertSingle2DWord(Data));
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_URTBB.VAR_UR_OFFSET - ConvertSingle2DWord(OutData): " + ConvertSingle2DWord(Data).ToString());
                         Thread.Sleep(1500);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_T_GAIN:
-                        Data = (float)((TaskCommand)cmd).Args[1];
+                        Data = (float)cmd.Args[1];
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_URTBB.VAR_T_GAIN - address: " + address.ToString());
                         _master.WriteMultipleRegisters(address, 1104, 
                             ConvertSingle2DWord(Data));
@@ -400,33 +400,33 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 						Thread.Sleep(1500);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_T_OFFSET:
-                        Data = (float)((TaskCommand)cmd).Args[1];
+                        Data = (float)cmd.Args[1];
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_URTBB.VAR_T_OFFSET - address: " + address.ToString());
                         _master.WriteMultipleRegisters(address, 1106, ConvertSingle2DWord(Data));
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_URTBB.VAR_T_OFFSET - ConvertSingle2DWord(OutData): " + ConvertSingle2DWord(Data).ToString());
 						Thread.Sleep(1500);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VARS_FD_SETUP_OUTPUT1_WRITE:
-						UtilData = (ushort[])((TaskCommand)cmd).Args[1];
+						UtilData = (ushort[])cmd.Args[1];
 						res = _master.WriteMultipleRegistersWithResponse(address, 300, UtilData);									//OK
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VARS_FD_SETUP_OUTPUT2_WRITE:
-						UtilData = (ushort[])((TaskCommand)cmd).Args[1];
+						UtilData = (ushort[])cmd.Args[1];
 						res = _master.WriteMultipleRegistersWithResponse(address, 304, UtilData);									//OK
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VARS_FD_SETUP_LOOP1_WRITE:
-						UtilData = (ushort[])((TaskCommand)cmd).Args[1];
+						UtilData = (ushort[])cmd.Args[1];
 						res = _master.WriteMultipleRegistersWithResponse(address, 200, UtilData);									//OK
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VARS_FD_SETUP_LOOP2_WRITE:
-						UtilData = (ushort[])((TaskCommand)cmd).Args[1];
+						UtilData = (ushort[])cmd.Args[1];
 						res = _master.WriteMultipleRegistersWithResponse(address, 204, UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VARS_FD_CAL_URT_WRITE:				//OK
 						// Expects at least four floats, written as consecutive low/high word pairs
 						// to 1100..1107. These are the same registers that VAR_UR_GAIN, UR_OFFSET,
 						// T_GAIN and T_OFFSET read two at a time.
-						float[] val = (float[])((TaskCommand)cmd).Args[1];
+						float[] val = (float[])cmd.Args[1];
 						ushort[] val1 = ConvertSingle2DWord(val[0]);
 						ushort[] val2 = ConvertSingle2DWord(val[1]);
 						ushort[] val3 = ConvertSingle2DWord(val[2]);
@@ -447,7 +447,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 						// Expects at least two floats, written as low/high word pairs to
 						// 1108..1111. These are the registers read by VAR_PT100_GAIN and
 						// VAR_PT100_OFFSET.
-						float[] val5 = (float[])((TaskCommand)cmd).Args[1];
+						float[] val5 = (float[])cmd.Args[1];
 						ushort[] val6 = ConvertSingle2DWord(val5[0]);
 						ushort[] val7 = ConvertSingle2DWord(val5[1]);
 						UtilData = null;
@@ -459,268 +459,268 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 						_master.WriteMultipleRegisters(address, 1108, UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VARS_FD_SETTINGS_WRITE:
-						UtilData = (ushort[])((TaskCommand)cmd).Args[1];
+						UtilData = (ushort[])cmd.Args[1];
 						_master.WriteMultipleRegisters(address, 100, UtilData);										//OK
 						break;
 				}
 			}
 			else
 			{
-				PRITAVIKActions TheActions = (PRITAVIKActions)((TaskCommand)cmd).Args[0];
+				PRITAVIKActions TheActions = (PRITAVIKActions)cmd.Args[0];
 				
 				switch ((CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB)cmd.Var.Address.EnumID)
 				{
 					// Pt100
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_PT100_GAIN:
 						UtilData = _master.ReadHoldingRegisters(address, 1108, 2);
-						((TaskCommand)cmd).RtnArgs.Add(ConvertDWord2Single(UtilData[0], UtilData[1]));
+						cmd.RtnArgs.Add(ConvertDWord2Single(UtilData[0], UtilData[1]));
                         break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_PT100_OFFSET:
 						UtilData = _master.ReadHoldingRegisters(address, 1110, 2);
-						((TaskCommand)cmd).RtnArgs.Add(ConvertDWord2Single(UtilData[0], UtilData[1]));
+						cmd.RtnArgs.Add(ConvertDWord2Single(UtilData[0], UtilData[1]));
                         break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_RS485_TERM_EN:
 						UtilData = _master.ReadHoldingRegisters(address, 105, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_RS485_STOPBIT:
 						UtilData = _master.ReadHoldingRegisters(address, 104, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_RS485_SLAVE_ADDR:
 						UtilData = _master.ReadHoldingRegisters(address, 100, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_RS485_BAUDRATE:
 						UtilData = _master.ReadHoldingRegisters(address, 101, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_RS485_DATABITS:
 						UtilData = _master.ReadHoldingRegisters(address, 102, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_RS485_PARITY:
 						UtilData = _master.ReadHoldingRegisters(address, 103, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_SENSOR_SN:
 						UtilData = _master.ReadHoldingRegisters(address,1001,20);
                         TextData = ConvertiWords2UnicodeString(UtilData);
-						((TaskCommand)cmd).RtnArgs.Add(TextData);
+						cmd.RtnArgs.Add(TextData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_FW_REVISION:
 						UtilData = _master.ReadInputRegisters(address, 0, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_HW_UUID:
 						UtilData = _master.ReadInputRegisters(address, 25, 8);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VARS_FD_OVERVIEW:
 						UtilData = _master.ReadInputRegisters(address, 0, 24);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VARS_FD_REALTIME1:
 						UtilData = _master.ReadInputRegisters(address, 103, 12);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VARS_FD_REALTIME2:
 						UtilData = _master.ReadHoldingRegisters(address, 300, 5);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VARS_FD_REALTIME3:
 						UtilData = _master.ReadHoldingRegisters(address, 200, 5);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VARS_FD_REALTIME4:
 						UtilData = _master.ReadInputRegisters(address, 111, 2);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VARS_FD_SETUP_OUTPUT:
 						UtilData = _master.ReadHoldingRegisters(address, 300, 7);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VARS_FD_SETUP_LOOP:
 						UtilData = _master.ReadHoldingRegisters(address, 200, 8);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VARS_FD_CAL_PT100:
 						UtilData = _master.ReadHoldingRegisters(address, 1108, 4);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VARS_FD_CAL_URT:
 						UtilData = _master.ReadHoldingRegisters(address, 1100, 8);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VARS_FD_SETTINGS:
 						UtilData = _master.ReadHoldingRegisters(address, 100, 6);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_LOOP1_MA:
 						UtilData =_master.ReadInputRegisters(address, 111, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_LOOP2_MA:
 						UtilData = _master.ReadInputRegisters(address, 112, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_DO1_STATUS:
 						UtilData = _master.ReadInputRegisters(address, 113, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_DO2_STATUS:
 						UtilData = _master.ReadInputRegisters(address, 114, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_LOOP2_LOW:
 						// The loop limit reads return the raw ushort, not a float, so callers must
 						// unbox the matching type.
 						UtilData = _master.ReadHoldingRegisters(address, 205, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add(OutData);
+						cmd.RtnArgs.Add(OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_LOOP1_HIGH:
 						UtilData = _master.ReadHoldingRegisters(address, 202, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add(OutData);
+						cmd.RtnArgs.Add(OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_LOOP1_LOW:
 						UtilData = _master.ReadHoldingRegisters(address, 201, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add(OutData);
+						cmd.RtnArgs.Add(OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_LOOP2_HIGH:
 						UtilData = _master.ReadHoldingRegisters(address, 206, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add(OutData);
+						cmd.RtnArgs.Add(OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_LOOP1_BREAK:
 						UtilData = _master.ReadHoldingRegisters(address, 203, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_LOOP2_BREAK:
 						UtilData = _master.ReadHoldingRegisters(address, 207, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_PT100_RAW:
 						UtilData =_master.ReadHoldingRegisters(address, 109, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add(OutData);
+						cmd.RtnArgs.Add(OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_LOOP_ENABLED:
 						UtilData = _master.ReadHoldingRegisters(address, 1112, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_UR_OUT:
 						UtilData = _master.ReadInputRegisters(address, 103, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_T_OUT:
 						UtilData = _master.ReadInputRegisters(address, 107, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_DP_OUT:
 						UtilData = _master.ReadInputRegisters(address, 108, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_PT100_OUT:
 						UtilData =_master.ReadInputRegisters(address, 110, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_HW_REVISION:
 						UtilData = _master.ReadInputRegisters(address, 4, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_DO1_TYPE:
 						UtilData = _master.ReadHoldingRegisters(address, 300, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_DO2_TYPE:
 						UtilData = _master.ReadHoldingRegisters(address, 304, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_DO1_THRESHOLD:
 						UtilData = _master.ReadHoldingRegisters(address, 301, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_DO2_THRESHOLD:
 						UtilData = _master.ReadHoldingRegisters(address, 305, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_DO1_HYSTERESIS:
 						UtilData = _master.ReadHoldingRegisters(address, 302, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_DO2_HYSTERESIS:
 						UtilData = _master.ReadHoldingRegisters(address, 306, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_HW_MODEL:
 						UtilData = _master.ReadInputRegisters(address, 5, 18);
                         TextData = ConvertiWords2UnicodeString(UtilData);
-                        ((TaskCommand)cmd).RtnArgs.Add(TextData);
+                        cmd.RtnArgs.Add(TextData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_SENSOR_TYPE:
 						UtilData = _master.ReadHoldingRegisters(address, 1000, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_LOOP1_TYPE:
 						UtilData = _master.ReadHoldingRegisters(address, 200, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_LOOP2_TYPE:
 						UtilData = _master.ReadHoldingRegisters(address, 204, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_PASSWORD_SET:
 						UtilData = _master.ReadHoldingRegisters(address, 1998, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_UR_GAIN:						//OK
 						UtilData = _master.ReadHoldingRegisters(address, 1100, 2);
-						((TaskCommand)cmd).RtnArgs.Add(ConvertDWord2Single(UtilData[0], UtilData[1]));
+						cmd.RtnArgs.Add(ConvertDWord2Single(UtilData[0], UtilData[1]));
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_UR_OFFSET:						//OK
 						UtilData = _master.ReadHoldingRegisters(address, 1102, 2);
-						((TaskCommand)cmd).RtnArgs.Add(ConvertDWord2Single(UtilData[0], UtilData[1]));
+						cmd.RtnArgs.Add(ConvertDWord2Single(UtilData[0], UtilData[1]));
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_T_GAIN:						//OK
 						UtilData = _master.ReadHoldingRegisters(address, 1104, 2);
-						((TaskCommand)cmd).RtnArgs.Add(ConvertDWord2Single(UtilData[0], UtilData[1]));
+						cmd.RtnArgs.Add(ConvertDWord2Single(UtilData[0], UtilData[1]));
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_URTBB.VAR_T_OFFSET:						//OK
 						UtilData = _master.ReadHoldingRegisters(address, 1106, 2);
-						((TaskCommand)cmd).RtnArgs.Add(ConvertDWord2Single(UtilData[0], UtilData[1]));
+						cmd.RtnArgs.Add(ConvertDWord2Single(UtilData[0], UtilData[1]));
 						break;
 					default://Use Action Collection
 						// Fallback for any variable without its own case. For each action it waits
@@ -754,7 +754,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 						dataToSetSingle = 0;
 						int cnt = 0;
 
-						((TaskCommand)cmd).RtnArgs.Clear();
+						cmd.RtnArgs.Clear();
 						// Pairs the 24 overview registers into 12 floats. The even-index register
 						// is kept in OutData, and once the odd-index one arrives the pair is
 						// decoded with the odd register as the low word. A trailing odd register
@@ -769,7 +769,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 							if (cnt > 1)
 							{
 								cnt = 0;
-								((TaskCommand)cmd).RtnArgs.Add((float)ConvertiDWord2Single(dataToSetSingle, OutData));
+								cmd.RtnArgs.Add((float)ConvertiDWord2Single(dataToSetSingle, OutData));
 							}
 						}
 
@@ -795,7 +795,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_PASSWORD_CTRL:
                         TraceNetScanWithTimeStamp("DriverSmart1Modbus.NetRequest - case VARS_MODBUS_LoRaWAN.VAR_PASSWORD_CTRL");
                         ushort[] MultiByteList = new ushort[1];
-						MultiByteList[0] = System.Convert.ToUInt16(((TaskCommand)cmd).Args[1]);
+						MultiByteList[0] = System.Convert.ToUInt16(cmd.Args[1]);
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_LoRaWAN.VAR_PASSWORD_CTRL - MultiByteList[0]: ***");
                         // Same handling as the wired password check: only slave exception code 2
                         // is raised as a password error, and other slave exceptions leave RtnArgs
@@ -803,8 +803,8 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
                         try
 						{
 							res = _master.WriteMultipleRegistersWithResponse(address, 2000, MultiByteList);									//OK
-							((TaskCommand)cmd).RtnArgs.Clear();
-							((TaskCommand)cmd).RtnArgs.Add(res);
+							cmd.RtnArgs.Clear();
+							cmd.RtnArgs.Add(res);
                             TraceNetScanWithTimeStamp("Case VARS_MODBUS_LoRaWAN.VAR_PASSWORD_CTRL - WriteMultipleRegistersWithResponse --> After Modbus command");
                             if (res != null)
 							{
@@ -838,13 +838,13 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
                         }
                         break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETUP_LOOP_WRITE:
-						UtilData = (ushort[])((TaskCommand)cmd).Args[1];
+						UtilData = (ushort[])cmd.Args[1];
 						res = _master.WriteMultipleRegistersWithResponse(address, 204, UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_CAL_URT_WRITE:             //OK
 						// Four floats go to 1100..1107 as low/high word pairs, matching the single
 						// gain and offset reads.
-						float[] val = (float[])((TaskCommand)cmd).Args[1];
+						float[] val = (float[])cmd.Args[1];
 						ushort[] val1 = ConvertSingle2DWord(val[0]);
 						ushort[] val2 = ConvertSingle2DWord(val[1]);
 						ushort[] val3 = ConvertSingle2DWord(val[2]);
@@ -863,7 +863,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_CAL_PT100_WRITE:          //OK
 						// Two floats go to 1108..1111 as low/high word pairs.
-						float[] val5 = (float[])((TaskCommand)cmd).Args[1];
+						float[] val5 = (float[])cmd.Args[1];
 						ushort[] val6 = ConvertSingle2DWord(val5[0]);
 						ushort[] val7 = ConvertSingle2DWord(val5[1]);
 						UtilData = null;
@@ -875,12 +875,12 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 						_master.WriteMultipleRegisters(address, 1108, UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_SENSOR_TYPE:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 1000, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_TYPE:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 1113, dataToSetSingle);
 						break;
@@ -888,7 +888,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 						// Same per-character layout as the wired device: one register per UTF-16
 						// unit from 1001, read back as 20 registers.
 						ushort StartModbusAddress = 1001;
-						TextData = (string)((TaskCommand)cmd).Args[1];
+						TextData = (string)cmd.Args[1];
 						foreach (char TextDataChar in TextData)
 						{
 							WriteStringRegUnicodeRTU(address, StartModbusAddress, System.Convert.ToString(TextDataChar), 1);
@@ -899,91 +899,91 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 						}
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SAMPLING_TRANSMISSION_WRITE:
-						UtilData = (ushort[])((TaskCommand)cmd).Args[1];
+						UtilData = (ushort[])cmd.Args[1];
 						res = _master.WriteMultipleRegistersWithResponse(address, 352, UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETTINGS_WRITE:
-						UtilData = (ushort[])((TaskCommand)cmd).Args[1];
+						UtilData = (ushort[])cmd.Args[1];
 						_master.WriteMultipleRegisters(address, 100, UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETUP_OUTPUT1_WRITE:
-						UtilData = (ushort[])((TaskCommand)cmd).Args[1];
+						UtilData = (ushort[])cmd.Args[1];
 						res = _master.WriteMultipleRegistersWithResponse(address, 300, UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETUP_OUTPUT2_WRITE:
-						UtilData = (ushort[])((TaskCommand)cmd).Args[1];
+						UtilData = (ushort[])cmd.Args[1];
 						res = _master.WriteMultipleRegistersWithResponse(address, 304, UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_DIGITAL_INPUT_OUTPUT_WRITE:
-						UtilData = (ushort[])((TaskCommand)cmd).Args[1];
+						UtilData = (ushort[])cmd.Args[1];
 						res = _master.WriteMultipleRegistersWithResponse(address, 379, UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_RTC_WRITE:
-						UtilData = (ushort[])((TaskCommand)cmd).Args[1];
+						UtilData = (ushort[])cmd.Args[1];
 						res = _master.WriteMultipleRegistersWithResponse(address, 500, UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_LORA_MODULE_WRITE:
-						UtilData = (ushort[])((TaskCommand)cmd).Args[1];
+						UtilData = (ushort[])cmd.Args[1];
 						res = _master.WriteMultipleRegistersWithResponse(address, 400, UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_LORA_MODULE_WRITE2:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 411, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_LORA_MODULE_WRITE3:
-						UtilData = (ushort[])((TaskCommand)cmd).Args[1];
+						UtilData = (ushort[])cmd.Args[1];
 						res = _master.WriteMultipleRegistersWithResponse(address, 416, UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_SLAVE_ADDR:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 100, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_BAUDRATE:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 101, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_DATABITS:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 102, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_PARITY:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 103, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_STOPBIT:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 104, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_TERM_EN:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 105, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_TYPE:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 300, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_THRESHOLD:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 301, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_HYSTERESIS:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 302, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_URT_TX_ENABLE:
 						// Args[1] must already be a boxed ushort here. Unboxing it from a float or
 						// int throws InvalidCastException.
-						OutData = (ushort)((TaskCommand)cmd).Args[1];
+						OutData = (ushort)cmd.Args[1];
 						_master.WriteSingleRegister(address, 360, OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_SEND_DATA:
@@ -1014,23 +1014,23 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 						_master.WriteSingleRegister(address, 452, OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_TYPE:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 304, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_THRESHOLD:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 305, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_HYSTERESIS:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 306, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_PASSWORD_SET:
                         TraceNetScanWithTimeStamp("DriverSmart1Modbus.NetRequest - case VARS_MODBUS_LoRaWAN.VAR_PASSWORD_SET");
-                        Data = (float)((TaskCommand)cmd).Args[1];
+                        Data = (float)cmd.Args[1];
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_LoRaWAN.VAR_PASSWORD_SET - OutData: ***");
                         dataToSetSingle = (ushort)Data;
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_LoRaWAN.VAR_PASSWORD_SET - dataToSetSingle: ***");
@@ -1038,75 +1038,75 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
                         _master.WriteSingleRegister(address, 1998, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_ACK:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 354, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_RETRIES:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 419, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_URT_TX_ENABLE_WRITE:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 360, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_DP_TX_ENABLE_WRITE:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 363, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_TX_ENABLE_WRITE:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 365, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_ENABLED:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 1112, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_TYPE:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 204, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_LOW:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 205, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_HIGH:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 206, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_BREAK:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 207, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_SAMPLING_TIME:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 352, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_TX_TIME:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 353, dataToSetSingle);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_GAIN:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						_master.WriteMultipleRegisters(address, 1108, ConvertSingle2DWord(Data));
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_OFFSET:
-						Data = (float)((TaskCommand)cmd).Args[1];
+						Data = (float)cmd.Args[1];
 						_master.WriteMultipleRegisters(address, 1110, ConvertSingle2DWord(Data));
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_UR_GAIN:
-                        Data = (float)((TaskCommand)cmd).Args[1];
+                        Data = (float)cmd.Args[1];
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_LoRaWAN.VAR_UR_GAIN - address: " + address.ToString());
                         _master.WriteMultipleRegisters(address, 1100, ConvertSingle2DWord(Data));
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_LoRaWAN.VAR_UR_GAIN - ConvertSingle2DWord(OutData): " + ConvertSingle2DWord(Data).ToString());
@@ -1114,21 +1114,21 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 						Thread.Sleep(1500);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_UR_OFFSET:
-                        Data = (float)((TaskCommand)cmd).Args[1];
+                        Data = (float)cmd.Args[1];
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_LoRaWAN.VAR_UR_OFFSET - address: " + address.ToString());
                         _master.WriteMultipleRegisters(address, 1102, ConvertSingle2DWord(Data));
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_LoRaWAN.VAR_UR_OFFSET - ConvertSingle2DWord(OutData): " + ConvertSingle2DWord(Data).ToString());
 						Thread.Sleep(1500);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_T_GAIN:
-                        Data = (float)((TaskCommand)cmd).Args[1];
+                        Data = (float)cmd.Args[1];
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_LoRaWAN.VAR_T_GAIN - address: " + address.ToString());
                         _master.WriteMultipleRegisters(address, 1104, ConvertSingle2DWord(Data));
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_LoRaWAN.VAR_T_GAIN - ConvertSingle2DWord(OutData): " + ConvertSingle2DWord(Data).ToString());
 						Thread.Sleep(1500);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_T_OFFSET:
-                        Data = (float)((TaskCommand)cmd).Args[1];
+                        Data = (float)cmd.Args[1];
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_LoRaWAN.VAR_T_OFFSET - address: " + address.ToString());
                         _master.WriteMultipleRegisters(address, 1106, ConvertSingle2DWord(Data));
                         TraceNetScanWithTimeStamp("Case VARS_MODBUS_LoRaWAN.VAR_T_OFFSET - ConvertSingle2DWord(OutData): " + ConvertSingle2DWord(Data).ToString());
@@ -1138,7 +1138,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 			}
 			else
 			{
-				PRITAVIKActions TheActions = (PRITAVIKActions)((TaskCommand)cmd).Args[0];
+				PRITAVIKActions TheActions = (PRITAVIKActions)cmd.Args[0];
 				
 				switch ((CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN)cmd.Var.Address.EnumID)
 				{
@@ -1146,259 +1146,259 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 						// The radio model exposes a single loop block starting at 204, so only
 						// four registers are read here.
 						UtilData = _master.ReadHoldingRegisters(address, 204, 4);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_CAL_PT100:
 						UtilData = _master.ReadHoldingRegisters(address, 1108, 4);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_CAL_URT:
 						UtilData = _master.ReadHoldingRegisters(address, 1100, 8);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETTINGS:
 						UtilData = _master.ReadHoldingRegisters(address, 100, 6);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_ACK:
 						// Returns the whole one-element register array rather than a scalar.
 						UtilData = _master.ReadHoldingRegisters(address, 354, 1);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_RETRIES:
 						UtilData = _master.ReadHoldingRegisters(address, 419, 1);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SAMPLING_TRANSMISSION:
 						UtilData = _master.ReadHoldingRegisters(address, 352, 2);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_ANALOG_INPUT:
 						UtilData = _master.ReadHoldingRegisters(address, 360, 6);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_LORA_MODULE:
 						UtilData = _master.ReadHoldingRegisters(address, 400, 9);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_LORA_MODULE2:
 						UtilData = _master.ReadHoldingRegisters(address, 411, 1);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_LORA_MODULE3:
 						UtilData = _master.ReadHoldingRegisters(address, 416, 2);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_DIGITAL_INPUT_OUTPUT:
 						UtilData = _master.ReadHoldingRegisters(address, 379, 12);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_REALTIME1:
 						// Reads 14 input registers from 103, up to the DI2 status at 116: two more
 						// than the wired REALTIME1 read.
 						UtilData = _master.ReadInputRegisters(address, 103, 14);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_REALTIME2:
 						UtilData = _master.ReadHoldingRegisters(address, 300, 5);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_OVERVIEW:
 						UtilData = _master.ReadInputRegisters(address, 0, 24);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_LORA_INFORMATION:
 						UtilData = _master.ReadInputRegisters(address, 50, 19);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_ST_RTD:
 						UtilData = _master.ReadInputRegisters(address, 113, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_DI1_ST_URT:
 						UtilData = _master.ReadInputRegisters(address, 115, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_ST_RTD:
 						UtilData = _master.ReadInputRegisters(address, 114, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_DI2_ST_URT:
 						UtilData = _master.ReadInputRegisters(address, 116, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_HW_UUID:
 						UtilData = _master.ReadInputRegisters(address, 25, 8);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VARS_FD_SETUP_OUTPUT:
 						UtilData = _master.ReadHoldingRegisters(address, 300, 7);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_GAIN:
 						UtilData = _master.ReadHoldingRegisters(address, 1108, 2);
-						((TaskCommand)cmd).RtnArgs.Add(ConvertDWord2Single(UtilData[0], UtilData[1]));
+						cmd.RtnArgs.Add(ConvertDWord2Single(UtilData[0], UtilData[1]));
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_OFFSET:
 						UtilData = _master.ReadHoldingRegisters(address, 1110, 2);
-						((TaskCommand)cmd).RtnArgs.Add(ConvertDWord2Single(UtilData[0], UtilData[1]));
+						cmd.RtnArgs.Add(ConvertDWord2Single(UtilData[0], UtilData[1]));
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_TERM_EN:
 						UtilData = _master.ReadHoldingRegisters(address, 105, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_STOPBIT:
 						UtilData = _master.ReadHoldingRegisters(address, 104, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_SLAVE_ADDR:
 						UtilData = _master.ReadHoldingRegisters(address, 100, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_BAUDRATE:
 						UtilData = _master.ReadHoldingRegisters(address, 101, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_DATABITS:
 						UtilData = _master.ReadHoldingRegisters(address, 102, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_RS485_PARITY:
 						UtilData = _master.ReadHoldingRegisters(address, 103, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_SENSOR_SN:
 						UtilData = _master.ReadHoldingRegisters(address, 1001, 20);
 						TextData = ConvertiWords2UnicodeString(UtilData);
-						((TaskCommand)cmd).RtnArgs.Add(TextData);
+						cmd.RtnArgs.Add(TextData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_FW_REVISION:
 						UtilData = _master.ReadInputRegisters(address, 0, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP1_MA:
 						UtilData = _master.ReadInputRegisters(address, 111, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_TYPE:
 						// Returned as a ushort, unlike most single-register reads, which return a
 						// float.
 						UtilData = _master.ReadHoldingRegisters(address, 204, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add(OutData);
+						cmd.RtnArgs.Add(OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_RAW:
 						UtilData = _master.ReadHoldingRegisters(address, 109, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add(OutData);
+						cmd.RtnArgs.Add(OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_ENABLED:
 						UtilData = _master.ReadHoldingRegisters(address, 1112, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_UR_OUT_URT:
 						UtilData = _master.ReadInputRegisters(address, 103, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_T_OUT_URT:
 						UtilData = _master.ReadInputRegisters(address, 107, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_DP_OUT_URT:
 						UtilData = _master.ReadInputRegisters(address, 108, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_OUT_RTD:
 						UtilData = _master.ReadInputRegisters(address, 110, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_HW_REVISION:
 						UtilData = _master.ReadInputRegisters(address, 4, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_TYPE:
 						UtilData = _master.ReadHoldingRegisters(address, 300, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_TYPE:
 						UtilData = _master.ReadHoldingRegisters(address, 304, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_THRESHOLD:
 						UtilData = _master.ReadHoldingRegisters(address, 301, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_THRESHOLD:
 						UtilData = _master.ReadHoldingRegisters(address, 305, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_DO1_HYSTERESIS:
 						UtilData = _master.ReadHoldingRegisters(address, 302, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_DO2_HYSTERESIS:
 						UtilData = _master.ReadHoldingRegisters(address, 306, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_HW_MODEL:
 						UtilData = _master.ReadInputRegisters(address, 5, 18);
 						TextData = ConvertiWords2UnicodeString(UtilData);
-						((TaskCommand)cmd).RtnArgs.Add(TextData);
+						cmd.RtnArgs.Add(TextData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_SENSOR_TYPE:
 						UtilData = _master.ReadHoldingRegisters(address, 1000, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_PASSWORD_SET:
 						UtilData = _master.ReadHoldingRegisters(address, 1998, 1);
 						OutData = UtilData[0];
-						((TaskCommand)cmd).RtnArgs.Add((float)OutData);
+						cmd.RtnArgs.Add((float)OutData);
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_UR_GAIN:						//OK
 						UtilData = _master.ReadHoldingRegisters(address, 1100, 2);
-						((TaskCommand)cmd).RtnArgs.Add(ConvertDWord2Single(UtilData[0], UtilData[1]));
+						cmd.RtnArgs.Add(ConvertDWord2Single(UtilData[0], UtilData[1]));
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_UR_OFFSET:					//OK
 						UtilData = _master.ReadHoldingRegisters(address, 1102, 2);
-						((TaskCommand)cmd).RtnArgs.Add(ConvertDWord2Single(UtilData[0], UtilData[1]));
+						cmd.RtnArgs.Add(ConvertDWord2Single(UtilData[0], UtilData[1]));
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_T_GAIN:						//OK
 						UtilData = _master.ReadHoldingRegisters(address, 1104, 2);
-						((TaskCommand)cmd).RtnArgs.Add(ConvertDWord2Single(UtilData[0], UtilData[1]));
+						cmd.RtnArgs.Add(ConvertDWord2Single(UtilData[0], UtilData[1]));
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_T_OFFSET:						//OK
 						UtilData = _master.ReadHoldingRegisters(address, 1106, 2);
-						((TaskCommand)cmd).RtnArgs.Add(ConvertDWord2Single(UtilData[0], UtilData[1]));
+						cmd.RtnArgs.Add(ConvertDWord2Single(UtilData[0], UtilData[1]));
 						break;
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_RTC:                 //OK
 						UtilData = _master.ReadHoldingRegisters(address, 500, 2);
-						((TaskCommand)cmd).RtnArgs.Add(UtilData);
+						cmd.RtnArgs.Add(UtilData);
 						break;
 					default://Use Action Collection
 						foreach (PRITAVIKAction ThisAction in TheActions)
@@ -1428,7 +1428,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 						dataToSetSingle = 0;
 						int cnt = 0;
 
-						((TaskCommand)cmd).RtnArgs.Clear();
+						cmd.RtnArgs.Clear();
 						// Same pairing as the wired fallback: 24 registers become 12 floats, the
 						// odd-index register is the low word, and a trailing odd register is
 						// dropped.
@@ -1440,7 +1440,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 							if (cnt > 1)
 							{
 								cnt = 0;
-								((TaskCommand)cmd).RtnArgs.Add((float)ConvertiDWord2Single(dataToSetSingle, OutData));
+								cmd.RtnArgs.Add((float)ConvertiDWord2Single(dataToSetSingle, OutData));
 							}
 						}
 
