@@ -1235,7 +1235,7 @@ namespace CALRAVEL.Smart1.HTTP.WrapperLib.Nodes.Devices
 					XmlNodeList obj = doc.GetElementsByTagName("Setting");
 					for (int it = 0; it < obj.Count; it++)
 					{
-						XmlNode nd = (XmlNode)obj[it];
+						XmlNode nd = obj[it];
 
 						// Only the first attribute of each Setting element is read as its name;
 						// unknown names are ignored. A parse error stops reading and keeps the

@@ -21,8 +21,6 @@ namespace CALRAVEL.Smart1.HTTP.WrapperLib.Nodes.Devices
 		{
 			base.SetDeviceConfig(dc);
 
-			string ConnStr = this.ConnStr;
-
 			using (SqlConnection Conn = new SqlConnection(ConnStr))
 			{
 				try
