@@ -405,18 +405,18 @@ Public MustInherit Class cMyTableCollPlusConcurr(Of T1 As {New, IMyCollObjPlusCo
                 If mDBChanges.Count > 0 Then
                     Dim qAux As New Queue(Of T3)
                     While mDBChanges.Count > 0
-                        Dim d2b3 As T3 = mDBChanges.Dequeue()
+                        Dim queuedDBCh As T3 = mDBChanges.Dequeue()
                         Dim ok As Boolean = True
                         ' Earlier insert or update entries for this key are dropped because
                         ' the object has left mTipi, and saving them would look it up there by
                         ' key. Earlier deletes are kept so they stay in step with
                         ' mDeletedObjects.
-                        If d2b3.Key.CompareTo(Key) = 0 And d2b3.DBChange <> DB_CHANGE.DC_DELETE Then
+                        If queuedDBCh.Key.CompareTo(Key) = 0 And queuedDBCh.DBChange <> DB_CHANGE.DC_DELETE Then
                             'NON INSERIRLA NUOVAMENTE NELL'ELENCO: E' UNA ISTRUZIONE CHE RIGUARDA QUESTO OGGETTO E CHE DEVE ESSERE ESEGUITA .. RIMUOVILA
                             ok = False
                         End If
                         If ok Then
-                            qAux.Enqueue(d2b3)
+                            qAux.Enqueue(queuedDBCh)
                         End If
                     End While
                     ' The rebuilt queue keeps the remaining entries in their original order.
