@@ -111,9 +111,9 @@ Public MustInherit Class cMyTableCollGroupConcurr(Of T1 As {IMyCollObjGroupConcu
             Comm.Transaction = sqlTran
             Comm.CommandType = CommandType.StoredProcedure
             If mTipoParametro = IMyTableCollBaseGroup(Of T1, T2).TIPO_PARAMETRO.TP_INTEGER Then
-                DbFactory.AddParameter(Comm, mParametro, SqlDbType.SmallInt).Value = CType(ValoreParametroInt(p), Integer)
+                DbFactory.AddParameter(Comm, mParametro, SqlDbType.SmallInt).Value = ValoreParametroInt(p)
             Else
-                DbFactory.AddParameter(Comm, mParametro, SqlDbType.VarChar, 20).Value = CType(ValoreParametroStr(p), String)
+                DbFactory.AddParameter(Comm, mParametro, SqlDbType.VarChar, 20).Value = ValoreParametroStr(p)
             End If
             ' Each key must parse as an integer that fits SmallInt, for example "3" gives 3;
             ' otherwise the conversion or the call fails.
