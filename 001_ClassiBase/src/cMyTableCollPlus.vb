@@ -304,9 +304,6 @@ Public MustInherit Class cMyTableCollPlus(Of T1 As {IMyCollObj(Of T2), New}, T2 
             Try
                 Dim ds As New DataSet
                 Dim da As DbDataAdapter
-                ' The local copy shadows the field, so this call reads the field's value once at
-                ' this point.
-                Dim mSelectQuery = Me.mSelectQuery
 
                 da = DbFactory.GetDataAdapter(mSelectQuery, cnn)
 
