@@ -135,7 +135,7 @@ Public Class fNuovaEtichetta
             ' cbOp1 is set before cbOp2 because its SelectedIndexChanged handler resets cbOp2 to
             ' "No". Setting them the other way round would lose the loaded second operator.
             cbOp1.SelectedIndex = mCustomLabel.PrimoOperatore - 1
-            If mCustomLabel.SecondoOperatore = 0 Then
+            If mCustomLabel.SecondoOperatore = cCustomLabel.OPERATORE_LABEL.OL_NO Then
                 cbOp2.SelectedIndex = 0
             Else
                 cbOp2.SelectedIndex = mCustomLabel.SecondoOperatore - 3
