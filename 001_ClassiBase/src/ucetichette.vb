@@ -209,7 +209,7 @@ Public Class ucEtichette
     Private Sub bImporta_Click(sender As Object, e As System.EventArgs) Handles bImporta.Click
         Dim newLista As cListaLabel
         Dim etichetta As cCustomLabel
-        Dim csvStr As String
+        Dim csvFile As String
         Dim items As String()
         Dim delimiter As String
 
@@ -217,9 +217,9 @@ Public Class ucEtichette
             newLista = New cListaLabel
             If OpenFileDialog1.ShowDialog = System.Windows.Forms.DialogResult.OK Then
                 If Not OpenFileDialog1.FileName = "" Then
-                    csvStr = OpenFileDialog1.FileName
+                    csvFile = OpenFileDialog1.FileName
                     delimiter = ";"
-                    Using MyReader As New Microsoft.VisualBasic.FileIO.TextFieldParser(csvStr)
+                    Using MyReader As New Microsoft.VisualBasic.FileIO.TextFieldParser(csvFile)
                         MyReader.SetDelimiters(delimiter)
                         While Not MyReader.EndOfData
                             items = MyReader.ReadFields()
