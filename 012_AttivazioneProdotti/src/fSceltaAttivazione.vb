@@ -73,8 +73,7 @@ Public Class fSceltaAttivazione
         End If
         With Lang
             If .ContainsKey("fSceltaAttivazione") Then
-                Dim ccc = .Item("fSceltaAttivazione")
-                With ccc
+                With .Item("fSceltaAttivazione")
                     If .ContainsKey("Title") Then
                         Me.Text = .Item("Title").Valore
                     End If
