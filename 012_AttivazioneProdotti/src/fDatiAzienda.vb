@@ -5,7 +5,7 @@ Public Class fDatiAzienda
 
     Public Nome As String
     Public Azienda As String
-    Private MyBool As Boolean
+    Private mInternet As Boolean
     Private mNomeNullo As String = "Il campo Nome non può essere vuoto."
     Private mAziendaNulla As String = "Il campo Azienda non può essere vuoto."
 
@@ -63,7 +63,7 @@ Public Class fDatiAzienda
 
         ' Aggiungere le eventuali istruzioni di inizializzazione dopo la chiamata a InitializeComponent().
         If mInt = True Then bAvanti.Text = mAttiva Else bAvanti.Text = mAvanti
-        MyBool = mInt
+        mInternet = mInt
         tbNome.Text = mNome
         tbAzienda.Text = mAzienda
 
@@ -97,7 +97,7 @@ Public Class fDatiAzienda
 
         ' The constructor set this caption before translations were loaded, so it is set again
         ' from the stored mode.
-        If MyBool = True Then bAvanti.Text = mAttiva Else bAvanti.Text = mAvanti
+        If mInternet = True Then bAvanti.Text = mAttiva Else bAvanti.Text = mAvanti
 
     End Sub
 
