@@ -87,7 +87,7 @@ Partial Public Class fC308B21
         End Try
     End Sub
 
-    Private Sub fC308B22_FormClosing(sender As Object, ByRef e As FormClosingEventArgs) Handles MyBase.FormClosing
+    Private Sub fC308B21_FormClosing(sender As Object, ByRef e As FormClosingEventArgs) Handles MyBase.FormClosing
         ' Destroy runs only when the close is not user-initiated. Monitoring is stopped on every
         ' close.
         If e.CloseReason <> CloseReason.UserClosing Then

@@ -471,23 +471,23 @@ Namespace Devices
 
 
                         Catch ex101 As Exception
-                            Dim jdevc As New ButtonContainer21
+                            Dim container As New ButtonContainer21
 
-                            jdevc = CType(ZabutLegacy.Adranon.BinSerializeEx.BytesToObject(My.Computer.FileSystem.ReadAllBytes(TheVarAddress.NetConfig.SimulatingSettings)), ButtonContainer21)
-                            mDataLog = jdevc.LogData
+                            container = CType(ZabutLegacy.Adranon.BinSerializeEx.BytesToObject(My.Computer.FileSystem.ReadAllBytes(TheVarAddress.NetConfig.SimulatingSettings)), ButtonContainer21)
+                            mDataLog = container.LogData
                             ' Init the Device status
-                            Me.mStatus.Mission.Delay = jdevc.StatusData.Mission.Delay
-                            Me.mStatus.Mission.FirstSampleDate = jdevc.StatusData.Mission.FirstSampleDate
-                            Me.mStatus.Mission.HighTemp = jdevc.StatusData.Mission.HighTemp
-                            Me.mStatus.Mission.LowTemp = jdevc.StatusData.Mission.LowTemp
-                            Me.mStatus.Mission.MissionSamples = jdevc.StatusData.Mission.MissionSamples
-                            Me.mStatus.Mission.InProgress = jdevc.StatusData.Mission.InProgress
-                            Me.mStatus.Mission.Rate = jdevc.StatusData.Mission.Rate
-                            Me.mStatus.Mission.Rollover = jdevc.StatusData.Mission.Rollover
-                            Me.mStatus.Mission.RolloverOccurred = jdevc.StatusData.Mission.RolloverOccurred
+                            Me.mStatus.Mission.Delay = container.StatusData.Mission.Delay
+                            Me.mStatus.Mission.FirstSampleDate = container.StatusData.Mission.FirstSampleDate
+                            Me.mStatus.Mission.HighTemp = container.StatusData.Mission.HighTemp
+                            Me.mStatus.Mission.LowTemp = container.StatusData.Mission.LowTemp
+                            Me.mStatus.Mission.MissionSamples = container.StatusData.Mission.MissionSamples
+                            Me.mStatus.Mission.InProgress = container.StatusData.Mission.InProgress
+                            Me.mStatus.Mission.Rate = container.StatusData.Mission.Rate
+                            Me.mStatus.Mission.Rollover = container.StatusData.Mission.Rollover
+                            Me.mStatus.Mission.RolloverOccurred = container.StatusData.Mission.RolloverOccurred
                             Me.mStatus.RTCDate = Now()
 
-                            mDescription = jdevc.Description
+                            mDescription = container.Description
 
                         End Try
                     Catch ex As Exception

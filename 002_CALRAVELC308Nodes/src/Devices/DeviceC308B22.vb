@@ -549,33 +549,33 @@ Namespace Devices
             If TheVarAddress.NetConfig.Simulating Then
                Try
                   Try
-                     Dim rdjkl As New ButtonContainer22New
-                     rdjkl = CType(BytesToObject(My.Computer.FileSystem.ReadAllBytes(TheVarAddress.NetConfig.SimulatingSettings)), ButtonContainer22New)
+                     Dim containerNew As New ButtonContainer22New
+                     containerNew = CType(BytesToObject(My.Computer.FileSystem.ReadAllBytes(TheVarAddress.NetConfig.SimulatingSettings)), ButtonContainer22New)
 
-                     mDataLog = rdjkl.LogData
-                     mStatus.Config = rdjkl.s22.Config
-                     mStatus.Mission = rdjkl.s22.Mission
+                     mDataLog = containerNew.LogData
+                     mStatus.Config = containerNew.s22.Config
+                     mStatus.Mission = containerNew.s22.Mission
                      mStatus.RTCDate = DateAndTime.Now
-                     mDescription = rdjkl.Description
+                     mDescription = containerNew.Description
                   Catch ex As Exception
-                     Dim x As New ButtonContainer22
+                     Dim container As New ButtonContainer22
 
-                     x = CType(BytesToObject(My.Computer.FileSystem.ReadAllBytes(TheVarAddress.NetConfig.SimulatingSettings)), ButtonContainer22)
-                     mDataLog = x.LogData
-                     mStatus.Config.HighTemp = x.s22.Config.HighTemp
-                     mStatus.Config.LowTemp = x.s22.Config.LowTemp
-                     mStatus.Mission.Delay = x.s22.Mission.Delay
-                     mStatus.Mission.FirstSampleDate = x.s22.Mission.FirstSampleDate
-                     mStatus.Mission.HighTemp = x.s22.Mission.HighTemp
-                     mStatus.Mission.LowTemp = x.s22.Mission.LowTemp
-                     mStatus.Mission.HighTempResolution = x.s22.Mission.HighTempResolution
-                     mStatus.Mission.InProgress = x.s22.Mission.InProgress
-                     mStatus.Mission.MissionSamples = x.s22.Mission.MissionSamples
-                     mStatus.Mission.Rate = x.s22.Mission.Rate
-                     mStatus.Mission.Rollover = x.s22.Mission.Rollover
-                     mStatus.Mission.RolloverOccurred = x.s22.Mission.RolloverOccurred
+                     container = CType(BytesToObject(My.Computer.FileSystem.ReadAllBytes(TheVarAddress.NetConfig.SimulatingSettings)), ButtonContainer22)
+                     mDataLog = container.LogData
+                     mStatus.Config.HighTemp = container.s22.Config.HighTemp
+                     mStatus.Config.LowTemp = container.s22.Config.LowTemp
+                     mStatus.Mission.Delay = container.s22.Mission.Delay
+                     mStatus.Mission.FirstSampleDate = container.s22.Mission.FirstSampleDate
+                     mStatus.Mission.HighTemp = container.s22.Mission.HighTemp
+                     mStatus.Mission.LowTemp = container.s22.Mission.LowTemp
+                     mStatus.Mission.HighTempResolution = container.s22.Mission.HighTempResolution
+                     mStatus.Mission.InProgress = container.s22.Mission.InProgress
+                     mStatus.Mission.MissionSamples = container.s22.Mission.MissionSamples
+                     mStatus.Mission.Rate = container.s22.Mission.Rate
+                     mStatus.Mission.Rollover = container.s22.Mission.Rollover
+                     mStatus.Mission.RolloverOccurred = container.s22.Mission.RolloverOccurred
                      mStatus.RTCDate = DateAndTime.Now
-                     mDescription = x.Description
+                     mDescription = container.Description
 
                   End Try
                Catch ex As Exception

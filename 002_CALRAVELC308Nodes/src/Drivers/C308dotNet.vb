@@ -737,14 +737,14 @@ Namespace Drivers
 
         Public Function GetDeviceStatus21(ByVal SerialNumber As String,
                                           ByRef Status As Status21New) As Boolean
-            Dim s22 As Status21New
+            Dim s21 As Status21New
             Dim c21 As OneWireContainer21
             Dim b() As Byte
             Dim Ports As New List(Of String)
             Dim clock As Long
 
             GetDeviceStatus21 = True
-            s22 = New Status21New
+            s21 = New Status21New
 
             Try
                 FriendGetDeviceList(Ports, False)
@@ -757,33 +757,33 @@ Namespace Drivers
                 'Reads the current device state (including memory 
                 'and I/O pin).
                 b = c21.ReadDevice()
-                s22.State = b
+                s21.State = b
                 clock = c21.GetClock(b)
-                s22.RTCDate = C308.FromUnixTime(clock / 1000)
-                s22.IsClockEnabled = c21.IsClockRunning(b)
+                s21.RTCDate = C308.FromUnixTime(clock / 1000)
+                s21.IsClockEnabled = c21.IsClockRunning(b)
 
                 'get mission status
-                s22.Mission.FirstSampleDate = C308.FromUnixTime(c21.GetMissionTimeStamp(b) / 1000)
+                s21.Mission.FirstSampleDate = C308.FromUnixTime(c21.GetMissionTimeStamp(b) / 1000)
                 ' The logger's clock yields dates a century early when the stored year is before
                 ' 1980, so 100 years are added. For example, 1905 becomes 2005, while 1999 is left
                 ' unchanged.
-                If (s22.Mission.FirstSampleDate.Year < 1980) Then
-                    s22.Mission.FirstSampleDate = s22.Mission.FirstSampleDate.AddYears(100)
+                If (s21.Mission.FirstSampleDate.Year < 1980) Then
+                    s21.Mission.FirstSampleDate = s21.Mission.FirstSampleDate.AddYears(100)
                 End If
-                s22.Mission.InProgress = c21.IsMissionRunning()
-                s22.Mission.MissionSamples = c21.GetMissionSamplesCounter(b)
-                s22.Mission.Rate = c21.GetSampleRate(b)
+                s21.Mission.InProgress = c21.IsMissionRunning()
+                s21.Mission.MissionSamples = c21.GetMissionSamplesCounter(b)
+                s21.Mission.Rate = c21.GetSampleRate(b)
                 ' The rate is forced to at least 1, so a blank or zero rate read from the device
                 ' never reaches callers as 0.
-                If s22.Mission.Rate <= 0 Then
-                    s22.Mission.Rate = 1
+                If s21.Mission.Rate <= 0 Then
+                    s21.Mission.Rate = 1
                 End If
-                s22.Mission.Delay = c21.GetMissionStartDelay(b)
-                s22.Mission.Rollover = c21.IsMissionRolloverEnabled()
-                s22.Mission.HighTemp = CSng(c21.GetTemperatureAlarm(1, b))
-                s22.Mission.LowTemp = CSng(c21.GetTemperatureAlarm(0, b))
+                s21.Mission.Delay = c21.GetMissionStartDelay(b)
+                s21.Mission.Rollover = c21.IsMissionRolloverEnabled()
+                s21.Mission.HighTemp = CSng(c21.GetTemperatureAlarm(1, b))
+                s21.Mission.LowTemp = CSng(c21.GetTemperatureAlarm(0, b))
 
-                Status = s22
+                Status = s21
 
             Catch ex As Exception
                 GetDeviceStatus21 = False

@@ -192,14 +192,14 @@ namespace NetScan
                 SetInfoText(System.DateTime.Now.ToString() + " Scanning...");
                 lvDevices.Items.Clear();
                 var to = new ZabutLegacy.Calcara.TimerTimeout();
-                string SerialPort = cmbPort.Items[cmbPort.SelectedIndex].ToString();
+                string portName = cmbPort.Items[cmbPort.SelectedIndex].ToString();
                 // Convert.ToInt16 throws on empty text, letters, or values above 32767. The catch
                 // below logs that as a scan error.
                 int from = Convert.ToInt16(ctltxtFromAddress.Text);
                 int to1 = Convert.ToInt16(ctltxtToAddress.Text);
                 int retry = Convert.ToInt16(ctltxtNetRetry.Text);
                 int timeout = Convert.ToInt16(ctltxtNetTimeout.Text);
-                using (var sp = new System.IO.Ports.SerialPort(SerialPort))
+                using (var sp = new System.IO.Ports.SerialPort(portName))
                 {
                     // Line settings are fixed at 9600 baud, 8 data bits, no parity and one stop
                     // bit. Only the port name comes from the form.
