@@ -108,12 +108,12 @@ Partial Public Class fC308B21
     Protected Sub _dws_EnableCtls(flag As Boolean) Handles _dws.EnableCtls
         Try
             ' Only pages 0 to 4 are toggled, which are those left when registered.
-            ctlTabs.TabPages(0).Enabled = flag
+            ctlTabs.TabPages(TAB_SETUP).Enabled = flag
 
-            ctlTabs.TabPages(1).Enabled = flag
-            ctlTabs.TabPages(2).Enabled = flag
-            ctlTabs.TabPages(3).Enabled = flag
-            ctlTabs.TabPages(4).Enabled = flag
+            ctlTabs.TabPages(TAB_MISSION).Enabled = flag
+            ctlTabs.TabPages(TAB_LOGDATA).Enabled = flag
+            ctlTabs.TabPages(TAB_CHART).Enabled = flag
+            ctlTabs.TabPages(TAB_MANUFACTURER).Enabled = flag
         Catch ex As Exception
         End Try
     End Sub
@@ -122,15 +122,15 @@ Partial Public Class fC308B21
         If mIsRegistered Then
             ' When registered, only the last page goes, so tabs 0 to 4 keep the positions named by
             ' the TAB_ constants.
-            ctlTabs.TabPages.RemoveAt(5)
+            ctlTabs.TabPages.RemoveAt(TAB_REG)
         Else
             ' Pages are removed from the highest index down so each RemoveAt still points at the
             ' intended page. Only the Register Device page is left.
-            ctlTabs.TabPages.RemoveAt(4)
-            ctlTabs.TabPages.RemoveAt(3)
-            ctlTabs.TabPages.RemoveAt(2)
-            ctlTabs.TabPages.RemoveAt(1)
-            ctlTabs.TabPages.RemoveAt(0)
+            ctlTabs.TabPages.RemoveAt(TAB_MANUFACTURER)
+            ctlTabs.TabPages.RemoveAt(TAB_CHART)
+            ctlTabs.TabPages.RemoveAt(TAB_LOGDATA)
+            ctlTabs.TabPages.RemoveAt(TAB_MISSION)
+            ctlTabs.TabPages.RemoveAt(TAB_SETUP)
         End If
 
     End Sub

@@ -91,11 +91,11 @@ Public Class fC308B22
 
     Protected Sub _dws_EnableCtls(ByVal flag As Boolean) Handles _dws.EnableCtls
         Try
-            ctlTabs.TabPages(0).Enabled = flag
-            ctlTabs.TabPages(1).Enabled = flag
-            ctlTabs.TabPages(2).Enabled = flag
-            ctlTabs.TabPages(3).Enabled = flag
-            ctlTabs.TabPages(4).Enabled = flag
+            ctlTabs.TabPages(TAB_SETUP).Enabled = flag
+            ctlTabs.TabPages(TAB_MISSION).Enabled = flag
+            ctlTabs.TabPages(TAB_LOGDATA).Enabled = flag
+            ctlTabs.TabPages(TAB_CHART).Enabled = flag
+            ctlTabs.TabPages(TAB_MANUFACTURER).Enabled = flag
         Catch ex As Exception
         End Try
     End Sub

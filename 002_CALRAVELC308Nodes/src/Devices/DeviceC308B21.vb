@@ -503,7 +503,7 @@ Namespace Devices
         Public Overrides Sub Init(ByVal TheParent As CALRAVEL.Nodes.Devices.Devices, ByVal TheVarAddress As CALRAVEL.Vars.VarAddress)
             Me._deviceType = CALRAVEL.Nodes.Devices.DEVICE_TYPE.DT_C308
             Me._deviceModel = DEVICE_MODEL_C308.DM_C308_B21.ToString()
-            Me._enumDeviceModel = 1
+            Me._enumDeviceModel = DEVICE_MODEL_C308.DM_C308_B21
             Me._deviceOrigin = DEVICE_ORIGIN_C308.DO_FIELD.ToString()
 
             Dim netCfg As CALRAVEL.Nodes.Drivers.NetConfig = TheVarAddress.NetConfig

@@ -150,8 +150,8 @@ Namespace Devices
                   Case VARS_C308.VAR_SERIAL_NUMBER, VARS_C308.VAR_MODEL
                      Dim SerialN As String = ""
                      ReadSerialNumber(cmd, SerialN)
-                     SetVarValueByNetRequestEx(0, SerialN)
-                     SetVarValueByNetRequestEx(1, Drivers.C308.ButtonModelFromAddressStr(SerialN))
+                     SetVarValueByNetRequestEx(VARS_C308.VAR_SERIAL_NUMBER, SerialN)
+                     SetVarValueByNetRequestEx(VARS_C308.VAR_MODEL, Drivers.C308.ButtonModelFromAddressStr(SerialN))
 
                   Case VARS_C308.VAR_BATTERY
 
@@ -185,7 +185,7 @@ Namespace Devices
                      ReadTempLog(cmd, mStatus, mDataLog)
                      SetVarValueByNetRequestEx(VARS_C308.VAR_SETUP_PARAMS, mStatus)
                      SetVarValueByNetRequestEx(VARS_C308.VAR_MISSION_INPROGRESS, mStatus.Mission.InProgress)
-                     SetVarValueByNetRequestEx(4, 0)
+                     SetVarValueByNetRequestEx(VARS_C308.VAR_TEMPLOG, 0)
 
 
                   Case Else
@@ -513,7 +513,7 @@ Namespace Devices
             TheVarAddress.ID = VARS_C308.VAR_SETUP_PARAMS.ToString : TheVarAddress.EnumID = VARS_C308.VAR_SETUP_PARAMS
             Dim vSetup As Vars.Var = _vars.Add(Me, TheVarAddress)
             vSetup.ProtocolConfig.GetValuesFrom(PC_shortOp)
-            CType(vSetup, Vars.Internal.iVarToDriver).SetVarValueBehaviour(12)
+            CType(vSetup, Vars.Internal.iVarToDriver).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VVB_OBJECT Or VAR_VALUE_BEHAVIOUR.VVB_READ)
 
             TheVarAddress.ID = VARS_C308.VAR_START.ToString : TheVarAddress.EnumID = VARS_C308.VAR_START
             Dim vStart As Vars.Var = _vars.Add(Me, TheVarAddress)
@@ -531,7 +531,7 @@ Namespace Devices
             TheVarAddress.ID = VARS_C308.VAR_DISABLE_CLOCK.ToString : TheVarAddress.EnumID = VARS_C308.VAR_DISABLE_CLOCK
             Dim vDisableClock As Vars.Var = _vars.Add(Me, TheVarAddress)
             vDisableClock.ProtocolConfig.GetValuesFrom(PC_shortOp)
-            CType(vDisableClock, Vars.Internal.iVarToDriver).SetVarValueBehaviour(24)
+            CType(vDisableClock, Vars.Internal.iVarToDriver).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VVB_READ Or VAR_VALUE_BEHAVIOUR.VVB_WRITE)
 
 
             TheVarAddress.ID = VARS_C308.VAR_DEVICE_CONNECTED.ToString : TheVarAddress.EnumID = VARS_C308.VAR_DEVICE_CONNECTED
@@ -591,7 +591,7 @@ Namespace Devices
       Public Overrides Sub Init(ByVal TheParent As CALRAVEL.Nodes.Devices.Devices, ByVal TheVarAddress As Vars.VarAddress)
          _deviceType = DEVICE_TYPE.DT_C308
          _deviceModel = DEVICE_MODEL_C308.DM_C308_B22.ToString
-         _enumDeviceModel = 2
+         _enumDeviceModel = DEVICE_MODEL_C308.DM_C308_B22
          _deviceOrigin = DEVICE_ORIGIN_C308.DO_FIELD.ToString
 
          TheVarAddress.NetConfig = TheVarAddress.NetConfig
