@@ -209,7 +209,7 @@ namespace CALRAVEL.NetScanLibrary
 				success = true;
 
 				//effettuo la scansione
-				DEVTYPE_ENUM deviceType = (DEVTYPE_ENUM)(this.deviceType);
+				DEVTYPE_ENUM deviceType = this.deviceType;
 
 				TaskAsyncResult ar = null;
 
@@ -288,7 +288,7 @@ namespace CALRAVEL.NetScanLibrary
 
 								TaskAsyncResult.WaitForComplete(ar);
 
-								if (ar == null || (bool)ar.Success == false)
+								if (ar == null || ar.Success == false)
 								{
 									// On no answer, waits before moving to the next address so the
 									// line or socket can settle.
@@ -388,7 +388,7 @@ namespace CALRAVEL.NetScanLibrary
 								ar = var.Read(readArgs);
 								TaskAsyncResult.WaitForComplete(ar);
 
-								if (ar == null || (bool)ar.Success == false)
+								if (ar == null || ar.Success == false)
 								{
 									System.Threading.Thread.Sleep(ss.WaitBetweenDifferentBaudRateMsecs);
 									continue;
@@ -555,7 +555,7 @@ namespace CALRAVEL.NetScanLibrary
 
 									TaskAsyncResult.WaitForComplete(ar);
 
-									if (ar == null || (bool)ar.Success == false)
+									if (ar == null || ar.Success == false)
 									{
 										System.Threading.Thread.Sleep(ss.WaitBetweenDifferentBaudRateMsecs);
 										continue;
@@ -671,7 +671,7 @@ namespace CALRAVEL.NetScanLibrary
 								
 								TaskAsyncResult.WaitForComplete(ar);
 
-								if (ar == null || (bool)ar.Success == false)
+								if (ar == null || ar.Success == false)
 								{
 									System.Threading.Thread.Sleep(ss.WaitBetweenDifferentBaudRateMsecs);
 									// Unlike the loops, a failed C308 read leaves the switch case,
@@ -773,7 +773,7 @@ namespace CALRAVEL.NetScanLibrary
 
 							TaskAsyncResult.WaitForComplete(ar);
 
-							if (ar == null || (bool)ar.Success == false)
+							if (ar == null || ar.Success == false)
 							{
 								System.Threading.Thread.Sleep(ss.WaitBetweenDifferentBaudRateMsecs);
 								continue;
@@ -910,7 +910,7 @@ namespace CALRAVEL.NetScanLibrary
 
 						TaskAsyncResult.WaitForComplete(ar);
 
-						if (ar == null || (bool)ar.Success == false)
+						if (ar == null || ar.Success == false)
 						{
 							System.Threading.Thread.Sleep(ss.WaitBetweenDifferentBaudRateMsecs);
 							
@@ -1064,7 +1064,7 @@ namespace CALRAVEL.NetScanLibrary
 
 								TaskAsyncResult.WaitForComplete(ar);
 
-								if (ar == null || (bool)ar.Success == false)
+								if (ar == null || ar.Success == false)
 								{
 									System.Threading.Thread.Sleep(ss.WaitBetweenDifferentBaudRateMsecs);
 									continue;
@@ -1178,7 +1178,7 @@ namespace CALRAVEL.NetScanLibrary
 
 			// A failed sensor-type read reports nothing for this address; the caller still leaves
 			// the baud loop because of its unconditional break.
-			if (ar2 == null || (bool)ar2.Success == false)
+			if (ar2 == null || ar2.Success == false)
 			{
 				System.Threading.Thread.Sleep(ss.WaitBetweenDifferentBaudRateMsecs);
 				return;
@@ -1264,7 +1264,7 @@ namespace CALRAVEL.NetScanLibrary
 			TaskAsyncResult.WaitForComplete(ar2);
 
 
-			if (ar2 == null || (bool)ar2.Success == false)
+			if (ar2 == null || ar2.Success == false)
 			{
 				System.Threading.Thread.Sleep(ss.WaitBetweenDifferentBaudRateMsecs);
 				return;

@@ -216,7 +216,7 @@ Namespace Devices
             Get
                 Dim fDev As CALRAVEL.Nodes.Devices.iDeviceWindow
                 fDev = LoadWindow("CALRAVEL.C308.UI.WrapperLib.dll", "fC308B21")
-                fDev.Init("", CType(Me, CALRAVEL.Nodes.Devices.IDeviceService), CType(Me, CALRAVEL.Nodes.Devices.IDeviceCallBack))
+                fDev.Init("", Me, Me)
                 Return fDev
             End Get
         End Property

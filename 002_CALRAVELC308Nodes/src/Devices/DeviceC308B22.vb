@@ -196,7 +196,7 @@ Namespace Devices
                Select Case CType(cmd.Var.Address.EnumID, VARS_C308)
                   Case VARS_C308.VAR_START
                      If Not cmd.Var.Address.NetConfig.Simulating Then
-                        Dim arg As ArrayList = CType(CType(cmd, TaskCommand).Args(0), ArrayList)
+                        Dim arg As ArrayList = CType(cmd.Args(0), ArrayList)
                         Dim bStart As Boolean = CBool(arg(0))
                         mStatus = TryCast(arg(1), Status22New)
 
@@ -238,31 +238,31 @@ Namespace Devices
       Protected Sub ReadStatus(ByVal cmd As CALRAVEL.Tasks.TaskCommand, ByRef status As Status22New)
 
          SimpleReadRequest(VARS_C308.VAR_SETUP_PARAMS, cmd)
-         status = CType(CType(cmd, TaskCommand).RtnArgs(0), Status22New)
+         status = CType(cmd.RtnArgs(0), Status22New)
 
       End Sub
 
       Protected Sub StartMissionDev(ByVal cmd As CALRAVEL.Tasks.TaskCommand, ByVal status As Status22New)
 
 
-         With CType(cmd, TaskCommand)
+         With cmd
             .Args.Clear()
             .Args.Add(VARS_C308.VAR_START)
             .Args.Add(True)
             .Args.Add(status)
-            cmd.DriverRequest(New TaskCommandEventArgs(CType(cmd, TaskCommand)))
+            cmd.DriverRequest(New TaskCommandEventArgs(cmd))
          End With
       End Sub
 
       Protected Sub StopMissionDev(ByVal cmd As CALRAVEL.Tasks.TaskCommand, ByVal status As Status22New)
 
 
-         With CType(cmd, TaskCommand)
+         With cmd
             .Args.Clear()
             .Args.Add(VARS_C308.VAR_START)
             .Args.Add(False)
             .Args.Add(status)
-            cmd.DriverRequest(New TaskCommandEventArgs(CType(cmd, TaskCommand)))
+            cmd.DriverRequest(New TaskCommandEventArgs(cmd))
          End With
       End Sub
 
@@ -270,11 +270,11 @@ Namespace Devices
       Protected Sub ReadTempLog(ByVal cmd As CALRAVEL.Tasks.TaskCommand, ByRef status As Status22New, ByRef tempLog As List(Of Single))
 
 
-         With CType(cmd, TaskCommand)
+         With cmd
             .Args.Clear()
             .Args.Add(VARS_C308.VAR_TEMPLOG)
             .Args.Add(status)
-            cmd.DriverRequest(New TaskCommandEventArgs(CType(cmd, TaskCommand)))
+            cmd.DriverRequest(New TaskCommandEventArgs(cmd))
 
             status = CType(.RtnArgs(0), Status22New)
             tempLog = CType(.RtnArgs(1), List(Of Single))
@@ -297,20 +297,20 @@ Namespace Devices
 
       Protected Sub DisableClock(ByVal cmd As CALRAVEL.Tasks.TaskCommand, ByVal status As Status22New)
 
-         With CType(cmd, TaskCommand)
+         With cmd
             .Args.Clear()
             .Args.Add(VARS_C308.VAR_DISABLE_CLOCK)
             .Args.Add(status)
-            cmd.DriverRequest(New TaskCommandEventArgs(CType(cmd, TaskCommand)))
+            cmd.DriverRequest(New TaskCommandEventArgs(cmd))
          End With
       End Sub
 
       Protected Sub ClearMission(ByVal cmd As CALRAVEL.Tasks.TaskCommand)
 
-         With CType(cmd, TaskCommand)
+         With cmd
             .Args.Clear()
             .Args.Add(VARS_C308.VAR_CLEAR_MISSION)
-            cmd.DriverRequest(New TaskCommandEventArgs(CType(cmd, TaskCommand)))
+            cmd.DriverRequest(New TaskCommandEventArgs(cmd))
          End With
       End Sub
 

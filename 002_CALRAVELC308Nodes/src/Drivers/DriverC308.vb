@@ -135,7 +135,7 @@ Namespace Drivers
             ' fields are not reset), except the serial read: the simulated button is the one saved
             ' in the .308 file named by SimulatingSettings, and answers with its serial number.
             If _config.Simulating Then
-                If args.Command.Args(0) = Devices.VARS_C308.VAR_SERIAL_NUMBER Then args.Command.RtnArgs.Add(CObj(ZabutLegacy.Adranon.BinSerializeEx.BytesToObject(IO.File.ReadAllBytes(_config.SimulatingSettings))).SerialNumber)
+                If args.Command.Args(0) = Devices.VARS_C308.VAR_SERIAL_NUMBER Then args.Command.RtnArgs.Add(ZabutLegacy.Adranon.BinSerializeEx.BytesToObject(IO.File.ReadAllBytes(_config.SimulatingSettings)).SerialNumber)
                 Return
             End If
 

@@ -73,7 +73,7 @@ namespace NetScan
             _unloading = true;
             if (_embeddedTask != null)
             {
-                while (!_embeddedTask.Cancel().ToString().ToUpper().Equals("TRUE")) ;
+                while (!_embeddedTask.Cancel()) ;
             }
 
             // Settings are saved only after the running task has been cancelled above.
