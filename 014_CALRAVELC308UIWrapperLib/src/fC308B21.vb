@@ -61,8 +61,7 @@ Partial Public Class fC308B21
                     ' rather than from the device.
                     s21 = TryCast(CType(Me._service.GetLogVar(Me._address, "FileStatus"), Byte()).BytesToObject(), Status21New)
                     UpdateSetupUI()
-                    Dim l As Object = CType(Me._service.GetLogVar(_address, "TempLog"), Byte()).BytesToObject()
-                    mLogData = l
+                    mLogData = CType(Me._service.GetLogVar(_address, "TempLog"), Byte()).BytesToObject()
                     RefreshGrid()
                     RefreshChart()
                     tbDescription.Text = Me._service.GetLogVar(_address, "Description").ToString()
@@ -309,8 +308,7 @@ Partial Public Class fC308B21
             ' The payload is the start/stop flag followed by the status object. On stop, s21 is
             ' sent as last read, without the spinner values.
             Dim st = New ArrayList From {execStart, s21}
-            Dim sti As Object = st.ObjectToBytes()
-            ret = Me._service.ExecuteVarWrite(Me._address, "VAR_START", sti)
+            ret = Me._service.ExecuteVarWrite(Me._address, "VAR_START", st.ObjectToBytes())
             TaskAsyncResult.WaitForComplete(ret)
 
             If Not ret.Success Then
@@ -342,8 +340,7 @@ Partial Public Class fC308B21
                 If Not ret.Success Then
                     Throw ret.Error
                 End If
-                Dim l As Object = CType(Me._service.GetLogVar(_address, "TempLog"), Byte()).BytesToObject()
-                mLogData = l
+                mLogData = CType(Me._service.GetLogVar(_address, "TempLog"), Byte()).BytesToObject()
             End If
 
             RefreshGrid()
@@ -365,10 +362,9 @@ Partial Public Class fC308B21
             If Not ret.Success Then
                 Throw ret.Error
             End If
-            Dim l As Object = CType(Me._service.GetLogVar(_address, "TempLog"), Byte()).BytesToObject()
             ' Grid and chart timestamps here come from s21 as it stood before the status is
             ' reloaded below.
-            mLogData = l
+            mLogData = CType(Me._service.GetLogVar(_address, "TempLog"), Byte()).BytesToObject()
             RefreshGrid()
             RefreshChart()
 
@@ -565,8 +561,7 @@ Partial Public Class fC308B21
             SetUpdating(True)
             Dim ret As TaskAsyncResult
             Dim ldati As New ArrayList From {s21}
-            Dim ans As Object = ldati.ObjectToBytes()
-            ret = Me._service.ExecuteVarWrite(Me._address, "VAR_DISABLE_CLOCK", ans)
+            ret = Me._service.ExecuteVarWrite(Me._address, "VAR_DISABLE_CLOCK", ldati.ObjectToBytes())
             TaskAsyncResult.WaitForComplete(ret)
             If Not ret.Success Then
                 Throw ret.Error

@@ -46,8 +46,7 @@ Public Class fC308B22
                     s22 = TryCast(BinSerializeEx.BytesToObject(CType(_service.GetLogVar(_address, "FileStatus"), Byte())), CALRAVEL.C308.Nodes.Drivers.Status22New)
                     UpdateSetupUI()
 
-                    Dim obj = BinSerializeEx.BytesToObject(CType(_service.GetLogVar(_address, "TempLog"), Byte()))
-                    mLogData = CType(obj, List(Of Single))
+                    mLogData = CType(BinSerializeEx.BytesToObject(CType(_service.GetLogVar(_address, "TempLog"), Byte())), List(Of Single))
                     RefreshGrid()
                     RefreshChart()
 
@@ -283,8 +282,7 @@ Public Class fC308B22
             End If
 
             Dim t As Calcara.TaskAsyncResult
-            Dim obj As Object = BinSerializeEx.ObjectToBytes(New ArrayList() From {vEnable, s22})
-            t = _service.ExecuteVarWrite(_address, "VAR_START", obj)
+            t = _service.ExecuteVarWrite(_address, "VAR_START", BinSerializeEx.ObjectToBytes(New ArrayList() From {vEnable, s22}))
             Calcara.TaskAsyncResult.WaitForComplete(t)
             If t.Success = False Then Throw t.Error
 
@@ -304,8 +302,7 @@ Public Class fC308B22
                 Calcara.TaskAsyncResult.WaitForComplete(t)
                 If t.Success = False Then Throw t.Error
 
-                Dim obj2 = BinSerializeEx.BytesToObject(_service.GetLogVar(_address, "TempLog"))
-                mLogData = CType(obj2, List(Of Single))
+                mLogData = CType(BinSerializeEx.BytesToObject(_service.GetLogVar(_address, "TempLog")), List(Of Single))
                 RefreshGrid()
                 RefreshChart()
             End If
@@ -323,8 +320,7 @@ Public Class fC308B22
             Calcara.TaskAsyncResult.WaitForComplete(t)
             If t.Success = False Then Throw t.Error
 
-            Dim obj = BinSerializeEx.BytesToObject(_service.GetLogVar(_address, "TempLog"))
-            mLogData = CType(obj, List(Of Single))
+            mLogData = CType(BinSerializeEx.BytesToObject(_service.GetLogVar(_address, "TempLog")), List(Of Single))
             RefreshGrid()
             RefreshChart()
             Dim vVar As CALRAVEL.Nodes.Devices.MonitoredVar = _dws.Vars("VAR_SETUP_PARAMS")
@@ -487,8 +483,7 @@ Public Class fC308B22
             bDisableClock.Enabled = False
             SetUpdating(True)
             Dim t As Calcara.TaskAsyncResult
-            Dim obj As Object = BinSerializeEx.ObjectToBytes(New ArrayList() From {s22})
-            t = _service.ExecuteVarWrite(_address, "VAR_DISABLE_CLOCK", obj)
+            t = _service.ExecuteVarWrite(_address, "VAR_DISABLE_CLOCK", BinSerializeEx.ObjectToBytes(New ArrayList() From {s22}))
             Calcara.TaskAsyncResult.WaitForComplete(t)
             If t.Success = False Then Throw t.Error
         Catch ex As Exception

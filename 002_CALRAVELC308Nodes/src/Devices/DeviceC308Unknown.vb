@@ -150,18 +150,15 @@ Namespace Devices
             Dim ProtocolShort As ProtocolConfig = Me.Parent.Parent.Driver.DefaultShortOperation
             Dim ProtocolLong As ProtocolConfig = Me.Parent.Parent.Driver.DefaultLongOperation
             Dim AddedVar As Var
-            Dim theEnum As VARS_C308
             If Not TheVarAddress.NetConfig.Simulating Then
                 ourVarConfig.DataloggerSupported = False
                 TheVarAddress.VarConfig = ourVarConfig
-                theEnum = VARS_C308.VAR_SERIAL_NUMBER
-                TheVarAddress.ID = theEnum.ToString
+                TheVarAddress.ID = VARS_C308.VAR_SERIAL_NUMBER.ToString
                 TheVarAddress.EnumID = VARS_C308.VAR_SERIAL_NUMBER
                 AddedVar = Me._vars.Add(Me, TheVarAddress)
                 AddedVar.ProtocolConfig.GetValuesFrom(ProtocolShort)
 
-                theEnum = VARS_C308.VAR_MODEL
-                TheVarAddress.ID = theEnum.ToString
+                TheVarAddress.ID = VARS_C308.VAR_MODEL.ToString
                 TheVarAddress.EnumID = VARS_C308.VAR_MODEL
                 AddedVar = Me._vars.Add(Me, TheVarAddress)
                 AddedVar.ProtocolConfig.GetValuesFrom(ProtocolShort)
@@ -169,15 +166,13 @@ Namespace Devices
                 ourVarConfig.DataloggerSupported = False
                 TheVarAddress.VarConfig = ourVarConfig
 
-                theEnum = VARS_C308.VAR_SERIAL_NUMBER
-                TheVarAddress.ID = theEnum.ToString
+                TheVarAddress.ID = VARS_C308.VAR_SERIAL_NUMBER.ToString
                 TheVarAddress.EnumID = VARS_C308.VAR_SERIAL_NUMBER
                 Dim SimVar As New SimVarAnalog(Me, TheVarAddress)
                 SimVar.ProtocolConfig.GetValuesFrom(ProtocolShort)
                 Me._vars.Add(SimVar)
 
-                theEnum = VARS_C308.VAR_MODEL
-                TheVarAddress.ID = theEnum.ToString
+                TheVarAddress.ID = VARS_C308.VAR_MODEL.ToString
                 TheVarAddress.EnumID = VARS_C308.VAR_MODEL
 
                 SimVar = New SimVarAnalog(Me, TheVarAddress)

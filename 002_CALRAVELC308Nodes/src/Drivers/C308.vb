@@ -121,8 +121,7 @@ Namespace Drivers
         ''' earlier dates give negative values.
         ''' </summary>
         Public Shared Function ToUnixTime(STime As Date) As Double
-            Dim uTime As Double = (STime - New DateTime(1970, 1, 1, 0, 0, 0)).TotalSeconds
-            Return uTime
+            Return (STime - New DateTime(1970, 1, 1, 0, 0, 0)).TotalSeconds
         End Function
         ''' <summary>
         ''' 86400 gives 1970-01-02 with Kind Unspecified.
