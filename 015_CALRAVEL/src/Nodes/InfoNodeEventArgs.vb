@@ -1,5 +1,5 @@
 Namespace Nodes
-    Public Class InfoNodeEventArgs
+    Partial Public Class InfoNodeEventArgs
         Inherits EventArgs
 
         Public Msg As String

@@ -3,7 +3,7 @@ Imports ZabutLegacy.Batia.EnumDesc
 Imports ZabutLegacy.Batia.TagDesc
 Imports ZabutLegacy.Batia.TraceTag
 Namespace Nodes
-Public Class InfoNodeEventArgs
+Partial Public Class InfoNodeEventArgs
     Inherits EventArgs
     ''' <summary>
     ''' msg is a composite format that args fill; for example, "Node {0}" with "A" gives "Node A". A
