@@ -524,44 +524,43 @@ Public Class DeviceSM1WC2022I2O
         Dim var2add As VARS_SM1W
 
         ' The same VarAddress instance is changed and added again for each variable. The
-        ' dispatchers cast EnumID back to VARS_SM1W, so each number set here must equal the enum
-        ' value of var2add on the same line.
+        ' dispatchers cast EnumID back to VARS_SM1W.
         If TheVarAddress.NetConfig.Simulating = False Then
             theVarConfig.DataloggerSupported = False
             TheVarAddress.VarConfig = theVarConfig
 
-            var2add = VARS_SM1W.VAR_SERIAL_NUMBER : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = 1
+            var2add = VARS_SM1W.VAR_SERIAL_NUMBER : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = var2add
             Dim serialVar As Var = _vars.Add(Me, TheVarAddress)
             serialVar.ProtocolConfig.GetValuesFrom(prtcsc)
             DirectCast(serialVar, CALRAVEL.Vars.Internal.iVarToDriver).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VB_POLLED)
-            var2add = VARS_SM1W.VAR_FIRMWARE_VERSION : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = 2
+            var2add = VARS_SM1W.VAR_FIRMWARE_VERSION : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = var2add
             _vars.Add(Me, TheVarAddress).ProtocolConfig.GetValuesFrom(prtcsc)
-            var2add = VARS_SM1W.VAR_INPUTBYTE : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = 4
+            var2add = VARS_SM1W.VAR_INPUTBYTE : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = var2add
             _vars.Add(Me, TheVarAddress).ProtocolConfig.GetValuesFrom(prtcsc)
-            var2add = VARS_SM1W.VAR_INPUTBIT_1 : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = 5
+            var2add = VARS_SM1W.VAR_INPUTBIT_1 : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = var2add
             _vars.Add(Me, TheVarAddress).ProtocolConfig.GetValuesFrom(prtcsc)
-            var2add = VARS_SM1W.VAR_INPUTBIT_2 : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = 6
+            var2add = VARS_SM1W.VAR_INPUTBIT_2 : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = var2add
             _vars.Add(Me, TheVarAddress).ProtocolConfig.GetValuesFrom(prtcsc)
 
             ' Relays, output parameters and address are marked polled, as the serial number above;
             ' firmware and inputs keep the default behaviour.
-            var2add = VARS_SM1W.VAR_RELE_1 : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = 23
+            var2add = VARS_SM1W.VAR_RELE_1 : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = var2add
             Dim rele1Var As Var = _vars.Add(Me, TheVarAddress)
             rele1Var.ProtocolConfig.GetValuesFrom(prtcsc)
             DirectCast(rele1Var, CALRAVEL.Vars.Internal.iVarToDriver).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VB_POLLED)
 
 
-            var2add = VARS_SM1W.VAR_RELE_2 : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = 24
+            var2add = VARS_SM1W.VAR_RELE_2 : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = var2add
             Dim rele2Var As Var = _vars.Add(Me, TheVarAddress)
             rele2Var.ProtocolConfig.GetValuesFrom(prtcsc)
             DirectCast(rele2Var, CALRAVEL.Vars.Internal.iVarToDriver).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VB_POLLED)
 
-            var2add = VARS_SM1W.VAR_OUT_PARAMS : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = 48
+            var2add = VARS_SM1W.VAR_OUT_PARAMS : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = var2add
             Dim outParamsVar As Var = _vars.Add(Me, TheVarAddress)
             outParamsVar.ProtocolConfig.GetValuesFrom(prtcsc)
             DirectCast(outParamsVar, CALRAVEL.Vars.Internal.iVarToDriver).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VB_POLLED)
 
-            var2add = VARS_SM1W.VAR_ADDRESS : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = 59
+            var2add = VARS_SM1W.VAR_ADDRESS : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = var2add
             Dim addressVar As Var = _vars.Add(Me, TheVarAddress)
             addressVar.ProtocolConfig.GetValuesFrom(prtcsc)
             DirectCast(addressVar, CALRAVEL.Vars.Internal.iVarToDriver).SetVarValueBehaviour(VAR_VALUE_BEHAVIOUR.VB_POLLED)
@@ -574,22 +573,22 @@ Public Class DeviceSM1WC2022I2O
             theVarConfig.DataloggerSupported = False
             TheVarAddress.VarConfig = theVarConfig
 
-            var2add = VARS_SM1W.VAR_SERIAL_NUMBER : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = 1
+            var2add = VARS_SM1W.VAR_SERIAL_NUMBER : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = var2add
             Dim var As New SimVarAnalog(Me, TheVarAddress)
             var.ProtocolConfig.GetValuesFrom(prtcsc)
             _vars.Add(var)
 
-            var2add = VARS_SM1W.VAR_INPUTBYTE : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = 4
+            var2add = VARS_SM1W.VAR_INPUTBYTE : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = var2add
             Dim digVar As New SimVarDigital(Me, TheVarAddress)
             digVar.ProtocolConfig.GetValuesFrom(prtcsc)
             _vars.Add(digVar)
 
-            var2add = VARS_SM1W.VAR_INPUTBIT_1 : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = 5
+            var2add = VARS_SM1W.VAR_INPUTBIT_1 : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = var2add
             digVar = New SimVarDigital(Me, TheVarAddress)
             digVar.ProtocolConfig.GetValuesFrom(prtcsc)
             _vars.Add(digVar)
 
-            var2add = VARS_SM1W.VAR_INPUTBIT_2 : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = 6
+            var2add = VARS_SM1W.VAR_INPUTBIT_2 : TheVarAddress.ID = var2add.ToString : TheVarAddress.EnumID = var2add
             digVar = New SimVarDigital(Me, TheVarAddress)
             digVar.ProtocolConfig.GetValuesFrom(prtcsc)
             _vars.Add(digVar)

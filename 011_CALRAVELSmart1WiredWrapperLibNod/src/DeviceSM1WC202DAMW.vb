@@ -36,7 +36,7 @@ Public Class DeviceSM1WC202DAMW
         'setup parameters
         _deviceType = DEVICE_TYPE.FIELD_DEVICE
         _deviceModel = DEVICE_MODEL_SM1W.DM_C202DAMW.ToString
-        _enumDeviceModel = 12
+        _enumDeviceModel = DEVICE_MODEL_SM1W.DM_C202DAMW
         _deviceOrigin = DEVICE_ORIGIN_SM1W.DO_FIELD.ToString
 
         'di DEFAULT settings per collegamento a driver

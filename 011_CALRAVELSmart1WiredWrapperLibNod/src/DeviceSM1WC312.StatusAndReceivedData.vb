@@ -397,7 +397,7 @@ Partial Public Class DeviceSM1WC312
                 End If
 
 
-            ElseIf Command(0) = 19 And Command(1) = 0 Then
+            ElseIf Command(0) = CByte(C312xFunctions.fDatiDebug) And Command(1) = 0 Then
                 ' The version flags set here and in the 24 branch change how DecodeStatus and
                 ' DecodeStatus_2 read status frames. This method only ever sets them to True.
                 If _isVersion2_03 = False Then
@@ -504,7 +504,7 @@ Partial Public Class DeviceSM1WC312
                     SaveDataSaved()
                 End If
 
-            ElseIf Command(0) = 2 And Command(1) = 10 Then
+            ElseIf Command(0) = CByte(C312xFunctions.fSetTriggers) And Command(1) = 10 Then
                 ' A node already waiting moves on to triggers. Otherwise the frame is refused
                 ' while any node under the same parent, this one included, is in an active
                 ' download state. The trigger values are stored and saved even when the frame is

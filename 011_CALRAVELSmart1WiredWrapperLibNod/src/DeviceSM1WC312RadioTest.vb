@@ -13,7 +13,7 @@ Public Class DeviceSM1WC312RadioTest
     Protected Overrides Sub DefineDevice()
         _deviceType = DEVICE_TYPE.DT_DATALOGGER
         _deviceModel = DEVICE_MODEL_SM1W.DM_C312_RADIO_TEST.ToString()
-        _enumDeviceModel = 34
+        _enumDeviceModel = DEVICE_MODEL_SM1W.DM_C312_RADIO_TEST
         _deviceOrigin = DEVICE_ORIGIN_SM1W.DO_FIELD.ToString()
     End Sub
 

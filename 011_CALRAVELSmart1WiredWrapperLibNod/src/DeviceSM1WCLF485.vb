@@ -584,7 +584,7 @@ Public Class DeviceSM1WCLF485
     Public Overrides Sub Init(ByVal TheParent As CALRAVEL.Nodes.Devices.Devices, ByVal TheVarAddress As CALRAVEL.Vars.VarAddress)
         MyBase._deviceType = CALRAVEL.Nodes.Devices.DEVICE_TYPE.DT_CPM
         MyBase._deviceModel = DEVICE_MODEL_SM1W.DM_CLF485.ToString()
-        MyBase._enumDeviceModel = 24
+        MyBase._enumDeviceModel = DEVICE_MODEL_SM1W.DM_CLF485
         MyBase._deviceOrigin = DEVICE_ORIGIN_SM1W.DO_FIELD.ToString()
         Dim Config As NetConfig
         Config = TheVarAddress.NetConfig

@@ -358,7 +358,7 @@ Public MustInherit Class Node
         Else
           ' Offline: a live link is torn down; with no link, queued tasks are failed instead of
           ' waiting.
-          If _CnnStatus <> 0 Then
+          If _CnnStatus <> CNN_STAT.CNN_STAT_NONE Then
             Disconnect()
           ElseIf _taskQueue.Count > 0 Then
             TasksAbort(New CALRAVELException(CALRAVEL_ERR.ERR_DEVICE_DISCONNECTED), String.Empty)

@@ -111,7 +111,7 @@ Namespace Global.CALRAVEL.Smart1.Wired.WrapperLib.Nodes.Drivers
                 _writeTimeout = cfgTimeout.WriteTimeoutMsecs
             End If
             If ExtDriver Is Nothing Then
-                If _config.Port.Type = 3 Then
+                If _config.Port.Type = PORT_TYPE.I_NETSCAN1 Then
                     If MyTcp Is Nothing Then
                         MyTcp = New TCP
                         Dim numero, TempoTot As Integer
