@@ -704,7 +704,7 @@ Public Class DeviceSM1WC306
             ' The window is loaded by assembly and type name and initialised with this device
             ' as both service and callback.
             Dim mywin As iDeviceWindow = LoadWindow("CALRAVEL.Smart1.Wired.UI.WrapperLib.dll", "fSM1WC306")
-            CType(mywin, iDeviceWindow).Init("", CType(Me, IDeviceService), CType(Me, IDeviceCallBack))
+            mywin.Init("", Me, Me)
             Return mywin
         End Get
     End Property

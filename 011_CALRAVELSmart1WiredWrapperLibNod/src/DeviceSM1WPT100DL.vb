@@ -491,7 +491,7 @@ Public Class DeviceSM1WPT100DL
         Get
             ' The window is loaded and initialised again on every read of this property.
             Dim ret = LoadWindow("CALRAVEL.Smart1.Wired.UI.WrapperLib.dll", "fSM1WPT100DL")
-            ret.Init("", CType(Me, IDeviceService), CType(Me, IDeviceCallBack))
+            ret.Init("", Me, Me)
             Return ret
         End Get
     End Property

@@ -879,7 +879,7 @@ Public Class DeviceSM1WURT232
   Public Overrides Sub Init(ByVal TheParent As CALRAVEL.Nodes.Devices.Devices, ByVal TheVarAddress As Vars.VarAddress)
     Me._deviceType = CALRAVEL.Nodes.Devices.DEVICE_TYPE.DT_INDIRECT
     Me._deviceModel = DEVICE_MODEL_SM1W.DM_URT_232.ToString
-    Me._enumDeviceModel = CType(DEVICE_MODEL_SM1W.DM_URT_232, Integer)
+    Me._enumDeviceModel = DEVICE_MODEL_SM1W.DM_URT_232
     Me._deviceOrigin = DEVICE_ORIGIN_SM1W.DO_FIELD.ToString
     Dim addressNetConfig As CALRAVEL.Nodes.Drivers.NetConfig = TheVarAddress.NetConfig
     With addressNetConfig

@@ -523,7 +523,7 @@ Namespace Nodes
         ''' </summary>
         Sub LogWithSizeControlTimeCR(ByVal text As String)
             If _Log Then
-                CALRAVEL.Globals.GlobalFunctions.LogWithSizeControlTimeCR(CType(GlobalFunctions.GetAssemblyDirectory() & "\CALRAVEL.txt", String), text)
+                CALRAVEL.Globals.GlobalFunctions.LogWithSizeControlTimeCR(GlobalFunctions.GetAssemblyDirectory() & "\CALRAVEL.txt", text)
             End If
         End Sub
 #End Region ' IDisposable Support

@@ -615,7 +615,7 @@ Public MustInherit Class Device
                 Dim v As Var = vg.Vars(i)
                 ' Members get a clone, not their own task, and it is retargeted to the anchor's
                 ' device address before linking. Their own DevTask is left unchanged.
-                Dim tg = CType(v.DevTask, Tasks.Task).Clone
+                Dim tg = v.DevTask.Clone
                 tg.DeviceAddress = vp.DevTask.DeviceAddress
                 vp.DevTask.LinkTask(tg, v)
             Next

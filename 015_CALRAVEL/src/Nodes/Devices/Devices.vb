@@ -159,7 +159,7 @@ Namespace Nodes.Devices
         Public Function GetEnumerator() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
             _oLock.EnterReadLock()
             Try
-                Return CType(Me._devices.GetEnumerator, System.Collections.IEnumerator)
+                Return Me._devices.GetEnumerator
 
             Finally
                 _oLock.ExitReadLock()
