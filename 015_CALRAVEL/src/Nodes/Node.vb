@@ -215,7 +215,6 @@ Public MustInherit Class Node
       ' Only the flag write is locked. The simulator and NodeOnline run outside the lock.
       _oLock.EnterWriteLock()
       Try
-        Dim old As Boolean = _online
         _online = value
       Finally
         _oLock.ExitWriteLock()
@@ -390,7 +389,6 @@ Public MustInherit Class Node
             Exit Sub
           End If
           _currentTastExecution = _taskQueue.Item(0)
-          Dim tt As Tasks.Task = _currentTastExecution.Task
           _driverBusy = True
           _currentTastExecution.Task.RunSync()
           RequestComm(True)

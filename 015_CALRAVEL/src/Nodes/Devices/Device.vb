@@ -542,13 +542,12 @@ Public MustInherit Class Device
         ' The file is looked up in the directory portion of GetAssemblyDirectory, not inside that
         ' path.
         Dim f As String = IO.Path.GetDirectoryName(GetAssemblyDirectory) & "\" & iFileName
-        Dim c As String = iFormName
         Dim a As System.Reflection.Assembly = AssemblyEx.LoadAssembly(f)
         Dim l As List(Of Type) = AssemblyEx.FindObjectImplementingInterface(a, "iDeviceWindow")
         If l.Count < 1 Then Throw New Exception("Window not found")
         For Each item As Type In l
             ' The match is on the short type name. The first type with that name wins.
-            If item.Name = c Then t = item : Exit For
+            If item.Name = iFormName Then t = item : Exit For
         Next
         If t Is Nothing Then Throw New Exception("Window not found")
         ' The ignoreCase argument is True here. Every failure to find or create the window throws
