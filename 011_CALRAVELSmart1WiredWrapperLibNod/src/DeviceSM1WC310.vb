@@ -74,16 +74,16 @@ Public Class DeviceSM1WC310
         Dim time As DateTime
         Dim dt As Double
         Dim numBytes As Byte
-        Dim taraw As Byte
-        Dim hgrraw As Byte
+        Dim sampleLayout As Byte
+        Dim dataBytes As Byte
 
         Dim DL1 As DLBlock = Nothing
         Dim DL2 As DLBlock = Nothing
 
-        Dim YDBlocks As New Queue(Of DLBlock)
-        Dim GYDBlocks As New Queue(Of DLBlock)
+        Dim queueTemp As New Queue(Of DLBlock)
+        Dim queueHum As New Queue(Of DLBlock)
 
-        Dim VettureDaScaricare As Integer
+        Dim lastSampleOffset As Integer
 
 
         Dim first As Boolean = True
@@ -137,10 +137,10 @@ Public Class DeviceSM1WC310
                 End If
                 ' Byte 7 selects the layout: 1 means temperature and humidity interleaved in
                 ' 8-byte samples, any other value a single 4-byte channel.
-                taraw = byteLetti(7)
+                sampleLayout = byteLetti(7)
                 ' Byte 8 is the number of data bytes to collect before the block is decoded;
                 ' the data itself starts at byte 9.
-                hgrraw = byteLetti(8)
+                dataBytes = byteLetti(8)
                 first = False
                 numBytes = 0
                 For i = 0 To byteLetti.Length - 10
@@ -159,18 +159,18 @@ Public Class DeviceSM1WC310
 
             ' Once the expected bytes are in, the state is reset so the next data reply is
             ' parsed as a new header from address 0.
-            If numBytes >= hgrraw Then
+            If numBytes >= dataBytes Then
                 numBytes = 0
                 first = True
                 currentAddress = 0
                 Dim ts As Date = time
-                If taraw = 1 Then
-                    VettureDaScaricare = hgrraw - 8
+                If sampleLayout = 1 Then
+                    lastSampleOffset = dataBytes - 8
                     DL1 = New DLBlock(time, dt)
                     DL2 = New DLBlock(time, dt)
-                    ' With hgrraw = 32 the loop runs for j = 0, 8, 16, 24, giving four sample
+                    ' With dataBytes = 32 the loop runs for j = 0, 8, 16, 24, giving four sample
                     ' pairs; below 8 it runs zero times and no block is queued.
-                    For j = 0 To VettureDaScaricare Step 8
+                    For j = 0 To lastSampleOffset Step 8
                         Dim rawdata1(3) As Byte
                         Dim rawdata2(3) As Byte
                         For k = 0 To 3
@@ -190,13 +190,13 @@ Public Class DeviceSM1WC310
                         ' the header time.
                         ts = ts.AddSeconds(dt)
                     Next
-                    If (VettureDaScaricare >= 0) Then
+                    If (lastSampleOffset >= 0) Then
                         If Me.mFileName = "" Then
                             DirectCast(Me._vars.ItemFromID(Enums.Nodes.Devices.eVarBaseUID.VAR_LASTSAMPLEL1), iVarToDriver).EnqueueDataLoggerBlock(DL1)
                             DirectCast(Me._vars.ItemFromID(Enums.Nodes.Devices.eVarBaseUID.VAR_LASTSAMPLEL2), iVarToDriver).EnqueueDataLoggerBlock(DL2)
                         Else
-                            YDBlocks.Enqueue(DL1)
-                            GYDBlocks.Enqueue(DL2)
+                            queueTemp.Enqueue(DL1)
+                            queueHum.Enqueue(DL2)
                         End If
 
                         DL1 = New DLBlock(time, dt)
@@ -204,9 +204,9 @@ Public Class DeviceSM1WC310
                     End If
 
                 Else ' tanto la grammatica e' Hum
-                    VettureDaScaricare = hgrraw - 4
+                    lastSampleOffset = dataBytes - 4
                     DL1 = New DLBlock(time, dt)
-                    For j = 0 To VettureDaScaricare Step 4
+                    For j = 0 To lastSampleOffset Step 4
                         Dim rawdata1(3) As Byte
                         For k = 0 To 3
                             rawdata1(k) = DataBuffer(j + k)
@@ -219,11 +219,11 @@ Public Class DeviceSM1WC310
                         ts = ts.AddSeconds(dt)
                     Next
 
-                    If (VettureDaScaricare >= 0) Then
+                    If (lastSampleOffset >= 0) Then
                         If Me.mFileName = "" Then
                             DirectCast(Me._vars.ItemFromID(Enums.Nodes.Devices.eVarBaseUID.VAR_LASTSAMPLEL1), iVarToDriver).EnqueueDataLoggerBlock(DL1)
                         Else
-                            YDBlocks.Enqueue(DL1)
+                            queueTemp.Enqueue(DL1)
                         End If
                         DL1 = New DLBlock(time, dt)
                     End If
@@ -297,7 +297,7 @@ Public Class DeviceSM1WC310
 
         ' A layout of 1 publishes two channels, 2 or 3 one channel; any other value publishes
         ' none.
-        Select Case taraw
+        Select Case sampleLayout
             Case 1
                 Me.SetVarValuesDL(2)
             Case 2, 3
@@ -487,22 +487,22 @@ Public Class DeviceSM1WC310
             Case "Temperature"
                 ' In a single-channel download VAR_LASTSAMPLEL1 holds that one channel, so
                 ' "Temperature" returns it.
-                Dim YDBlocks As New List(Of DLBlock)
+                Dim blocks As New List(Of DLBlock)
                 Dim Datalogger As Var = Me._vars.ItemFromID(Enums.Nodes.Devices.eVarBaseUID.VAR_LASTSAMPLEL1)
                 ' Blocks are taken out with Dequeue while Read() is true and returned as one
                 ' serialized List(Of DLBlock).
                 While Datalogger.Datalogger.Blocks.Read()
-                    YDBlocks.Add(Datalogger.Datalogger.Blocks.Dequeue)
+                    blocks.Add(Datalogger.Datalogger.Blocks.Dequeue)
                 End While
-                Return BinSerializeEx.ObjectToBytes(YDBlocks)
+                Return BinSerializeEx.ObjectToBytes(blocks)
 
             Case "Humidity"
-                Dim YDBlocks As New List(Of DLBlock)
+                Dim blocks As New List(Of DLBlock)
                 Dim Datalogger As Var = Me._vars.ItemFromID(Enums.Nodes.Devices.eVarBaseUID.VAR_LASTSAMPLEL2)
                 While Datalogger.Datalogger.Blocks.Read()
-                    YDBlocks.Add(Datalogger.Datalogger.Blocks.Dequeue)
+                    blocks.Add(Datalogger.Datalogger.Blocks.Dequeue)
                 End While
-                Return BinSerializeEx.ObjectToBytes(YDBlocks)
+                Return BinSerializeEx.ObjectToBytes(blocks)
         End Select
 
         ' Any other name returns Nothing.
