@@ -41,7 +41,7 @@ Public Class fSM1TCPD9050Old
         End Try
     End Sub
 
-    Private Sub fSM1WD9050_FormClosing(sender As Object, ByRef e As FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub fSM1TCPD9050Old_FormClosing(sender As Object, ByRef e As FormClosingEventArgs) Handles Me.FormClosing
         If e.CloseReason <> CloseReason.UserClosing Then Me.Destroy()
 
         'Comando ripristino vecchio datalog time
@@ -53,7 +53,7 @@ Public Class fSM1TCPD9050Old
         _unloading = True
     End Sub
 
-    Private Sub fSM1WD9050_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
+    Private Sub fSM1TCPD9050Old_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
         System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
 
         Try

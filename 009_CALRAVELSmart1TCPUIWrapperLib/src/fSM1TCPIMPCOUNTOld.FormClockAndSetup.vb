@@ -22,7 +22,7 @@ Partial Public Class fSM1TCPIMPCOUNTOld
 
 #Region " - Form button - "
 
-    Private Sub fSM1TCPWD_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub fSM1TCPIMPCOUNTOld_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         CheckForIllegalCrossThreadCalls = False
         CbType1.Items.Clear()
         CbType2.Items.Clear()
@@ -57,7 +57,7 @@ Partial Public Class fSM1TCPIMPCOUNTOld
         End Try
     End Sub
 
-    Protected Overridable Sub fSM1TCPWD_FormClosing(sender As Object, ByRef e As FormClosingEventArgs) _
+    Protected Overridable Sub fSM1TCPIMPCOUNTOld_FormClosing(sender As Object, ByRef e As FormClosingEventArgs) _
         Handles Me.FormClosing
         ' Destroy runs only when the form is closed by something other than the user.
         If Not e.CloseReason = CloseReason.UserClosing Then

@@ -17,7 +17,7 @@ Public Class fSM1TCPMETEO
     Private _varDLTimeOldInterval As Double
 
 
-    Private Sub fSM1TCPWD_Load(sender As Object, e As System.EventArgs) Handles Me.Load
+    Private Sub fSM1TCPMETEO_Load(sender As Object, e As System.EventArgs) Handles Me.Load
         System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
 
         Try
@@ -57,7 +57,7 @@ Public Class fSM1TCPMETEO
         End Try
     End Sub
 
-    Protected Overridable Sub fSM1TCPWD_FormClosing(sender As Object, ByRef e As FormClosingEventArgs) Handles Me.FormClosing
+    Protected Overridable Sub fSM1TCPMETEO_FormClosing(sender As Object, ByRef e As FormClosingEventArgs) Handles Me.FormClosing
         'If the windows is closed through the "X" control box, destroy
         If e.CloseReason <> CloseReason.UserClosing Then
             Destroy()

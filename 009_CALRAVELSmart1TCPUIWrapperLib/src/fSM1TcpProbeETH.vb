@@ -34,7 +34,7 @@ Public Class fSM1TCPPROBEETH
     Private _varDLTimeOldInterval As Double
     '---------------------------
 
-    Private Sub fSM1TCPWD_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub fSM1TCPPROBEETH_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' This is a bit faster with automatic cross-thread call checking disabled
         Control.CheckForIllegalCrossThreadCalls = False ' also throws an exception during deserialization of certain objects otherwise...
 
@@ -81,7 +81,7 @@ Public Class fSM1TCPPROBEETH
     '================================================================================
     ' Form Closing
     '================================================================================
-    Protected Overridable Sub fSM1TCPWD_FormClosing(ByVal sender As Object, ByRef e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+    Protected Overridable Sub fSM1TCPPROBEETH_FormClosing(ByVal sender As Object, ByRef e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         ' Any close not started by the user skips restoring the VAR_DL_TIME interval and monitor
         ' mode, so the values set in VarInit stay on the device.
         If e.CloseReason <> CloseReason.UserClosing Then
