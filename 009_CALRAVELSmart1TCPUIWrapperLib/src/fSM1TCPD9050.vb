@@ -63,7 +63,7 @@ Public Class fSM1TCPD9050
         Else
             cbMemEn.Visible = False
         End If
-        EnableCtls(True, 1)
+        EnableCtls(True, TAB_SETUP)
     End Sub
 
     Protected Overrides Sub ctlTabs_ChangedWithoutManufacturer()
@@ -270,11 +270,11 @@ Public Class fSM1TCPD9050
                 mvSetup = _dws.Vars("VAR_SETUP_PARAMS")
                 If mvSetup.ValueIsInUI Then Exit Sub
                 If mvSetup.ValueIsAcquired = False Then Exit Sub
-                SetUpdating(False, 1)
+                SetUpdating(False, TAB_SETUP)
                 If mvSetup.ValueIsValid Then
                     mvSetup.ValueIsInUI = True
                     _setup = CType(Adranon.BinSerializeEx.BytesToObject(mvSetup.Value), SetupTable)
-                    EnableCtls(True, 1)
+                    EnableCtls(True, TAB_SETUP)
                     Me.Enabled = True
 
                     ' Clearing Vars and turning monitoring off leaves nothing queued. The grid
@@ -291,7 +291,7 @@ Public Class fSM1TCPD9050
                     RefreshGrid(Nothing)
                     ' After a failed read, editing and writing stay off until a read succeeds.
                     EnableTabWriteEdit(False)
-                    EnableCtls(True, 1)
+                    EnableCtls(True, TAB_SETUP)
                     Me.Enabled = True
                     _dws.Vars.Clear()
                     PollingRTC()
@@ -301,7 +301,7 @@ Public Class fSM1TCPD9050
                 mvProbe = _dws.Vars("VAR_PROBE_TAB")
                 If mvProbe.ValueIsInUI Then Exit Sub
                 If mvProbe.ValueIsAcquired = False Then Exit Sub
-                SetUpdating(False, 1)
+                SetUpdating(False, TAB_SETUP)
                 If mvProbe.ValueIsValid Then
                     mvProbe.ValueIsInUI = True
                     Dim Probes As Byte() = _service.Var_GetValue(_address, "VAR_PROBE_TAB")
@@ -320,7 +320,7 @@ Public Class fSM1TCPD9050
                 Else
                     MessageBox.Show(mvProbe.Error.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End If
-                EnableCtls(True, 1)
+                EnableCtls(True, TAB_SETUP)
                 Me.Enabled = True
 
                 _dws.Vars.Clear()
@@ -461,7 +461,7 @@ Public Class fSM1TCPD9050
         ' Polling is stopped first so VAR_SETUP_PARAMS is the only monitored variable and the
         ' first key in dws_UpdateUI_Vars1.
         StopPolling()
-        SetUpdating(True, 1)
+        SetUpdating(True, TAB_SETUP)
         ' The form stays disabled until dws_UpdateUI_Vars1 handles the result. Both the success
         ' and the failure branch enable it again.
         Me.Enabled = False
@@ -505,7 +505,7 @@ Public Class fSM1TCPD9050
 
     Private Sub ReadProbes()
         StopPolling()
-        SetUpdating(True, 1)
+        SetUpdating(True, TAB_SETUP)
         Me.Enabled = False
         Me.Update()
 

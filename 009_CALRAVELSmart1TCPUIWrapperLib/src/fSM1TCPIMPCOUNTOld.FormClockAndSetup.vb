@@ -194,7 +194,7 @@ Partial Public Class fSM1TCPIMPCOUNTOld
     End Sub
 
     Protected Overridable Sub _dws_EnableCtls(ByVal flag As Boolean) Handles _dws.EnableCtls
-        tcDevice.TabPages(5).Enabled = flag
+        tcDevice.TabPages(TAB_MANUFACTURER).Enabled = flag
     End Sub
 
     Protected Sub UpdateManufacturerUI(ByVal firmwareVersion As String, ByVal serialNumber As String)

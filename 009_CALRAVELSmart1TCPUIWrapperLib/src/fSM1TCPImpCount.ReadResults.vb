@@ -33,7 +33,7 @@ Partial Public Class fSM1TCPImpCount
               End If
               ' Polling stops after three invalid reads in a row. The counter resets to zero on
               ' any valid read, so invalid, valid, invalid leaves it at 1, not 2.
-              If _RTFaultTimes >= 3 Then
+              If _RTFaultTimes >= _RTFaultTimesMAX Then
                 StopPolling()
                 Exit Sub
               End If
@@ -43,7 +43,7 @@ Partial Public Class fSM1TCPImpCount
               ' The handler can run more than once for the same value. ValueIsInUI makes sure a
               ' value is applied to the UI only once.
               If .ValueIsInUI OrElse Not .ValueIsAcquired Then Exit Sub
-              SetUpdating(False, 1)
+              SetUpdating(False, TAB_REALTIME)
 
               If .ValueIsValid Then
                 .ValueIsInUI = True
@@ -52,7 +52,7 @@ Partial Public Class fSM1TCPImpCount
               Else
                 MessageBox.Show(.Error.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
               End If
-              EnableCtls(True, 1)
+              EnableCtls(True, TAB_REALTIME)
               Me.Enabled = True
               ' The monitor is disabled and the vars cleared so this handler does not fire again
               ' for a finished read.
@@ -64,7 +64,7 @@ Partial Public Class fSM1TCPImpCount
           With .Vars("VAR_SETUP_PARAMS")
             If .ValueIsInUI OrElse Not .ValueIsAcquired Then Exit Sub
 
-            SetUpdating(False, 2)
+            SetUpdating(False, TAB_SETUP)
 
             If .ValueIsValid Then
               .ValueIsInUI = True
@@ -75,14 +75,14 @@ Partial Public Class fSM1TCPImpCount
               UpdateSetupUI(_setup)
               ConfiguraRT(_setup)
 
-              EnableCtls(True, 2)
+              EnableCtls(True, TAB_SETUP)
               Me.Enabled = True
 
               _dws.Vars.Clear()
 
               ' Real-time polling starts straight after setup only when tab index 1 is selected.
               ' It needs _setup, which is now loaded.
-              If ctlTabs.SelectedIndex = 1 Then
+              If ctlTabs.SelectedIndex = TAB_REALTIME Then
                 PollingRT()
               Else
                 _dws.MonitorEnabled = False
@@ -92,7 +92,7 @@ Partial Public Class fSM1TCPImpCount
 
               UpdateSetupUI(Nothing)
 
-              EnableCtls(True, 2)
+              EnableCtls(True, TAB_SETUP)
               Me.Enabled = True
 
               _dws.Vars.Clear()
@@ -124,8 +124,8 @@ Partial Public Class fSM1TCPImpCount
 
               _initTime = DateTime.Now
             Else
-              SetUpdating(False, 3)
-              EnableCtls(True, 3)
+              SetUpdating(False, TAB_DATALOGGER)
+              EnableCtls(True, TAB_DATALOGGER)
               Me.Enabled = True
 
               _dws.Vars.Clear()
@@ -137,7 +137,7 @@ Partial Public Class fSM1TCPImpCount
           With .Vars("VAR_PRINTER_SETTINGS")
             If .ValueIsInUI OrElse Not .ValueIsAcquired Then Exit Sub
 
-            SetUpdating(False, 4)
+            SetUpdating(False, TAB_PRINTER)
             If .ValueIsValid Then
               .ValueIsInUI = True
 
@@ -148,7 +148,7 @@ Partial Public Class fSM1TCPImpCount
               AggiornaPrinterSettings(Nothing)
             End If
 
-            EnableCtls(True, 4)
+            EnableCtls(True, TAB_PRINTER)
             Me.Enabled = True
             _dws.Vars.Clear()
             _dws.MonitorEnabled = False
@@ -193,7 +193,7 @@ Partial Public Class fSM1TCPImpCount
           With .Vars("VAR_RESET")
             If .ValueIsInUI OrElse Not .ValueIsAcquired Then Exit Sub
 
-            SetUpdating(False, 3)
+            SetUpdating(False, TAB_DATALOGGER)
 
             If .ValueIsValid Then
               .ValueIsInUI = True
@@ -204,7 +204,7 @@ Partial Public Class fSM1TCPImpCount
               MessageBox.Show(.Error.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
 
-            EnableCtls(True, 3)
+            EnableCtls(True, TAB_DATALOGGER)
             Me.Enabled = True
 
             _dws.Vars.Clear()

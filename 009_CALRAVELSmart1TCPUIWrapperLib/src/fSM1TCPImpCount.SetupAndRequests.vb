@@ -333,8 +333,8 @@ Partial Public Class fSM1TCPImpCount
 
     Private Sub PollingRT()
         ' Tab 1 holds the live readings and must be enabled before polling fills it.
-        If Not ctlTabs.TabPages(1).Enabled Then
-            EnableCtls(True, 1)
+        If Not ctlTabs.TabPages(TAB_REALTIME).Enabled Then
+            EnableCtls(True, TAB_REALTIME)
         End If
 
         ' Single reads stay disabled while polling, because both add the same VAR_REALTIME_PARAMS
@@ -374,7 +374,7 @@ Partial Public Class fSM1TCPImpCount
     End Sub
 
     Private Sub ReadSample()
-        SetUpdating(True, 1)
+        SetUpdating(True, TAB_REALTIME)
         ' The window stays disabled while the read is pending.
         MyBase.Enabled = False
         Update()
@@ -409,7 +409,7 @@ Partial Public Class fSM1TCPImpCount
 
     'VAR_SETUP_PARAMS ---------------------------------------------------------
     Private Sub ReadSetup()
-        SetUpdating(True, 2)
+        SetUpdating(True, TAB_SETUP)
         MyBase.Enabled = False
         Update()
         Try
@@ -466,7 +466,7 @@ Partial Public Class fSM1TCPImpCount
 
     'VAR_DL_TRIGGERTIME ------------------------------------------------------
     Protected Sub ReadTriggerTime()
-        SetUpdating(True, 3)
+        SetUpdating(True, TAB_DATALOGGER)
         Enabled = False
         Update()
         Try
@@ -503,7 +503,7 @@ Partial Public Class fSM1TCPImpCount
 
     'VAR_RESET ----------------------------------------------------------------
     Private Sub ReadOffset()
-        SetUpdating(True, 3)
+        SetUpdating(True, TAB_DATALOGGER)
         MyBase.Enabled = False
         Update()
         Try
@@ -548,7 +548,7 @@ Partial Public Class fSM1TCPImpCount
 
     'VAR_PRINTER_SETTINGS -----------------------------------------------------
     Private Sub ReadPrinterSettings()
-        SetUpdating(True, 4)
+        SetUpdating(True, TAB_PRINTER)
         MyBase.Enabled = False
         Update()
         Try

@@ -94,14 +94,14 @@ Partial Public Class fSM1TCPImpCount
     End Sub
     Protected Overrides Sub ctlTabs_SelectedIndexChangedInternalInit()
         ' Real-time polling runs only while tab index 1 is selected.
-        If ctlTabs.SelectedIndex <> 1 AndAlso _polling Then
+        If ctlTabs.SelectedIndex <> TAB_REALTIME AndAlso _polling Then
             StopPolling()
         End If
 
 
         ' Every tab except index 3 stops variable polling and clears _writeVariable, so the RTC
         ' refresh in dws_UpdateUI_Vars0 runs only on that tab.
-        If ctlTabs.SelectedIndex <> 3 Then
+        If ctlTabs.SelectedIndex <> TAB_DATALOGGER Then
             VarTerminate()
             _writeVariable = ""
         End If
@@ -140,21 +140,21 @@ Partial Public Class fSM1TCPImpCount
 
     Protected Overrides Sub ctlTabs_ChangedWithoutManufacturer()
         Select Case ctlTabs.SelectedIndex
-            Case 1
+            Case TAB_REALTIME
                 If _setup Is Nothing Then
                     ReadSetup()
                     Return
                 End If
                 PollingRT()
 
-            Case 2
+            Case TAB_SETUP
                 If ctlPPSetup.PPIsAuthenticated AndAlso _setup Is Nothing Then
                     ReadSetup()
                     Return
                 End If
 
 
-            Case 3
+            Case TAB_DATALOGGER
                 If ctlPPDatalogger.PPIsAuthenticated Then
                     VarInit()
 
@@ -173,7 +173,7 @@ Partial Public Class fSM1TCPImpCount
                     End If
                 End If
 
-            Case 4
+            Case TAB_PRINTER
                 If ctlPPPrinter.PPIsAuthenticated Then
                     If _printerSettings Is Nothing Then
                         ReadPrinterSettings()

@@ -177,7 +177,7 @@ Public Class fSM1TCPMETEO
     End Sub
 
     Protected Overridable Sub _dws_EnableCtls(ByVal flag As Boolean) Handles _dws.EnableCtls
-        TabControl1.TabPages(2).Enabled = flag
+        TabControl1.TabPages(TAB_MANUFACTURER).Enabled = flag
     End Sub
 
     Protected Sub UpdateManufacturerUI(ByVal firmwareVersion As String, ByVal serialNumber As String)
