@@ -7,27 +7,22 @@ Partial Public Class fSM1TCPImpCount
     Protected Overrides Sub LoadAfterModelDetecting()
         MyBase.LoadAfterModelDetecting()
 
-        ' References are taken before any removal, by page rather than by index: Mono's
-        ' TabControl orders the designer's pages by their child index. Each local holds the page
-        ' before the one it is named after (real time, setup, datalogger, printer).
+        ' The pages are taken by reference rather than by index: Mono's TabControl orders the
+        ' designer's pages by their child index.
         Dim tpZero As TabPage = ctlTabs.TabPages("tpManufacturer")
-        Dim tpSetup As TabPage = Me.tpRealTime
-        Dim tpDatalogger As TabPage = Me.tpSetup
-        Dim tpPrinter As TabPage = Me.tpDatalogger
-        Dim tpAlarms As TabPage = Me.tpPrinter
 
 
-        ctlTabs.TabPages.Remove(tpAlarms)
         ctlTabs.TabPages.Remove(tpPrinter)
         ctlTabs.TabPages.Remove(tpDatalogger)
         ctlTabs.TabPages.Remove(tpSetup)
+        ctlTabs.TabPages.Remove(tpRealTime)
         ctlTabs.TabPages.Remove(tpZero)
+        ctlTabs.TabPages.Add(tpRealTime)
         ctlTabs.TabPages.Add(tpSetup)
         ctlTabs.TabPages.Add(tpDatalogger)
         ctlTabs.TabPages.Add(tpPrinter)
-        ctlTabs.TabPages.Add(tpAlarms)
-        ' tpZero is added last, so the manufacturer page follows the setup, datalogger, printer
-        ' and alarm pages.
+        ' tpZero is added last, so the manufacturer page follows the real time, setup, datalogger
+        ' and printer pages.
         ctlTabs.TabPages.Add(tpZero)
         TAB_MANUFACTURER = ctlTabs.TabPages.IndexOf(tpZero)
 
