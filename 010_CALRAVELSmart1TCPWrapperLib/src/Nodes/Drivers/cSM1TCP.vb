@@ -226,7 +226,7 @@ Public Class cSM1TCP
         End If
         Dim packetsize As Integer = packetLen + size
         Dim dat(packetsize - 1) As Byte
-        dat(0) = &HF
+        dat(0) = STX
         dat(1) = CByte(packetsize >> 8)
         dat(2) = CByte(packetsize Mod 256)
         dat(3) = command(0)
@@ -235,19 +235,19 @@ Public Class cSM1TCP
         For i As Integer = 0 To size - 1
             dat(6 + i) = data(i)
         Next
-        dat(packetsize - 1) = &HF0
+        dat(packetsize - 1) = ETX
         Dim strRec(300) As Byte
         Dim nData As Integer
         If MessageSendAndWait(dat, strRec, nData) = False Then
             Return False
         End If
-        If strRec(0) <> &HF Then
+        If strRec(0) <> STX Then
             ' The byte at the start must always be STX (0x0F)
             mMyEx = New System.Exception("Invalid start byte")
             Return False
         End If
         ' Check the end byte (ETX)
-        If strRec(nData - 1) <> &HF0 Then
+        If strRec(nData - 1) <> ETX Then
             ' The byte at the end must always be end byte (0xF0)
             mMyEx = New System.Exception("Invalid end byte")
             Return False
@@ -305,12 +305,12 @@ Public Class cSM1TCP
                                 End If
 
                                 If dataToRead > 0 Then
-                                    If buffercounter = 0 AndAlso rx(0) <> &HF Then
+                                    If buffercounter = 0 AndAlso rx(0) <> STX Then
                                         'se nel pacchetto di risposta il primo caratteri non è STX
                                         'cerco lo STX e lo salto
                                         Dim posCar As Integer = -1
                                         For i As Integer = 0 To dataToRead - 1
-                                            If rx(i) = &HF Then
+                                            If rx(i) = STX Then
                                                 posCar = i
                                                 Exit For
                                             End If
