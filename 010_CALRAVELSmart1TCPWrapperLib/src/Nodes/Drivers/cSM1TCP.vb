@@ -80,9 +80,7 @@ Public Class cSM1TCP
     End Property
     Public Property Address() As System.Net.IPAddress
         Get
-            Dim ReturnValue As Net.IPAddress
-            ReturnValue = mAddress
-            Return ReturnValue
+            Return mAddress
         End Get
         Set(ByVal Value As Net.IPAddress)
             mAddress = Value
@@ -90,9 +88,7 @@ Public Class cSM1TCP
     End Property
     Public Property Port() As Integer
         Get
-            Dim ReturnValue As Integer
-            ReturnValue = mPort
-            Return ReturnValue
+            Return mPort
         End Get
         Set(ByVal Value As Integer)
             mPort = Value
@@ -100,9 +96,7 @@ Public Class cSM1TCP
     End Property
     Public Property TimeoutConn() As Integer
         Get
-            Dim ReturnValue As Integer
-            ReturnValue = mTimeoutConn
-            Return ReturnValue
+            Return mTimeoutConn
         End Get
         Set(ByVal Value As Integer)
             mTimeoutConn = Value
@@ -110,9 +104,7 @@ Public Class cSM1TCP
     End Property
     Public Property TimeoutRisp() As Integer
         Get
-            Dim ReturnValue As Integer
-            ReturnValue = mTimeoutRisp
-            Return ReturnValue
+            Return mTimeoutRisp
         End Get
         Set(ByVal Value As Integer)
             mTimeoutRisp = Value
@@ -120,9 +112,7 @@ Public Class cSM1TCP
     End Property
     Public Property NumRetry() As Integer
         Get
-            Dim ReturnValue As Integer
-            ReturnValue = mNumRetry
-            Return ReturnValue
+            Return mNumRetry
         End Get
         Set(ByVal Value As Integer)
             mNumRetry = Value
@@ -130,9 +120,7 @@ Public Class cSM1TCP
     End Property
     Public Property Sock() As Socket
         Get
-            Dim ReturnValue As Socket
-            ReturnValue = MySock
-            Return ReturnValue
+            Return MySock
         End Get
         Set(ByVal Value As Socket)
             MySock = Value
@@ -140,9 +128,7 @@ Public Class cSM1TCP
     End Property
     Public Property MyCloseSocket() As Boolean
         Get
-            Dim ReturnValue As Boolean
-            ReturnValue = mMyCloseSocket
-            Return ReturnValue
+            Return mMyCloseSocket
         End Get
         Set(ByVal Value As Boolean)
             mMyCloseSocket = Value
