@@ -247,7 +247,7 @@ Namespace Nodes.Devices
         ''' </summary>
         Protected Function WriteCommands(ByVal VarID As VARS_SM1TCP) As Byte()
             Dim request() As Byte = _
-            New Byte() {20, CByte(CInt(VarID) >> 8), CByte(CInt(VarID) Mod 256)}
+            New Byte() {COMMANDS_SM1TCP.COMMAND_WRITE, CByte(CInt(VarID) >> 8), CByte(CInt(VarID) Mod 256)}
             Return request
         End Function
 
@@ -257,7 +257,7 @@ Namespace Nodes.Devices
         ''' </summary>
         Protected Function ReadCommands(ByVal VarID As VARS_SM1TCP) As Byte()
             Dim request() As Byte = _
-            New Byte() {10, CByte(CInt(VarID) >> 8), CByte(CInt(VarID) Mod 256)}
+            New Byte() {COMMANDS_SM1TCP.COMMAND_READ, CByte(CInt(VarID) >> 8), CByte(CInt(VarID) Mod 256)}
             Return request
         End Function
 
