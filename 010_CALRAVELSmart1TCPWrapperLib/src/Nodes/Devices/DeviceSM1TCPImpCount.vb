@@ -313,7 +313,7 @@ Namespace Nodes.Devices
                                 ' 282-285, and inputs to 286-291. These are the IDs the logger
                                 ' download feeds, so live values and history land on the same
                                 ' variables.
-                                SetVarValueByNetRequestEx(45, rt)
+                                SetVarValueByNetRequestEx(VARS_SM1TCP.VAR_REALTIME_PARAMS, rt)
 
                                 SetVarValueByNetRequestEx(70, rt.Counters(0).Medio)
                                 SetVarValueByNetRequestEx(71, rt.Counters(1).Medio)
@@ -412,7 +412,7 @@ Namespace Nodes.Devices
                                 ' and start writes are skipped.
                                 Dim sn = CType(cmd, Calcara.TaskCommand).Args(0).ToString()
                                 WriteSerialNumber(cmd, sn)
-                                SetVarValueByNetRequestEx(1, sn)
+                                SetVarValueByNetRequestEx(VARS_SM1TCP.VAR_SERIAL_NUMBER, sn)
                             End If
                         Case VARS_SM1TCP.VAR_DL_TIME
                             Dim writeLastdltimeProbe As DateTime = CType(CType(cmd, Calcara.TaskCommand).Args(0), DateTime)
@@ -422,7 +422,7 @@ Namespace Nodes.Devices
                             If Not cmd.Var.Address.NetConfig.Simulating Then
                                 Dim avvio As Boolean = CBool(CType(cmd, Calcara.TaskCommand).Args(0))
                                 WriteAvvio(cmd, avvio)
-                                SetVarValueByNetRequestEx(101, avvio)
+                                SetVarValueByNetRequestEx(VARS_SM1TCP.VAR_AVVIO, avvio)
                             End If
                         Case VARS_SM1TCP.VAR_DL_TRIGGERTIME
                             Dim DurataBasePeriodo As Double = CDbl(CType(cmd, Calcara.TaskCommand).Args(0))
@@ -432,7 +432,7 @@ Namespace Nodes.Devices
 
                             Dim setup As KfactorStruct = CType(CType(cmd, Calcara.TaskCommand).Args(0), KfactorStruct)
                             writesetup(cmd, setup)
-                            SetVarValueByNetRequestEx(46, setup)
+                            SetVarValueByNetRequestEx(VARS_SM1TCP.VAR_SETUP_PARAMS, setup)
                         Case VARS_SM1TCP.VAR_RESET
 
                             Dim result As Offsets = CType(CType(cmd, Calcara.TaskCommand).Args(0), Offsets)
@@ -441,7 +441,7 @@ Namespace Nodes.Devices
                         Case VARS_SM1TCP.VAR_RESET_ETH
                             Dim TimeReset As AutoReset = CType(CType(cmd, Calcara.TaskCommand).Args(0), AutoReset)
                             WriteTimeReset(cmd, TimeReset)
-                            SetVarValueByNetRequestEx(4, TimeReset)
+                            SetVarValueByNetRequestEx(VARS_SM1TCP.VAR_RESET_ETH, TimeReset)
 
                         Case VARS_SM1TCP.VAR_PRINTER_SETTINGS
                             Dim printsetting As PrintSettings = CType(CType(cmd, Calcara.TaskCommand).Args(0), PrintSettings)
@@ -1612,7 +1612,7 @@ Namespace Nodes.Devices
                     ' is returned. That is the text before the first colon, or the whole string if
                     ' there is none, e.g. "host:5000" gives "host".
                     If Me.Address = "0" Then
-                        Return _vars.ItemFromID(1).Address.NetConfig.Port.Address.Split(":".ToCharArray())(0)
+                        Return _vars.ItemFromID(VARS_SM1TCP.VAR_SERIAL_NUMBER).Address.NetConfig.Port.Address.Split(":".ToCharArray())(0)
                     Else
                         Return Me.Address
                     End If

@@ -141,7 +141,7 @@ Namespace Nodes.Devices
                 ' ExecuteVarWrite.
                 Dim sn As String = args.Command.Args(0).ToString
                 WriteSerialNumber(cmd, sn)
-                SetVarValueByNetRequestEx(1, sn)
+                SetVarValueByNetRequestEx(VARS_SM1TCP.VAR_SERIAL_NUMBER, sn)
               End If
             Case VARS_SM1TCP.VAR_DL_TIME
               Dim val As Date = CType(args.Command.Args(0), Date)

@@ -27,7 +27,7 @@ Public Class DevicesSM1TCP
         Dim NewDevice As Device
         ' Any model value not matched below throws xInvalidDeviceModel. DM_UNKNOWN is a listed
         ' case and gets its own device object rather than an error.
-        Select Case SafeTo.ToEnumItem(TheVarAddress.DeviceModel, CType(0, DEVICE_MODEL_SM1TCP))
+        Select Case SafeTo.ToEnumItem(TheVarAddress.DeviceModel, DEVICE_MODEL_SM1TCP.DM_UNKNOWN)
             Case DEVICE_MODEL_SM1TCP.DM_WD
                 NewDevice = New DeviceSM1TCPWD
             Case DEVICE_MODEL_SM1TCP.DM_D9050
