@@ -315,22 +315,22 @@ Namespace Nodes.Devices
                                 ' variables.
                                 SetVarValueByNetRequestEx(VARS_SM1TCP.VAR_REALTIME_PARAMS, rt)
 
-                                SetVarValueByNetRequestEx(70, rt.Counters(0).Medio)
-                                SetVarValueByNetRequestEx(71, rt.Counters(1).Medio)
-                                SetVarValueByNetRequestEx(258, rt.Counters(2).Medio)
-                                SetVarValueByNetRequestEx(259, rt.Counters(3).Medio)
+                                SetVarValueByNetRequestEx(VARS_SM1TCP.VAR_DL_CHANNEL9, rt.Counters(0).Medio)
+                                SetVarValueByNetRequestEx(VARS_SM1TCP.VAR_DL_CHANNEL10, rt.Counters(1).Medio)
+                                SetVarValueByNetRequestEx(VARS_SM1TCP.VAR_DL_CHANNEL11, rt.Counters(2).Medio)
+                                SetVarValueByNetRequestEx(VARS_SM1TCP.VAR_DL_CHANNEL12, rt.Counters(3).Medio)
                                 Dim i As Int16
                                 For i = 0 To 3
-                                    SetVarValueByNetRequestEx(62 + i, rt.Counters(i).Totale)
-                                    SetVarValueByNetRequestEx(278 + i, rt.Counters(i).MedioRT)
-                                    SetVarValueByNetRequestEx(282 + i, rt.Counters(i).TotaleRes)
+                                    SetVarValueByNetRequestEx(VARS_SM1TCP.VAR_DL_CHANNEL1 + i, rt.Counters(i).Totale)
+                                    SetVarValueByNetRequestEx(VARS_SM1TCP.VAR_DL_CHANNEL31 + i, rt.Counters(i).MedioRT)
+                                    SetVarValueByNetRequestEx(VARS_SM1TCP.VAR_DL_CHANNEL35 + i, rt.Counters(i).TotaleRes)
                                 Next
 
                                 ' All 6 DigIn values are published even when the reply had no
                                 ' input bytes. In that case they hold whatever the new struct
                                 ' started with.
                                 For i = 0 To 5
-                                    SetVarValueByNetRequestEx(286 + i, rt.DigIn(i))
+                                    SetVarValueByNetRequestEx(VARS_SM1TCP.VAR_DL_CHANNEL39 + i, rt.DigIn(i))
                                 Next
 
                                 ' The device clock is written at most once an hour. LastDlTime is
@@ -867,87 +867,87 @@ Namespace Nodes.Devices
                         ' republished by SetVarValuesDL, so these three lists must change
                         ' together.
                         If result >= 0 Then
-                            CType(_vars.ItemFromID(260), iVarToDriver).EnqueueDataLoggerBlock(dl_media1)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL13), iVarToDriver).EnqueueDataLoggerBlock(dl_media1)
                             dl_media1 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(261), iVarToDriver).EnqueueDataLoggerBlock(dl_media2)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL14), iVarToDriver).EnqueueDataLoggerBlock(dl_media2)
                             dl_media2 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(262), iVarToDriver).EnqueueDataLoggerBlock(dl_media3)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL15), iVarToDriver).EnqueueDataLoggerBlock(dl_media3)
                             dl_media3 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(263), iVarToDriver).EnqueueDataLoggerBlock(dl_media4)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL16), iVarToDriver).EnqueueDataLoggerBlock(dl_media4)
                             dl_media4 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(264), iVarToDriver).EnqueueDataLoggerBlock(dl_media5)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL17), iVarToDriver).EnqueueDataLoggerBlock(dl_media5)
                             dl_media5 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(265), iVarToDriver).EnqueueDataLoggerBlock(dl_media6)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL18), iVarToDriver).EnqueueDataLoggerBlock(dl_media6)
                             dl_media6 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(266), iVarToDriver).EnqueueDataLoggerBlock(dl_media7)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL19), iVarToDriver).EnqueueDataLoggerBlock(dl_media7)
                             dl_media7 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(267), iVarToDriver).EnqueueDataLoggerBlock(dl_media8)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL20), iVarToDriver).EnqueueDataLoggerBlock(dl_media8)
                             dl_media8 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(268), iVarToDriver).EnqueueDataLoggerBlock(dl_media9)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL21), iVarToDriver).EnqueueDataLoggerBlock(dl_media9)
                             dl_media9 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(269), iVarToDriver).EnqueueDataLoggerBlock(dl_media10)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL22), iVarToDriver).EnqueueDataLoggerBlock(dl_media10)
                             dl_media10 = New DLBlock(DtCarico, interval)
 
 
-                            CType(_vars.ItemFromID(270), iVarToDriver).EnqueueDataLoggerBlock(dl_totale1)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL23), iVarToDriver).EnqueueDataLoggerBlock(dl_totale1)
                             dl_totale1 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(271), iVarToDriver).EnqueueDataLoggerBlock(dl_totale2)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL24), iVarToDriver).EnqueueDataLoggerBlock(dl_totale2)
                             dl_totale2 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(272), iVarToDriver).EnqueueDataLoggerBlock(dl_totale3)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL25), iVarToDriver).EnqueueDataLoggerBlock(dl_totale3)
                             dl_totale3 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(273), iVarToDriver).EnqueueDataLoggerBlock(dl_totale4)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL26), iVarToDriver).EnqueueDataLoggerBlock(dl_totale4)
                             dl_totale4 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(274), iVarToDriver).EnqueueDataLoggerBlock(dl_totale5)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL27), iVarToDriver).EnqueueDataLoggerBlock(dl_totale5)
                             dl_totale5 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(275), iVarToDriver).EnqueueDataLoggerBlock(dl_totale6)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL28), iVarToDriver).EnqueueDataLoggerBlock(dl_totale6)
                             dl_totale6 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(70), iVarToDriver).EnqueueDataLoggerBlock(dl_totale7)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL9), iVarToDriver).EnqueueDataLoggerBlock(dl_totale7)
                             dl_totale7 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(71), iVarToDriver).EnqueueDataLoggerBlock(dl_totale8)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL10), iVarToDriver).EnqueueDataLoggerBlock(dl_totale8)
                             dl_totale8 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(258), iVarToDriver).EnqueueDataLoggerBlock(dl_totale9)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL11), iVarToDriver).EnqueueDataLoggerBlock(dl_totale9)
                             dl_totale9 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(259), iVarToDriver).EnqueueDataLoggerBlock(dl_totale10)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL12), iVarToDriver).EnqueueDataLoggerBlock(dl_totale10)
                             dl_totale10 = New DLBlock(DtCarico, interval)
 
-                            CType(_vars.ItemFromID(62), iVarToDriver).EnqueueDataLoggerBlock(dl_media11)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL1), iVarToDriver).EnqueueDataLoggerBlock(dl_media11)
                             dl_media11 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(63), iVarToDriver).EnqueueDataLoggerBlock(dl_media12)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL2), iVarToDriver).EnqueueDataLoggerBlock(dl_media12)
                             dl_media12 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(64), iVarToDriver).EnqueueDataLoggerBlock(dl_media13)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL3), iVarToDriver).EnqueueDataLoggerBlock(dl_media13)
                             dl_media13 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(65), iVarToDriver).EnqueueDataLoggerBlock(dl_media14)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL4), iVarToDriver).EnqueueDataLoggerBlock(dl_media14)
                             dl_media14 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(278), iVarToDriver).EnqueueDataLoggerBlock(dl_media15)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL31), iVarToDriver).EnqueueDataLoggerBlock(dl_media15)
                             dl_media15 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(279), iVarToDriver).EnqueueDataLoggerBlock(dl_media16)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL32), iVarToDriver).EnqueueDataLoggerBlock(dl_media16)
                             dl_media16 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(280), iVarToDriver).EnqueueDataLoggerBlock(dl_media17)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL33), iVarToDriver).EnqueueDataLoggerBlock(dl_media17)
                             dl_media17 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(281), iVarToDriver).EnqueueDataLoggerBlock(dl_media18)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL34), iVarToDriver).EnqueueDataLoggerBlock(dl_media18)
                             dl_media18 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(282), iVarToDriver).EnqueueDataLoggerBlock(dl_media19)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL35), iVarToDriver).EnqueueDataLoggerBlock(dl_media19)
                             dl_media19 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(283), iVarToDriver).EnqueueDataLoggerBlock(dl_media20)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL36), iVarToDriver).EnqueueDataLoggerBlock(dl_media20)
                             dl_media20 = New DLBlock(DtCarico, interval)
 
-                            CType(_vars.ItemFromID(284), iVarToDriver).EnqueueDataLoggerBlock(dl_totale11)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL37), iVarToDriver).EnqueueDataLoggerBlock(dl_totale11)
                             dl_totale11 = New DLBlock(DtCarico, interval)
-                            CType(_vars.ItemFromID(285), iVarToDriver).EnqueueDataLoggerBlock(dl_totale12)
+                            CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL38), iVarToDriver).EnqueueDataLoggerBlock(dl_totale12)
                             dl_totale12 = New DLBlock(DtCarico, interval)
 
                             If iStartbyte = 134 Then
-                                CType(_vars.ItemFromID(286), iVarToDriver).EnqueueDataLoggerBlock(dl_errorcode1)
+                                CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL39), iVarToDriver).EnqueueDataLoggerBlock(dl_errorcode1)
                                 dl_errorcode1 = New DLBlock(DtCarico, interval)
-                                CType(_vars.ItemFromID(287), iVarToDriver).EnqueueDataLoggerBlock(dl_errorcode2)
+                                CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL40), iVarToDriver).EnqueueDataLoggerBlock(dl_errorcode2)
                                 dl_errorcode2 = New DLBlock(DtCarico, interval)
-                                CType(_vars.ItemFromID(288), iVarToDriver).EnqueueDataLoggerBlock(dl_errorcode3)
+                                CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL41), iVarToDriver).EnqueueDataLoggerBlock(dl_errorcode3)
                                 dl_errorcode3 = New DLBlock(DtCarico, interval)
-                                CType(_vars.ItemFromID(289), iVarToDriver).EnqueueDataLoggerBlock(dl_errorcode4)
+                                CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL42), iVarToDriver).EnqueueDataLoggerBlock(dl_errorcode4)
                                 dl_errorcode4 = New DLBlock(DtCarico, interval)
-                                CType(_vars.ItemFromID(290), iVarToDriver).EnqueueDataLoggerBlock(dl_errorcode5)
+                                CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL43), iVarToDriver).EnqueueDataLoggerBlock(dl_errorcode5)
                                 dl_errorcode5 = New DLBlock(DtCarico, interval)
-                                CType(_vars.ItemFromID(291), iVarToDriver).EnqueueDataLoggerBlock(dl_errorcode6)
+                                CType(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL44), iVarToDriver).EnqueueDataLoggerBlock(dl_errorcode6)
                                 dl_errorcode6 = New DLBlock(DtCarico, interval)
                             End If
 
@@ -994,7 +994,7 @@ Namespace Nodes.Devices
                                 Throw New Exception("Too Many Polling Interrupts")
                             End If
                             If RepollData Then
-                                Dim temp = _vars.ItemFromID(260)
+                                Dim temp = _vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL13)
                                 fExit = False
                                 Exit While
                             Else
@@ -1053,7 +1053,7 @@ Namespace Nodes.Devices
             Dim i As Integer
             Dim tmpvar As Var
             For i = 0 To 17
-                tmpvar = _vars.ItemFromID(258 + i)
+                tmpvar = _vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL11 + i)
                 ' Exactly one poll retry selects the delayed setter with argument 7. Any other
                 ' count sets the value immediately.
                 If iPollingCounter = 1 Then
@@ -1064,7 +1064,7 @@ Namespace Nodes.Devices
                 End If
             Next
             For i = 0 To 3
-                tmpvar = _vars.ItemFromID(62 + i)
+                tmpvar = _vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL1 + i)
                 If iPollingCounter = 1 Then
                     Me.SetVarValueWithDelayByNetRequestEx(tmpvar, tmpvar.Value, 7)
 
@@ -1073,7 +1073,7 @@ Namespace Nodes.Devices
                 End If
             Next
             For i = 0 To 1
-                tmpvar = _vars.ItemFromID(70 + i)
+                tmpvar = _vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL9 + i)
                 If iPollingCounter = 1 Then
                     Me.SetVarValueWithDelayByNetRequestEx(tmpvar, tmpvar.Value, 7)
 
@@ -1082,7 +1082,7 @@ Namespace Nodes.Devices
                 End If
             Next
             For i = 0 To 7
-                tmpvar = _vars.ItemFromID(278 + i)
+                tmpvar = _vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL31 + i)
                 If iPollingCounter = 1 Then
                     Me.SetVarValueWithDelayByNetRequestEx(tmpvar, tmpvar.Value, 7)
 
@@ -1091,7 +1091,7 @@ Namespace Nodes.Devices
                 End If
             Next
             For i = 0 To 5
-                tmpvar = _vars.ItemFromID(286 + i)
+                tmpvar = _vars.ItemFromID(VARS_SM1TCP.VAR_DL_CHANNEL39 + i)
                 If iPollingCounter = 1 Then
                     Me.SetVarValueWithDelayByNetRequestEx(tmpvar, tmpvar.Value, 7)
 
