@@ -410,41 +410,41 @@ Namespace Nodes.Devices
                                 ' Args(0) carries the value to write, and these casts throw if the
                                 ' caller passed a different type. In simulation the serial number
                                 ' and start writes are skipped.
-                                Dim sn = CType(cmd, Calcara.TaskCommand).Args(0).ToString()
+                                Dim sn = cmd.Args(0).ToString()
                                 WriteSerialNumber(cmd, sn)
                                 SetVarValueByNetRequestEx(VARS_SM1TCP.VAR_SERIAL_NUMBER, sn)
                             End If
                         Case VARS_SM1TCP.VAR_DL_TIME
-                            Dim writeLastdltimeProbe As DateTime = CType(CType(cmd, Calcara.TaskCommand).Args(0), DateTime)
+                            Dim writeLastdltimeProbe As DateTime = CType(cmd.Args(0), DateTime)
                             WriteDLTime(writeLastdltimeProbe, cmd)
                             SetVarValueByNetRequestEx(cmd.Var, writeLastdltimeProbe)
                         Case VARS_SM1TCP.VAR_AVVIO
                             If Not cmd.Var.Address.NetConfig.Simulating Then
-                                Dim avvio As Boolean = CBool(CType(cmd, Calcara.TaskCommand).Args(0))
+                                Dim avvio As Boolean = CBool(cmd.Args(0))
                                 WriteAvvio(cmd, avvio)
                                 SetVarValueByNetRequestEx(VARS_SM1TCP.VAR_AVVIO, avvio)
                             End If
                         Case VARS_SM1TCP.VAR_DL_TRIGGERTIME
-                            Dim DurataBasePeriodo As Double = CDbl(CType(cmd, Calcara.TaskCommand).Args(0))
+                            Dim DurataBasePeriodo As Double = CDbl(cmd.Args(0))
                             WriteDLTriggerTime(DurataBasePeriodo, cmd)
                             SetVarValueByNetRequestEx(cmd.Var, DurataBasePeriodo)
                         Case VARS_SM1TCP.VAR_SETUP_PARAMS
 
-                            Dim setup As KfactorStruct = CType(CType(cmd, Calcara.TaskCommand).Args(0), KfactorStruct)
+                            Dim setup As KfactorStruct = CType(cmd.Args(0), KfactorStruct)
                             writesetup(cmd, setup)
                             SetVarValueByNetRequestEx(VARS_SM1TCP.VAR_SETUP_PARAMS, setup)
                         Case VARS_SM1TCP.VAR_RESET
 
-                            Dim result As Offsets = CType(CType(cmd, Calcara.TaskCommand).Args(0), Offsets)
+                            Dim result As Offsets = CType(cmd.Args(0), Offsets)
                             WriteResetCounter(result, cmd)
                             SetVarValueByNetRequestEx(cmd.Var, result)
                         Case VARS_SM1TCP.VAR_RESET_ETH
-                            Dim TimeReset As AutoReset = CType(CType(cmd, Calcara.TaskCommand).Args(0), AutoReset)
+                            Dim TimeReset As AutoReset = CType(cmd.Args(0), AutoReset)
                             WriteTimeReset(cmd, TimeReset)
                             SetVarValueByNetRequestEx(VARS_SM1TCP.VAR_RESET_ETH, TimeReset)
 
                         Case VARS_SM1TCP.VAR_PRINTER_SETTINGS
-                            Dim printsetting As PrintSettings = CType(CType(cmd, Calcara.TaskCommand).Args(0), PrintSettings)
+                            Dim printsetting As PrintSettings = CType(cmd.Args(0), PrintSettings)
                             WritePrinterSettings(cmd, printsetting)
                             SetVarValueByNetRequestEx(cmd.Var, printsetting)
 

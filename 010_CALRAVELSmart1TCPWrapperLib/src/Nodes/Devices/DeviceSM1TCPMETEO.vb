@@ -366,12 +366,12 @@ Public Class DeviceSM1TCPMETEO
                         ' Serial number and AVVIO writes reach the device only when not
                         ' simulating. DL time and trigger time are written in both cases.
                         If Not cmd.Var.Address.NetConfig.Simulating Then
-                            Dim sn As String = CType(args.Command, ZabutLegacy.Calcara.TaskCommand).Args(0).ToString
+                            Dim sn As String = args.Command.Args(0).ToString
                             WriteSerialNumber(cmd, sn)
                             Me.SetVarValueByNetRequestEx(VARS_SM1TCP.VAR_SERIAL_NUMBER, sn)
                         End If
                     Case VARS_SM1TCP.VAR_DL_TIME
-                        Dim dt As DateTime = CDate(CType(args.Command, ZabutLegacy.Calcara.TaskCommand).Args(0))
+                        Dim dt As DateTime = CDate(args.Command.Args(0))
                         WriteDLTime(dt, cmd)
                         ' The var takes the value that was sent, not one read back from the
                         ' device.
@@ -379,13 +379,13 @@ Public Class DeviceSM1TCPMETEO
 
                     Case VARS_SM1TCP.VAR_AVVIO
                         If Not cmd.Var.Address.NetConfig.Simulating Then
-                            Dim Avvio As Boolean = CType(args.Command, ZabutLegacy.Calcara.TaskCommand).Args(0)
+                            Dim Avvio As Boolean = args.Command.Args(0)
                             WriteAvvio(cmd, Avvio)
                             Me.SetVarValueByNetRequestEx(VARS_SM1TCP.VAR_AVVIO, Avvio)
                         End If
 
                     Case VARS_SM1TCP.VAR_DL_TRIGGERTIME
-                        Dim dl As Double = CType(args.Command, ZabutLegacy.Calcara.TaskCommand).Args(0)
+                        Dim dl As Double = args.Command.Args(0)
                         WriteDLTriggerTime(dl, cmd)
                         Me.SetVarValueByNetRequestEx(cmd.Var, dl)
                     Case Else

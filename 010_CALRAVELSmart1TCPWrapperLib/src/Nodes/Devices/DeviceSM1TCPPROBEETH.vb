@@ -705,35 +705,35 @@ Namespace Nodes.Devices
                     TheVarAddress.VarConfig = theVarConfig
 
                     'variabili di info 
-                    TheVarAddress.ID = CType(VARS_SM1TCP.VAR_FIRMWARE_VERSION, VARS_SM1TCP).ToString
+                    TheVarAddress.ID = VARS_SM1TCP.VAR_FIRMWARE_VERSION.ToString
                     TheVarAddress.EnumID = VARS_SM1TCP.VAR_FIRMWARE_VERSION
                     _vars.Add(theDevice, TheVarAddress).ProtocolConfig.GetValuesFrom(theShortOperation)
-                    TheVarAddress.ID = CType(VARS_SM1TCP.VAR_SERIAL_NUMBER, VARS_SM1TCP).ToString
+                    TheVarAddress.ID = VARS_SM1TCP.VAR_SERIAL_NUMBER.ToString
                     TheVarAddress.EnumID = VARS_SM1TCP.VAR_SERIAL_NUMBER
                     theVar = _vars.Add(theDevice, TheVarAddress)
                     theVar.ProtocolConfig.GetValuesFrom(theShortOperation)
                     CType(theVar, iVarToDriver).SetVarValueBehaviour(CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.PolledOnly)
 
                     'variabili di comando
-                    TheVarAddress.ID = CType(VARS_SM1TCP.VAR_AVVIO, VARS_SM1TCP).ToString
+                    TheVarAddress.ID = VARS_SM1TCP.VAR_AVVIO.ToString
                     TheVarAddress.EnumID = VARS_SM1TCP.VAR_AVVIO
                     theVar = _vars.Add(theDevice, TheVarAddress)
                     theVar.ProtocolConfig.GetValuesFrom(theShortOperation)
                     CType(theVar, iVarToDriver).SetVarValueBehaviour(CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.PolledOnly)
 
 
-                    TheVarAddress.ID = CType(VARS_SM1TCP.VAR_DL_TIME, VARS_SM1TCP).ToString
+                    TheVarAddress.ID = VARS_SM1TCP.VAR_DL_TIME.ToString
                     TheVarAddress.EnumID = VARS_SM1TCP.VAR_DL_TIME
                     theVar = _vars.Add(theDevice, TheVarAddress)
                     theVar.ProtocolConfig.GetValuesFrom(theShortOperation)
                     CType(theVar, iVarToDriver).SetVarValueBehaviour(CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.PolledOnly)
-                    TheVarAddress.ID = CType(VARS_SM1TCP.VAR_DL_TRIGGERTIME, VARS_SM1TCP).ToString
+                    TheVarAddress.ID = VARS_SM1TCP.VAR_DL_TRIGGERTIME.ToString
                     TheVarAddress.EnumID = VARS_SM1TCP.VAR_DL_TRIGGERTIME
                     theVar = _vars.Add(theDevice, TheVarAddress)
                     theVar.ProtocolConfig.GetValuesFrom(theShortOperation)
                     CType(theVar, iVarToDriver).SetVarValueBehaviour(CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.PolledOnly)
 
-                    TheVarAddress.ID = CType(VARS_SM1TCP.VAR_REALTIME_PARAMS, VARS_SM1TCP).ToString
+                    TheVarAddress.ID = VARS_SM1TCP.VAR_REALTIME_PARAMS.ToString
                     TheVarAddress.EnumID = VARS_SM1TCP.VAR_REALTIME_PARAMS
                     theVar = _vars.Add(theDevice, TheVarAddress)
                     theVar.ProtocolConfig.GetValuesFrom(theShortOperation)
@@ -745,17 +745,17 @@ Namespace Nodes.Devices
                     TheVarAddress.VarConfig = theVarConfig
 
                     'Variabili programma
-                    TheVarAddress.ID = CType(VARS_SM1TCP.VAR_DL_CHANNEL1, VARS_SM1TCP).ToString
+                    TheVarAddress.ID = VARS_SM1TCP.VAR_DL_CHANNEL1.ToString
                     TheVarAddress.EnumID = VARS_SM1TCP.VAR_DL_CHANNEL1
                     theVar = _vars.Add(theDevice, TheVarAddress)
                     theVar.ProtocolConfig.GetValuesFrom(theShortOperation)
                     CType(theVar, iVarToDriver).SetVarValueBehaviour(CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.BackgroundOnly Or CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.DataLogger)
-                    TheVarAddress.ID = CType(VARS_SM1TCP.VAR_DL_CHANNEL2, VARS_SM1TCP).ToString
+                    TheVarAddress.ID = VARS_SM1TCP.VAR_DL_CHANNEL2.ToString
                     TheVarAddress.EnumID = VARS_SM1TCP.VAR_DL_CHANNEL2
                     theVar = _vars.Add(theDevice, TheVarAddress)
                     theVar.ProtocolConfig.GetValuesFrom(theShortOperation)
                     CType(theVar, iVarToDriver).SetVarValueBehaviour(CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.BackgroundOnly Or CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.DataLogger)
-                    TheVarAddress.ID = CType(VARS_SM1TCP.VAR_DL_CHANNEL3, VARS_SM1TCP).ToString
+                    TheVarAddress.ID = VARS_SM1TCP.VAR_DL_CHANNEL3.ToString
                     TheVarAddress.EnumID = VARS_SM1TCP.VAR_DL_CHANNEL3
                     theVar = _vars.Add(theDevice, TheVarAddress)
                     theVar.ProtocolConfig.GetValuesFrom(theShortOperation)
@@ -775,16 +775,16 @@ Namespace Nodes.Devices
                     TheVarAddress.VarConfig = theVarConfig
 
                     'variabili simulate
-                    TheVarAddress.ID = CType(VARS_SM1TCP.VAR_SERIAL_NUMBER, VARS_SM1TCP).ToString
+                    TheVarAddress.ID = VARS_SM1TCP.VAR_SERIAL_NUMBER.ToString
                     TheVarAddress.EnumID = VARS_SM1TCP.VAR_SERIAL_NUMBER
                     theSimVar = New SimVarAnalog(Me, TheVarAddress)
                     theSimVar.ProtocolConfig.GetValuesFrom(theShortOperation)
-                    _vars.Add(CType(theSimVar, CALRAVEL.Vars.Var))
-                    TheVarAddress.ID = CType(VARS_SM1TCP.VAR_FIRMWARE_VERSION, VARS_SM1TCP).ToString
+                    _vars.Add(theSimVar)
+                    TheVarAddress.ID = VARS_SM1TCP.VAR_FIRMWARE_VERSION.ToString
                     TheVarAddress.EnumID = VARS_SM1TCP.VAR_FIRMWARE_VERSION
                     theSimVar = New SimVarAnalog(Me, TheVarAddress)
                     theSimVar.ProtocolConfig.GetValuesFrom(theShortOperation)
-                    _vars.Add(CType(theSimVar, CALRAVEL.Vars.Var))
+                    _vars.Add(theSimVar)
 
                 End With
 
