@@ -17,13 +17,13 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 			// Only the first monitored variable decides which branch runs, so every chain step
 			// below clears the list before adding the next variable, keeping exactly one entry at
 			// a time.
-			KeyValuePair<string, MonitoredVar> firstVar = ((KeyedList<string, MonitoredVar>)(object)_dws.Vars)[0];
+			KeyValuePair<string, MonitoredVar> firstVar = _dws.Vars[0];
 			string key = firstVar.Key;
 			switch (key)
 			{
 			case "VAR_PASSWORD_SET":
 			{
-				MonitoredVar monitoredVar = ((KeyedList<string, MonitoredVar>)(object)_dws.Vars)["VAR_PASSWORD_SET"];
+				MonitoredVar monitoredVar = _dws.Vars["VAR_PASSWORD_SET"];
 				// During a network scan each callback counts as one retry, and only after
 				// _netScanRetry of them does TimeoutRequest get a say. A true result from it ends
 				// this callback.
@@ -67,14 +67,14 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					SetUpdating(false, 3);
 					EnableCtls(true, 3);
 					Application.DoEvents();
-					((Control)(object)this).Enabled = true;
+					Enabled = true;
 					_dws.MonitorEnabled = false;
-					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
+					_dws.Vars.Clear();
 					selectedTab = 8;
 					Tabs[selectedTab].Visible = false;
 					Tabs[selectedTab].Enabled = true;
-					SetUcVisible(((Control)(object)ucManufacturer).Name);
-					((Control)(object)this).Enabled = true;
+					SetUcVisible(ucManufacturer.Name);
+					Enabled = true;
 					selectedTab = 5;
 					Tabs[selectedTab].Visible = true;
 					Tabs[selectedTab].Enabled = true;
@@ -88,7 +88,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					// "Attiva" is the device text for an enabled loop. Any other text unchecks the
 					// box.
 					ucManufacturer.chbLoopEnabled.Checked = LoopEnabled == "Attiva";
-					ucManufacturer.nuUpPwdRegister.Value = (decimal)PWD_Manufactorer_Reading;
+					ucManufacturer.nuUpPwdRegister.Value = PWD_Manufactorer_Reading;
 					NewTimer();
 					timerUrtBB.Enabled = true;
 					timerUrtBB.Start();
@@ -115,14 +115,14 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				// visible. No write is sent from here.
 				case Action.CalWizard:
 				case Action.Calibration:
-					((Control)(object)this).Enabled = true;
+					Enabled = true;
 					if (ucCalURT.Visible)
 					{
 						ucCalURT.Enabled = true;
 					}
 					if (ucCalPT100.Visible)
 					{
-						((Control)(object)ucCalPT100).Enabled = true;
+						ucCalPT100.Enabled = true;
 					}
 					_dws.MonitorEnabled = false;
 					SetWriting(false);
@@ -134,7 +134,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 			}
 			case "VAR_RS485_TERM_EN":
 			{
-				MonitoredVar monitoredVar = ((KeyedList<string, MonitoredVar>)(object)_dws.Vars)["VAR_RS485_TERM_EN"];
+				MonitoredVar monitoredVar = _dws.Vars["VAR_RS485_TERM_EN"];
 				if (_fromNetScan)
 				{
 					if (_RetryCounter < _netScanRetry)
@@ -151,7 +151,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
+				monitoredVar.ValueIsInUI = true;
 				// The value is shown for every read, but the success or error check runs only
 				// right after a terminating-resistor write.
 				if (ActionNow != Action.SettingsWritingTermRes)
@@ -162,7 +162,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				// does not report again.
 				ActionNow = Action.Settings;
 				bool flag = false;
-				_TerminalResistor = Convert.ToInt32(((object)_service.GetVarProp(_address, "VAR_RS485_TERM_EN", "Value")).ToString());
+				_TerminalResistor = Convert.ToInt32(_service.GetVarProp(_address, "VAR_RS485_TERM_EN", "Value").ToString());
 				flag = _TerminalResistor > 0;
 				// Any nonzero register value counts as enabled. The write is judged by comparing
 				// that with the checkbox the user set.
@@ -183,15 +183,15 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				SetUpdating(false, 1);
 				EnableCtls(true, 1);
 				Application.DoEvents();
-				((Control)(object)this).Enabled = true;
+				Enabled = true;
 				_dws.MonitorEnabled = false;
-				((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
+				_dws.Vars.Clear();
 				DatiSettingsLoaded = true;
 				break;
 			}
 			case "VAR_UR_OUT":
 			{
-				MonitoredVar monitoredVar = ((KeyedList<string, MonitoredVar>)(object)_dws.Vars)["VAR_UR_OUT"];
+				MonitoredVar monitoredVar = _dws.Vars["VAR_UR_OUT"];
 				if (_fromNetScan)
 				{
 					if (_RetryCounter < _netScanRetry)
@@ -216,9 +216,9 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					SetUpdating(false, 1);
 					EnableCtls(true, 1);
 					Application.DoEvents();
-					((Control)(object)this).Enabled = true;
+					Enabled = true;
 					_dws.MonitorEnabled = false;
-					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
+					_dws.Vars.Clear();
 					return;
 				}
 				switch (ActionNow)
@@ -236,7 +236,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 			}
 			case "VAR_PT100_OUT":
 			{
-				MonitoredVar monitoredVar = ((KeyedList<string, MonitoredVar>)(object)_dws.Vars)["VAR_PT100_OUT"];
+				MonitoredVar monitoredVar = _dws.Vars["VAR_PT100_OUT"];
 				if (_fromNetScan)
 				{
 					if (_RetryCounter < _netScanRetry)
@@ -264,9 +264,9 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 						SetUpdating(false, 1);
 						EnableCtls(true, 1);
 						Application.DoEvents();
-						((Control)(object)this).Enabled = true;
+						Enabled = true;
 						_dws.MonitorEnabled = false;
-						((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
+						_dws.Vars.Clear();
 						return;
 					}
 					switch (ActionNow)
@@ -282,7 +282,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 						SetUpdating(false, 3);
 						EnableCtls(true, 3);
 						Application.DoEvents();
-						((Control)(object)this).Enabled = true;
+						Enabled = true;
 						_dws.MonitorEnabled = false;
 						break;
 					}
@@ -307,7 +307,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 			}
 			case "VAR_T_OUT":
 			{
-				MonitoredVar monitoredVar = ((KeyedList<string, MonitoredVar>)(object)_dws.Vars)["VAR_T_OUT"];
+				MonitoredVar monitoredVar = _dws.Vars["VAR_T_OUT"];
 				if (_fromNetScan)
 				{
 					if (_RetryCounter < _netScanRetry)
@@ -339,7 +339,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					SetUpdating(false, 3);
 					EnableCtls(true, 3);
 					Application.DoEvents();
-					((Control)(object)this).Enabled = true;
+					Enabled = true;
 					_dws.MonitorEnabled = false;
 					break;
 				}
@@ -347,7 +347,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 			}
 			case "VAR_SENSOR_TYPE":
 			{
-				MonitoredVar monitoredVar = ((KeyedList<string, MonitoredVar>)(object)_dws.Vars)["VAR_SENSOR_TYPE"];
+				MonitoredVar monitoredVar = _dws.Vars["VAR_SENSOR_TYPE"];
 				if (_fromNetScan)
 				{
 					if (_RetryCounter < _netScanRetry)
@@ -364,10 +364,10 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
+				monitoredVar.ValueIsInUI = true;
 				// The raw value is stored twice. _SensorType keeps the device code, while
 				// SensorType may be overwritten below with the display name.
-				string sensorType = ((object)_service.GetVarProp(_address, "VAR_SENSOR_TYPE", "Value")).ToString();
+				string sensorType = _service.GetVarProp(_address, "VAR_SENSOR_TYPE", "Value").ToString();
 				_SensorType = sensorType;
 				SensorType = sensorType;
 				// Device codes map to display names: "0" becomes "Urt Singola", "1" becomes "Urt
@@ -392,7 +392,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				if (ActionNow == Action.Manufactorer)
 				{
 					_dws.MonitorEnabled = false;
-					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
+					_dws.Vars.Clear();
 					switch (SensorType)
 					{
 					case "0":
@@ -418,7 +418,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 						Application.DoEvents();
 						ViewManuLogin();
 						Application.DoEvents();
-						((Control)(object)this).Enabled = true;
+						Enabled = true;
 						Application.DoEvents();
 						PulsantiManufactorer(true);
 						ActionNow = Action.ManufLogin;
@@ -442,7 +442,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 						MessageBox.Show("Errore di Scrittura SENSOR_TYPE.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Hand);
 						ucManufacturer.cbSensorType.Text = previousSensorType;
 						AddSecWriting = (DateTime.Now - DateTime.Now).Seconds;
-						((Control)(object)this).Enabled = true;
+						Enabled = true;
 						ActionNow = Action.ManufLogin;
 						PulsantiManufactorer(true);
 						SetWriting(false);
@@ -454,8 +454,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					// list is swapped, and restarted only after _initTime is reset so the timeout
 					// counts from the new read.
 					_dws.MonitorEnabled = false;
-					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
-					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Add("VAR_LOOP_ENABLED", new MonitoredVar("VAR_LOOP_ENABLED", _address, _service));
+					_dws.Vars.Clear();
+					_dws.Vars.Add("VAR_LOOP_ENABLED", new MonitoredVar("VAR_LOOP_ENABLED", _address, _service));
 					_initTime = DateTime.Now;
 					_dws.MonitorEnabled = true;
 				}
@@ -463,7 +463,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 			}
 			case "VAR_LOOP_ENABLED":
 			{
-				MonitoredVar monitoredVar = ((KeyedList<string, MonitoredVar>)(object)_dws.Vars)["VAR_LOOP_ENABLED"];
+				MonitoredVar monitoredVar = _dws.Vars["VAR_LOOP_ENABLED"];
 				if (_fromNetScan)
 				{
 					if (_RetryCounter < _netScanRetry)
@@ -487,9 +487,9 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				if (ActionNow == Action.Manufactorer)
 				{
 					_dws.MonitorEnabled = false;
-					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
-					((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
-					_LoopEnabled = ((object)_service.GetVarProp(_address, "VAR_LOOP_ENABLED", "Value")).ToString();
+					_dws.Vars.Clear();
+					monitoredVar.ValueIsInUI = true;
+					_LoopEnabled = _service.GetVarProp(_address, "VAR_LOOP_ENABLED", "Value").ToString();
 					LoopEnabled = _LoopEnabled;
 					DatiSetupLoaded = false;
 					// Only the exact text "Attiva" enables the loop. Empty or unknown text is
@@ -505,19 +505,19 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 						bool_chbLoopEnabled = false;
 					}
 					AddSecWriting = (DateTime.Now - DateTime.Now).Seconds;
-					((Control)(object)this).Enabled = true;
-					Warning_Error_Messages(((Control)(object)ucManufacturer).Name, "LOOP_ENABLED", false);
+					Enabled = true;
+					Warning_Error_Messages(ucManufacturer.Name, "LOOP_ENABLED", false);
 					ActionNow = Action.ManufLogin;
 					PulsantiManufactorer(true);
 				}
 				else
 				{
-					((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
-					_LoopEnabled = ((object)_service.GetVarProp(_address, "VAR_LOOP_ENABLED", "Value")).ToString();
+					monitoredVar.ValueIsInUI = true;
+					_LoopEnabled = _service.GetVarProp(_address, "VAR_LOOP_ENABLED", "Value").ToString();
 					bool_chbLoopEnabled = _LoopEnabled == "Attiva";
 					_dws.MonitorEnabled = false;
-					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
-					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Add("VARS_FD_OVERVIEW", new MonitoredVar("VARS_FD_OVERVIEW", _address, _service));
+					_dws.Vars.Clear();
+					_dws.Vars.Add("VARS_FD_OVERVIEW", new MonitoredVar("VARS_FD_OVERVIEW", _address, _service));
 					_initTime = DateTime.Now;
 					_dws.MonitorEnabled = true;
 				}
@@ -525,7 +525,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 			}
 			case "VARS_FD_OVERVIEW":
 			{
-				MonitoredVar monitoredVar = ((KeyedList<string, MonitoredVar>)(object)_dws.Vars)["VARS_FD_OVERVIEW"];
+				MonitoredVar monitoredVar = _dws.Vars["VARS_FD_OVERVIEW"];
 				if (_fromNetScan)
 				{
 					if (_RetryCounter < _netScanRetry)
@@ -542,10 +542,10 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
+				monitoredVar.ValueIsInUI = true;
 				string revision = string.Empty;
-				ucOverView.lModuloNameValue.Text = ((object)_service.GetVarProp(_address, "VAR_HW_MODEL", "Value")).ToString();
-				revision = ((object)_service.GetVarProp(_address, "VAR_FW_REVISION", "Value")).ToString();
+				ucOverView.lModuloNameValue.Text = _service.GetVarProp(_address, "VAR_HW_MODEL", "Value").ToString();
+				revision = _service.GetVarProp(_address, "VAR_FW_REVISION", "Value").ToString();
 				ucOverView.lFirmwareRevisionValue.Text = revision;
 				// Revision digits become a version string. A three-digit "105" shows as "01.05", a
 				// four-digit "1203" as "12.03", and other lengths stay raw.
@@ -557,7 +557,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				{
 					ucOverView.lFirmwareRevisionValue.Text = revision.Substring(0, 2) + "." + revision.Substring(2);
 				}
-				revision = ((object)_service.GetVarProp(_address, "VAR_HW_REVISION", "Value")).ToString();
+				revision = _service.GetVarProp(_address, "VAR_HW_REVISION", "Value").ToString();
 				ucOverView.lHardwareRevisionValue.Text = revision;
 				if (revision.Trim().Length == 3)
 				{
@@ -570,8 +570,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				// The next chain step is queued before the warning check below, which reads only
 				// the labels already filled in.
 				_dws.MonitorEnabled = false;
-				((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
-				((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Add("VAR_HW_UUID", new MonitoredVar("VAR_HW_UUID", _address, _service));
+				_dws.Vars.Clear();
+				_dws.Vars.Add("VAR_HW_UUID", new MonitoredVar("VAR_HW_UUID", _address, _service));
 				_initTime = DateTime.Now;
 				_dws.MonitorEnabled = true;
 				revision = null;
@@ -594,7 +594,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 			}
 			case "VAR_HW_UUID":
 			{
-				MonitoredVar monitoredVar = ((KeyedList<string, MonitoredVar>)(object)_dws.Vars)["VAR_HW_UUID"];
+				MonitoredVar monitoredVar = _dws.Vars["VAR_HW_UUID"];
 				if (_fromNetScan)
 				{
 					if (_RetryCounter < _netScanRetry)
@@ -611,23 +611,23 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
-				ucOverView.lUniqueID_Value.Text = ((object)_service.GetVarProp(_address, "VAR_HW_UUID", "Value")).ToString();
+				monitoredVar.ValueIsInUI = true;
+				ucOverView.lUniqueID_Value.Text = _service.GetVarProp(_address, "VAR_HW_UUID", "Value").ToString();
 				_dws.MonitorEnabled = false;
-				((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
+				_dws.Vars.Clear();
 				// The busy indicator for group 3 is turned on here and is turned off by a later
 				// step of the overview chain.
 				SetUpdating(true, 3);
 				_dws.MonitorEnabled = false;
-				((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
-				((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Add("VAR_SENSOR_SN", new MonitoredVar("VAR_SENSOR_SN", _address, _service));
+				_dws.Vars.Clear();
+				_dws.Vars.Add("VAR_SENSOR_SN", new MonitoredVar("VAR_SENSOR_SN", _address, _service));
 				_initTime = DateTime.Now;
 				_dws.MonitorEnabled = true;
 				break;
 			}
 			case "VARS_FD_REALTIME1":
 			{
-				MonitoredVar monitoredVar = ((KeyedList<string, MonitoredVar>)(object)_dws.Vars)["VARS_FD_REALTIME1"];
+				MonitoredVar monitoredVar = _dws.Vars["VARS_FD_REALTIME1"];
 				if (_fromNetScan)
 				{
 					if (_RetryCounter < _netScanRetry)
@@ -644,16 +644,16 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
+				monitoredVar.ValueIsInUI = true;
 				if (SensorType == "Urt Singola" || SensorType == "Urt Doppia")
 				{
-					ucRealTime.lTempValue.Text = ((object)_service.GetVarProp(_address, "VAR_T_OUT", "Value")).ToString();
-					ucRealTime.lURValue.Text = ((object)_service.GetVarProp(_address, "VAR_UR_OUT", "Value")).ToString();
-					ucRealTime.lDewPoint_Value.Text = ((object)_service.GetVarProp(_address, "VAR_DP_OUT", "Value")).ToString();
+					ucRealTime.lTempValue.Text = _service.GetVarProp(_address, "VAR_T_OUT", "Value").ToString();
+					ucRealTime.lURValue.Text = _service.GetVarProp(_address, "VAR_UR_OUT", "Value").ToString();
+					ucRealTime.lDewPoint_Value.Text = _service.GetVarProp(_address, "VAR_DP_OUT", "Value").ToString();
 				}
 				if (SensorType == "PT100")
 				{
-					ucRealTime.lTempValue.Text = ((object)_service.GetVarProp(_address, "VAR_PT100_OUT", "Value")).ToString();
+					ucRealTime.lTempValue.Text = _service.GetVarProp(_address, "VAR_PT100_OUT", "Value").ToString();
 				}
 				// The loop state picks the follow-up block. "Disattiva" reads the digital output
 				// types, "Attiva" reads the loop types, and other text either repeats this block
@@ -669,7 +669,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					}
 					else
 					{
-						ucRealTime.lDo1StatusValue.Text = ((object)_service.GetVarProp(_address, "VAR_DO1_STATUS", "Value")).ToString();
+						ucRealTime.lDo1StatusValue.Text = _service.GetVarProp(_address, "VAR_DO1_STATUS", "Value").ToString();
 					}
 					if (ucRealTime.lDo2TypeValue.Text == "DISABLED")
 					{
@@ -677,30 +677,30 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					}
 					else
 					{
-						ucRealTime.lDo2StatusValue.Text = ((object)_service.GetVarProp(_address, "VAR_DO2_STATUS", "Value")).ToString();
+						ucRealTime.lDo2StatusValue.Text = _service.GetVarProp(_address, "VAR_DO2_STATUS", "Value").ToString();
 					}
 					_dws.MonitorEnabled = false;
-					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
-					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Add("VARS_FD_REALTIME2", new MonitoredVar("VARS_FD_REALTIME2", _address, _service));
-					((Control)(object)this).Enabled = _polling;
+					_dws.Vars.Clear();
+					_dws.Vars.Add("VARS_FD_REALTIME2", new MonitoredVar("VARS_FD_REALTIME2", _address, _service));
+					Enabled = _polling;
 					_initTime = DateTime.Now;
 					_dws.MonitorEnabled = true;
 				}
 				else if (LoopEnabled == "Attiva")
 				{
 					_dws.MonitorEnabled = false;
-					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
-					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Add("VARS_FD_REALTIME3", new MonitoredVar("VARS_FD_REALTIME3", _address, _service));
-					((Control)(object)this).Enabled = _polling;
+					_dws.Vars.Clear();
+					_dws.Vars.Add("VARS_FD_REALTIME3", new MonitoredVar("VARS_FD_REALTIME3", _address, _service));
+					Enabled = _polling;
 					_initTime = DateTime.Now;
 					_dws.MonitorEnabled = true;
 				}
 				else if (_polling)
 				{
-					((Control)(object)this).Enabled = true;
+					Enabled = true;
 					_dws.MonitorEnabled = false;
-					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
-					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Add("VARS_FD_REALTIME1", new MonitoredVar("VARS_FD_REALTIME1", _address, _service));
+					_dws.Vars.Clear();
+					_dws.Vars.Add("VARS_FD_REALTIME1", new MonitoredVar("VARS_FD_REALTIME1", _address, _service));
 					_initTime = DateTime.Now;
 					_dws.MonitorEnabled = true;
 				}
@@ -710,15 +710,15 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					SetUpdating(false, 1);
 					EnableCtls(true, 1);
 					Application.DoEvents();
-					((Control)(object)this).Enabled = true;
+					Enabled = true;
 					_dws.MonitorEnabled = false;
-					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
+					_dws.Vars.Clear();
 				}
 				break;
 			}
 			case "VARS_FD_REALTIME2":
 			{
-				MonitoredVar monitoredVar = ((KeyedList<string, MonitoredVar>)(object)_dws.Vars)["VARS_FD_REALTIME2"];
+				MonitoredVar monitoredVar = _dws.Vars["VARS_FD_REALTIME2"];
 				if (_fromNetScan)
 				{
 					if (_RetryCounter < _netScanRetry)
@@ -735,9 +735,9 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
-				ucRealTime.lDo1TypeValue.Text = ((object)_service.GetVarProp(_address, "VAR_DO1_TYPE", "Value")).ToString();
-				ucRealTime.lDo2TypeValue.Text = ((object)_service.GetVarProp(_address, "VAR_DO2_TYPE", "Value")).ToString();
+				monitoredVar.ValueIsInUI = true;
+				ucRealTime.lDo1TypeValue.Text = _service.GetVarProp(_address, "VAR_DO1_TYPE", "Value").ToString();
+				ucRealTime.lDo2TypeValue.Text = _service.GetVarProp(_address, "VAR_DO2_TYPE", "Value").ToString();
 				if (ucRealTime.lDo1TypeValue.Text == "DISABLED")
 				{
 					ucRealTime.lDo1StatusValue.Text = " - ";
@@ -755,20 +755,20 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				if (_polling)
 				{
 					_dws.MonitorEnabled = false;
-					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
-					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Add("VARS_FD_REALTIME1", new MonitoredVar("VARS_FD_REALTIME1", _address, _service));
+					_dws.Vars.Clear();
+					_dws.Vars.Add("VARS_FD_REALTIME1", new MonitoredVar("VARS_FD_REALTIME1", _address, _service));
 					_initTime = DateTime.Now;
 					_dws.MonitorEnabled = true;
 					return;
 				}
-				((Control)(object)this).Enabled = true;
+				Enabled = true;
 				_dws.MonitorEnabled = false;
-				((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
+				_dws.Vars.Clear();
 				break;
 			}
 			case "VARS_FD_REALTIME3":
 			{
-				MonitoredVar monitoredVar = ((KeyedList<string, MonitoredVar>)(object)_dws.Vars)["VARS_FD_REALTIME3"];
+				MonitoredVar monitoredVar = _dws.Vars["VARS_FD_REALTIME3"];
 				if (_fromNetScan)
 				{
 					if (_RetryCounter < _netScanRetry)
@@ -785,22 +785,22 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
+				monitoredVar.ValueIsInUI = true;
 				// With the loop active, the DO labels are reused to show the loop types, and
 				// REALTIME4 fills the status labels with loop currents.
-				ucRealTime.lDo1TypeValue.Text = ((object)_service.GetVarProp(_address, "VAR_LOOP1_TYPE", "Value")).ToString();
-				ucRealTime.lDo2TypeValue.Text = ((object)_service.GetVarProp(_address, "VAR_LOOP2_TYPE", "Value")).ToString();
+				ucRealTime.lDo1TypeValue.Text = _service.GetVarProp(_address, "VAR_LOOP1_TYPE", "Value").ToString();
+				ucRealTime.lDo2TypeValue.Text = _service.GetVarProp(_address, "VAR_LOOP2_TYPE", "Value").ToString();
 				_dws.MonitorEnabled = false;
-				((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
-				((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Add("VARS_FD_REALTIME4", new MonitoredVar("VARS_FD_REALTIME4", _address, _service));
-				((Control)(object)this).Enabled = _polling;
+				_dws.Vars.Clear();
+				_dws.Vars.Add("VARS_FD_REALTIME4", new MonitoredVar("VARS_FD_REALTIME4", _address, _service));
+				Enabled = _polling;
 				_initTime = DateTime.Now;
 				_dws.MonitorEnabled = true;
 				break;
 			}
 			case "VARS_FD_REALTIME4":
 			{
-				MonitoredVar monitoredVar = ((KeyedList<string, MonitoredVar>)(object)_dws.Vars)["VARS_FD_REALTIME4"];
+				MonitoredVar monitoredVar = _dws.Vars["VARS_FD_REALTIME4"];
 				if (_fromNetScan)
 				{
 					if (_RetryCounter < _netScanRetry)
@@ -817,7 +817,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
+				monitoredVar.ValueIsInUI = true;
 				// The "DISABLED" test relies on the type text set by REALTIME3 just before.
 				if (ucRealTime.lDo1TypeValue.Text == "DISABLED")
 				{
@@ -825,7 +825,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				}
 				else
 				{
-					ucRealTime.lDo1StatusValue.Text = ((object)_service.GetVarProp(_address, "VAR_LOOP1_MA", "Value")).ToString();
+					ucRealTime.lDo1StatusValue.Text = _service.GetVarProp(_address, "VAR_LOOP1_MA", "Value").ToString();
 				}
 				if (ucRealTime.lDo2TypeValue.Text == "DISABLED")
 				{
@@ -833,14 +833,14 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				}
 				else
 				{
-					ucRealTime.lDo2StatusValue.Text = ((object)_service.GetVarProp(_address, "VAR_LOOP2_MA", "Value")).ToString();
+					ucRealTime.lDo2StatusValue.Text = _service.GetVarProp(_address, "VAR_LOOP2_MA", "Value").ToString();
 				}
 				if (_polling)
 				{
-					((Control)(object)this).Enabled = true;
+					Enabled = true;
 					_dws.MonitorEnabled = false;
-					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
-					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Add("VARS_FD_REALTIME1", new MonitoredVar("VARS_FD_REALTIME1", _address, _service));
+					_dws.Vars.Clear();
+					_dws.Vars.Add("VARS_FD_REALTIME1", new MonitoredVar("VARS_FD_REALTIME1", _address, _service));
 					_initTime = DateTime.Now;
 					_dws.MonitorEnabled = true;
 					return;
@@ -849,14 +849,14 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				SetUpdating(false, 1);
 				EnableCtls(true, 1);
 				Application.DoEvents();
-				((Control)(object)this).Enabled = true;
+				Enabled = true;
 				_dws.MonitorEnabled = false;
-				((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
+				_dws.Vars.Clear();
 				break;
 			}
 			case "VARS_FD_SETTINGS":
 			{
-				MonitoredVar monitoredVar = ((KeyedList<string, MonitoredVar>)(object)_dws.Vars)["VARS_FD_SETTINGS"];
+				MonitoredVar monitoredVar = _dws.Vars["VARS_FD_SETTINGS"];
 				if (_fromNetScan)
 				{
 					if (_RetryCounter < _netScanRetry)
@@ -873,16 +873,16 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
+				monitoredVar.ValueIsInUI = true;
 				ucSettings.nuUpSetDevID.Value = Convert.ToInt32(_service.GetVarProp(_address, "VAR_RS485_SLAVE_ADDR", "Value"));
 				// The cached serial settings are taken back from the controls, so a device value
 				// missing from a combo box leaves the cache null or makes the parse fail.
 				_DeviceID = int.Parse(ucSettings.nuUpSetDevID.Value.ToString());
-				ucSettings.cbBuadrate.SelectedItem = ((object)_service.GetVarProp(_address, "VAR_RS485_BAUDRATE", "Value")).ToString();
+				ucSettings.cbBuadrate.SelectedItem = _service.GetVarProp(_address, "VAR_RS485_BAUDRATE", "Value").ToString();
 				_BaudRate = (string)ucSettings.cbBuadrate.SelectedItem;
-				ucSettings.cbDataBIT.SelectedItem = ((object)_service.GetVarProp(_address, "VAR_RS485_DATABITS", "Value")).ToString();
+				ucSettings.cbDataBIT.SelectedItem = _service.GetVarProp(_address, "VAR_RS485_DATABITS", "Value").ToString();
 				_DataBits = int.Parse((string)ucSettings.cbDataBIT.SelectedItem);
-				string parity = ((object)_service.GetVarProp(_address, "VAR_RS485_PARITY", "Value")).ToString();
+				string parity = _service.GetVarProp(_address, "VAR_RS485_PARITY", "Value").ToString();
 				// Device parity words are mapped to combo box items: "NO PARITY" to NONE,
 				// "DISPARI" to ODD, "PARI" to EVEN. Any other word leaves the previous selection
 				// in place.
@@ -899,24 +899,24 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					break;
 				}
 				_Parity = (string)ucSettings.cbParity.SelectedItem;
-				ucSettings.cbStopBit.SelectedItem = ((object)_service.GetVarProp(_address, "VAR_RS485_STOPBIT", "Value")).ToString();
+				ucSettings.cbStopBit.SelectedItem = _service.GetVarProp(_address, "VAR_RS485_STOPBIT", "Value").ToString();
 				_StopBit = ucSettings.cbStopBit.SelectedItem.ToString();
-				_TerminalResistor = Convert.ToInt32(((object)_service.GetVarProp(_address, "VAR_RS485_TERM_EN", "Value")).ToString());
+				_TerminalResistor = Convert.ToInt32(_service.GetVarProp(_address, "VAR_RS485_TERM_EN", "Value").ToString());
 				ucSettings.chbTerminalResistor.Checked = _TerminalResistor > 0;
 				chbTerminalResistorChecked = ucSettings.chbTerminalResistor.Checked;
 				Application.DoEvents();
 				SetUpdating(false, 1);
 				EnableCtls(true, 1);
 				Application.DoEvents();
-				((Control)(object)this).Enabled = true;
+				Enabled = true;
 				_dws.MonitorEnabled = false;
-				((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
+				_dws.Vars.Clear();
 				DatiSettingsLoaded = true;
 				break;
 			}
 			case "VARS_FD_SETUP_LOOP":
 			{
-				MonitoredVar monitoredVar = ((KeyedList<string, MonitoredVar>)(object)_dws.Vars)["VARS_FD_SETUP_LOOP"];
+				MonitoredVar monitoredVar = _dws.Vars["VARS_FD_SETUP_LOOP"];
 				if (_fromNetScan)
 				{
 					if (_RetryCounter < _netScanRetry)
@@ -933,8 +933,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
-				string loopType = ((object)_service.GetVarProp(_address, "VAR_LOOP1_TYPE", "Value")).ToString();
+				monitoredVar.ValueIsInUI = true;
+				string loopType = _service.GetVarProp(_address, "VAR_LOOP1_TYPE", "Value").ToString();
 				// Several device names map to one combo box item. "T_OUT", "PT100_OUT" and "TEMP"
 				// all become TEMP, and "DP_OUT" and "DEW POINT" both become DEW POINT. An unknown
 				// name keeps the previous selection.
@@ -957,7 +957,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					break;
 				}
 				LOOP1_TYPE_Value = ucLoop.cbTypeLoop1.Text;
-				loopType = ((object)_service.GetVarProp(_address, "VAR_LOOP2_TYPE", "Value")).ToString();
+				loopType = _service.GetVarProp(_address, "VAR_LOOP2_TYPE", "Value").ToString();
 				switch (loopType)
 				{
 				case "DISABLED":
@@ -977,7 +977,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					break;
 				}
 				LOOP2_TYPE_Value = ucLoop.cbTypeLoop2.Text;
-				string lowValue = ((object)_service.GetVarProp(_address, "VAR_LOOP1_LOW", "Value")).ToString();
+				string lowValue = _service.GetVarProp(_address, "VAR_LOOP1_LOW", "Value").ToString();
 				// For a disabled loop the numeric control keeps its old value, and a dash label is
 				// brought in front of it.
 				if (LOOP1_TYPE_Value == "DISABLED")
@@ -997,7 +997,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					ucLoop.valorePrec_nuUpDown4mA_Loop1 = Convert.ToDecimal(ConvertWord2Short((ushort)Convert.ToSingle(lowValue))) / 10m;
 				}
 				LOOP1_LOW_Value = ucLoop.nuUpDown4mA_Loop1.Value;
-				lowValue = ((object)_service.GetVarProp(_address, "VAR_LOOP2_LOW", "Value")).ToString();
+				lowValue = _service.GetVarProp(_address, "VAR_LOOP2_LOW", "Value").ToString();
 				if (LOOP2_TYPE_Value == "DISABLED")
 				{
 					ucLoop.lbMenoIn_nuUpDown4mA_Loop2.Visible = true;
@@ -1010,7 +1010,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					ucLoop.valorePrec_nuUpDown4mA_Loop2 = Convert.ToDecimal(ConvertWord2Short((ushort)Convert.ToSingle(lowValue))) / 10m;
 				}
 				LOOP2_LOW_Value = ucLoop.nuUpDown4mA_Loop2.Value;
-				string highValue = ((object)_service.GetVarProp(_address, "VAR_LOOP1_HIGH", "Value")).ToString();
+				string highValue = _service.GetVarProp(_address, "VAR_LOOP1_HIGH", "Value").ToString();
 				if (LOOP1_TYPE_Value == "DISABLED")
 				{
 					ucLoop.lbMenoIn_nuUpDown20mA_Loop1.Visible = true;
@@ -1025,7 +1025,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					ucLoop.cbAlarmLoop1.Enabled = true;
 				}
 				LOOP1_HIGH_Value = ucLoop.nuUpDown20mA_Loop1.Value;
-				highValue = ((object)_service.GetVarProp(_address, "VAR_LOOP2_HIGH", "Value")).ToString();
+				highValue = _service.GetVarProp(_address, "VAR_LOOP2_HIGH", "Value").ToString();
 				if (LOOP2_TYPE_Value == "DISABLED")
 				{
 					ucLoop.lbMenoIn_nuUpDown20mA_Loop2.Visible = true;
@@ -1049,7 +1049,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					ucLoop.lbMenoIn_cbAlarmLoop1.Visible = false;
 					ucLoop.cbAlarmLoop1.Enabled = true;
 				}
-				ucLoop.cbAlarmLoop1.SelectedItem = ((object)_service.GetVarProp(_address, "VAR_LOOP1_BREAK", "Value")).ToString();
+				ucLoop.cbAlarmLoop1.SelectedItem = _service.GetVarProp(_address, "VAR_LOOP1_BREAK", "Value").ToString();
 				LOOP1_BREAK_Value = ucLoop.cbAlarmLoop1.Text;
 				if (LOOP2_TYPE_Value == "DISABLED")
 				{
@@ -1062,15 +1062,15 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					ucLoop.lbMenoIn_cbAlarmLoop2.Visible = false;
 					ucLoop.cbAlarmLoop2.Enabled = true;
 				}
-				ucLoop.cbAlarmLoop2.SelectedItem = ((object)_service.GetVarProp(_address, "VAR_LOOP2_BREAK", "Value")).ToString();
+				ucLoop.cbAlarmLoop2.SelectedItem = _service.GetVarProp(_address, "VAR_LOOP2_BREAK", "Value").ToString();
 				LOOP2_BREAK_Value = ucLoop.cbAlarmLoop2.Text;
 				Application.DoEvents();
 				SetUpdating(false, 1);
 				EnableCtls(true, 1);
 				Application.DoEvents();
-				((Control)(object)this).Enabled = true;
+				Enabled = true;
 				_dws.MonitorEnabled = false;
-				((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
+				_dws.Vars.Clear();
 				DatiSetupLoaded = true;
 				// After a write, this reread decides success. The combo box and numeric controls
 				// were just reloaded from the device and are compared with the cached values.
@@ -1102,7 +1102,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 			}
 			case "VARS_FD_SETUP_OUTPUT":
 			{
-				MonitoredVar monitoredVar = ((KeyedList<string, MonitoredVar>)(object)_dws.Vars)["VARS_FD_SETUP_OUTPUT"];
+				MonitoredVar monitoredVar = _dws.Vars["VARS_FD_SETUP_OUTPUT"];
 				if (_fromNetScan)
 				{
 					if (_RetryCounter < _netScanRetry)
@@ -1119,24 +1119,24 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
+				monitoredVar.ValueIsInUI = true;
 				// In plain Setup both outputs are reloaded. After a write only the written output
 				// is refreshed, so unsaved edits to the other output survive.
 				bool output1 = ActionNow == Action.Setup1Writing || ActionNow == Action.Setup;
 				bool output2 = ActionNow == Action.Setup2Writing || ActionNow == Action.Setup;
 				if (output1)
 				{
-					ucOutput.cbTypeOutput1.SelectedItem = ((object)_service.GetVarProp(_address, "VAR_DO1_TYPE", "Value")).ToString();
+					ucOutput.cbTypeOutput1.SelectedItem = _service.GetVarProp(_address, "VAR_DO1_TYPE", "Value").ToString();
 					DO1_TYPE_Value = ucOutput.cbTypeOutput1.Text;
 				}
 				if (output2)
 				{
-					ucOutput.cbTypeOutput2.SelectedItem = ((object)_service.GetVarProp(_address, "VAR_DO2_TYPE", "Value")).ToString();
+					ucOutput.cbTypeOutput2.SelectedItem = _service.GetVarProp(_address, "VAR_DO2_TYPE", "Value").ToString();
 					DO2_TYPE_Value = ucOutput.cbTypeOutput2.Text;
 				}
 				// The DO1 threshold and hysteresis are read even when only output 2 is refreshed.
 				// They are used only inside the output1 branches.
-				string threshold = ((object)_service.GetVarProp(_address, "VAR_DO1_THRESHOLD", "Value")).ToString();
+				string threshold = _service.GetVarProp(_address, "VAR_DO1_THRESHOLD", "Value").ToString();
 				if (output1)
 				{
 					ucOutput.nuUpDownThreshold_Output1.Value = Convert.ToDecimal(ConvertWord2Short((ushort)Convert.ToSingle(threshold))) / 10m;
@@ -1145,12 +1145,12 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				}
 				if (output2)
 				{
-					threshold = ((object)_service.GetVarProp(_address, "VAR_DO2_THRESHOLD", "Value")).ToString();
+					threshold = _service.GetVarProp(_address, "VAR_DO2_THRESHOLD", "Value").ToString();
 					ucOutput.nuUpDownThreshold_Output2.Value = Convert.ToDecimal(ConvertWord2Short((ushort)Convert.ToSingle(threshold))) / 10m;
 					DO2_THRESHOLD_Value = ucOutput.nuUpDownThreshold_Output2.Value;
 					ucOutput.valorePrec_nuUpDownThreshold_Output2 = Convert.ToDecimal(ConvertWord2Short((ushort)Convert.ToSingle(threshold))) / 10m;
 				}
-				string hysteresis = ((object)_service.GetVarProp(_address, "VAR_DO1_HYSTERESIS", "Value")).ToString();
+				string hysteresis = _service.GetVarProp(_address, "VAR_DO1_HYSTERESIS", "Value").ToString();
 				if (output1)
 				{
 					ucOutput.nuUpDownHysteresis_Output1.Value = Convert.ToDecimal(ConvertWord2Short((ushort)Convert.ToSingle(hysteresis))) / 10m;
@@ -1159,7 +1159,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				}
 				if (output2)
 				{
-					hysteresis = ((object)_service.GetVarProp(_address, "VAR_DO2_HYSTERESIS", "Value")).ToString();
+					hysteresis = _service.GetVarProp(_address, "VAR_DO2_HYSTERESIS", "Value").ToString();
 					ucOutput.nuUpDownHysteresis_Output2.Value = Convert.ToDecimal(ConvertWord2Short((ushort)Convert.ToSingle(hysteresis))) / 10m;
 					DO2_HYSTERESIS_Value = ucOutput.nuUpDownHysteresis_Output2.Value;
 					ucOutput.valorePrec_nuUpDownHysteresis_Output2 = Convert.ToDecimal(ConvertWord2Short((ushort)Convert.ToSingle(hysteresis))) / 10m;
@@ -1200,9 +1200,9 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				SetUpdating(false, 1);
 				EnableCtls(true, 1);
 				Application.DoEvents();
-				((Control)(object)this).Enabled = true;
+				Enabled = true;
 				_dws.MonitorEnabled = false;
-				((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
+				_dws.Vars.Clear();
 				DatiSetupLoaded = true;
 				// Success is judged by comparing the reloaded controls with the cached values.
 				// SelectedItem must not be null here, or ToString throws.
@@ -1234,7 +1234,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 			}
 			case "VARS_FD_CAL_PT100":
 			{
-				MonitoredVar monitoredVar = ((KeyedList<string, MonitoredVar>)(object)_dws.Vars)["VARS_FD_CAL_PT100"];
+				MonitoredVar monitoredVar = _dws.Vars["VARS_FD_CAL_PT100"];
 				if (_fromNetScan)
 				{
 					if (_RetryCounter < _netScanRetry)
@@ -1251,7 +1251,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
+				monitoredVar.ValueIsInUI = true;
 				// The check runs before the gain and offset are reread below. It compares the text
 				// the user wrote with the values cached from the previous read.
 				if (ActionNow == Action.SetCalParams_PT100)
@@ -1267,30 +1267,30 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					{
 						MessageBox.Show("Errore Calibrazione Sensore Umidità.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Hand);
 					}
-					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
+					_dws.Vars.Clear();
 					_dws.MonitorEnabled = false;
-					((Control)(object)ucCalPT100).Enabled = true;
-					((Control)(object)this).Enabled = true;
+					ucCalPT100.Enabled = true;
+					Enabled = true;
 					AddSecWriting = (DateTime.Now - DateTime.Now).Seconds;
 				}
 				// The device value is unboxed straight to float, so the property must hold a boxed
 				// float or the cast throws.
-				PT100_GAIN_Value = (float)(object)_service.GetVarProp(_address, "VAR_PT100_GAIN", "Value");
+				PT100_GAIN_Value = (float)_service.GetVarProp(_address, "VAR_PT100_GAIN", "Value");
 				ucCalPT100.tbGain_PT100.Text = PT100_GAIN_Value.ToString(CultureInfo.InvariantCulture);
-				PT100_OFFSET_Value = (float)(object)_service.GetVarProp(_address, "VAR_PT100_OFFSET", "Value");
+				PT100_OFFSET_Value = (float)_service.GetVarProp(_address, "VAR_PT100_OFFSET", "Value");
 				ucCalPT100.tbOffset_PT100.Text = PT100_OFFSET_Value.ToString(CultureInfo.InvariantCulture);
 				Application.DoEvents();
 				SetUpdating(false, 1);
 				EnableCtls(true, 1);
 				Application.DoEvents();
-				((Control)(object)this).Enabled = true;
+				Enabled = true;
 				_dws.MonitorEnabled = false;
-				((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
+				_dws.Vars.Clear();
 				break;
 			}
 			case "VARS_FD_CAL_URT":
 			{
-				MonitoredVar monitoredVar = ((KeyedList<string, MonitoredVar>)(object)_dws.Vars)["VARS_FD_CAL_URT"];
+				MonitoredVar monitoredVar = _dws.Vars["VARS_FD_CAL_URT"];
 				if (_fromNetScan)
 				{
 					if (_RetryCounter < _netScanRetry)
@@ -1307,7 +1307,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					return;
 				}
 				_RetryCounter = 0;
-				((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
+				monitoredVar.ValueIsInUI = true;
 				// The three URT actions are tested one after another. Each resets ActionNow to
 				// Calibration, so only the first matching block runs.
 				if (ActionNow == Action.SetCalUrt_Full)
@@ -1323,10 +1323,10 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					{
 						MessageBox.Show("Errore Calibrazione Sensore Umidità e Sensore Temperatura.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Hand);
 					}
-					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
+					_dws.Vars.Clear();
 					_dws.MonitorEnabled = false;
 					ucCalURT.Enabled = true;
-					((Control)(object)this).Enabled = true;
+					Enabled = true;
 					AddSecWriting = (DateTime.Now - DateTime.Now).Seconds;
 				}
 				if (ActionNow == Action.SetCalUrt_UR)
@@ -1340,10 +1340,10 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					{
 						MessageBox.Show("Errore Calibrazione Sensore Umidità.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Hand);
 					}
-					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
+					_dws.Vars.Clear();
 					_dws.MonitorEnabled = false;
 					ucCalURT.Enabled = true;
-					((Control)(object)this).Enabled = true;
+					Enabled = true;
 					AddSecWriting = (DateTime.Now - DateTime.Now).Seconds;
 				}
 				if (ActionNow == Action.SetCalUrt_T)
@@ -1357,34 +1357,34 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					{
 						MessageBox.Show("Errore Calibrazione Sensore Temperatura.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Hand);
 					}
-					((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
+					_dws.Vars.Clear();
 					_dws.MonitorEnabled = false;
 					ucCalURT.Enabled = true;
-					((Control)(object)this).Enabled = true;
+					Enabled = true;
 					AddSecWriting = (DateTime.Now - DateTime.Now).Seconds;
 				}
 				// The cached gains and offsets are refreshed after the check, so the next write is
 				// compared with these values.
-				URT_UR_GAIN_Value = (float)(object)_service.GetVarProp(_address, "VAR_UR_GAIN", "Value");
+				URT_UR_GAIN_Value = (float)_service.GetVarProp(_address, "VAR_UR_GAIN", "Value");
 				ucCalURT.tbUrGain.Text = URT_UR_GAIN_Value.ToString(CultureInfo.InvariantCulture);
-				URT_UR_OFFSET_Value = (float)(object)_service.GetVarProp(_address, "VAR_UR_OFFSET", "Value");
+				URT_UR_OFFSET_Value = (float)_service.GetVarProp(_address, "VAR_UR_OFFSET", "Value");
 				ucCalURT.tbOffsetUR.Text = URT_UR_OFFSET_Value.ToString(CultureInfo.InvariantCulture);
-				URT_T_GAIN_Value = (float)(object)_service.GetVarProp(_address, "VAR_T_GAIN", "Value");
+				URT_T_GAIN_Value = (float)_service.GetVarProp(_address, "VAR_T_GAIN", "Value");
 				ucCalURT.tbTempGain.Text = URT_T_GAIN_Value.ToString(CultureInfo.InvariantCulture);
-				URT_T_OFFSET_Value = (float)(object)_service.GetVarProp(_address, "VAR_T_OFFSET", "Value");
+				URT_T_OFFSET_Value = (float)_service.GetVarProp(_address, "VAR_T_OFFSET", "Value");
 				ucCalURT.tbTempOffset.Text = URT_T_OFFSET_Value.ToString(CultureInfo.InvariantCulture);
 				Application.DoEvents();
 				SetUpdating(false, 1);
 				EnableCtls(true, 1);
 				Application.DoEvents();
-				((Control)(object)this).Enabled = true;
+				Enabled = true;
 				_dws.MonitorEnabled = false;
-				((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
+				_dws.Vars.Clear();
 				break;
 			}
 			case "VAR_SENSOR_SN":
 			{
-				MonitoredVar monitoredVar = ((KeyedList<string, MonitoredVar>)(object)_dws.Vars)["VAR_SENSOR_SN"];
+				MonitoredVar monitoredVar = _dws.Vars["VAR_SENSOR_SN"];
 				if (_fromNetScan)
 				{
 					if (_RetryCounter < _netScanRetry)
@@ -1399,7 +1399,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				if (monitoredVar.ValueIsAcquired && monitoredVar.ValueIsValid)
 				{
 					_RetryCounter = 0;
-					((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
+					monitoredVar.ValueIsInUI = true;
 					switch (ActionNow)
 					{
 					// In the factory flow this read verifies a serial number write. The texts are
@@ -1407,7 +1407,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					// padding.
 					case Action.Manufactorer:
 					{
-						string value = ((object)_service.GetVarProp(_address, "VAR_SENSOR_SN", "Value")).ToString();
+						string value = _service.GetVarProp(_address, "VAR_SENSOR_SN", "Value").ToString();
 						SetWriting(false);
 						if (value.TrimStart(new char[0]).TrimEnd(new char[0]).Trim() == ucManufacturer.tbSensorSN.Text.TrimStart(new char[0]).TrimEnd(new char[0]).Trim())
 						{
@@ -1424,8 +1424,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 							ucManufacturer.tbSensorSN.Text = previousSensorSN;
 						}
 						_dws.MonitorEnabled = false;
-						((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
-						((Control)(object)this).Enabled = true;
+						_dws.Vars.Clear();
+						Enabled = true;
 						ActionNow = Action.ManufLogin;
 						PulsantiManufactorer(true);
 						break;
@@ -1433,11 +1433,11 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					// In every other action this is an overview chain step. It caches the serial
 					// and queues the slave address read.
 					default:
-						ucOverView.lSensorSN_Value.Text = ((object)_service.GetVarProp(_address, "VAR_SENSOR_SN", "Value")).ToString();
+						ucOverView.lSensorSN_Value.Text = _service.GetVarProp(_address, "VAR_SENSOR_SN", "Value").ToString();
 						_SensorSN = ucOverView.lSensorSN_Value.Text;
 						_dws.MonitorEnabled = false;
-						((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
-						((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Add("VAR_RS485_SLAVE_ADDR", new MonitoredVar("VAR_RS485_SLAVE_ADDR", _address, _service));
+						_dws.Vars.Clear();
+						_dws.Vars.Add("VAR_RS485_SLAVE_ADDR", new MonitoredVar("VAR_RS485_SLAVE_ADDR", _address, _service));
 						_initTime = DateTime.Now;
 						_dws.MonitorEnabled = true;
 						break;
@@ -1453,7 +1453,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 			}
 			case "VAR_RS485_SLAVE_ADDR":
 			{
-				MonitoredVar monitoredVar = ((KeyedList<string, MonitoredVar>)(object)_dws.Vars)["VAR_RS485_SLAVE_ADDR"];
+				MonitoredVar monitoredVar = _dws.Vars["VAR_RS485_SLAVE_ADDR"];
 				if (_fromNetScan)
 				{
 					if (_RetryCounter < _netScanRetry)
@@ -1468,24 +1468,24 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				if (monitoredVar.ValueIsAcquired && monitoredVar.ValueIsValid)
 				{
 					_RetryCounter = 0;
-					((MonitoredVar)(object)monitoredVar).ValueIsInUI = true;
+					monitoredVar.ValueIsInUI = true;
 					// The overview and settings pages are handled independently. If both were
 					// visible, both would be updated from the same read.
 					if (ucOverView.Visible)
 					{
-						ucOverView.lDeviceID_Value.Text = ((object)_service.GetVarProp(_address, "VAR_RS485_SLAVE_ADDR", "Value")).ToString();
+						ucOverView.lDeviceID_Value.Text = _service.GetVarProp(_address, "VAR_RS485_SLAVE_ADDR", "Value").ToString();
 						Application.DoEvents();
 						SetUpdating(false, 1);
 						EnableCtls(true, 1);
 						Application.DoEvents();
-						((Control)(object)this).Enabled = true;
+						Enabled = true;
 						_dws.MonitorEnabled = false;
-						((KeyedList<string, MonitoredVar>)(object)_dws.Vars).Clear();
+						_dws.Vars.Clear();
 					}
 					if (ucSettings.Visible)
 					{
 						devID_Settings = true;
-						_DeviceID = Convert.ToInt32(((object)_service.GetVarProp(_address, "VAR_RS485_SLAVE_ADDR", "Value")).ToString());
+						_DeviceID = Convert.ToInt32(_service.GetVarProp(_address, "VAR_RS485_SLAVE_ADDR", "Value").ToString());
 						ucSettings.nuUpSetDevID.Value = _DeviceID;
 					}
 					// The model title is rebuilt on every valid address read.
