@@ -83,7 +83,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					// type, serial and loop state, so those reads must have completed first.
 					ucManufacturer.cbSensorType.SelectedItem = SensorType;
 					ucManufacturer.tbSensorSN.Text = _SensorSN;
-					ucManufacturer.tbSensorSN.Text = ucManufacturer.tbSensorSN.Text.TrimStart(new char[0]).TrimEnd(new char[0]).Trim();
+					ucManufacturer.tbSensorSN.Text = ucManufacturer.tbSensorSN.Text.TrimStart().TrimEnd().Trim();
 					previousSensorSN = ucManufacturer.tbSensorSN.Text;
 					// "Attiva" is the device text for an enabled loop. Any other text unchecks the
 					// box.
@@ -1409,7 +1409,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 					{
 						string value = _service.GetVarProp(_address, "VAR_SENSOR_SN", "Value").ToString();
 						SetWriting(false);
-						if (value.TrimStart(new char[0]).TrimEnd(new char[0]).Trim() == ucManufacturer.tbSensorSN.Text.TrimStart(new char[0]).TrimEnd(new char[0]).Trim())
+						if (value.TrimStart().TrimEnd().Trim() == ucManufacturer.tbSensorSN.Text.TrimStart().TrimEnd().Trim())
 						{
 							MessageBox.Show("Scrittura SENSOR_SN avvenuta correttamente.", string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
 							previousSensorSN = value;
