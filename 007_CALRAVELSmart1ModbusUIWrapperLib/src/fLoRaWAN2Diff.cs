@@ -55,8 +55,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                         // Se la password digitata corrisponde a quella del costruttore ==> abilitazione controlli
                         if (PWD_Manufactorer_Reading.Equals(Convert.ToInt32(PWD_Manufactorer_Digit)))
                         {
-                            Action actionNow = ActionNow;
-                            switch (actionNow)
+                            switch (ActionNow)
                             {
                                 case Action.ManufLogin:
                                     LoginOkManufactorer = true;
@@ -380,8 +379,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                         // both branches.
                         varSensorSN.ValueIsInUI = true;
 
-                        Action actionNow = ActionNow;
-                        switch (actionNow)
+                        switch (ActionNow)
                         {
                             case Action.Manufactorer:
                                 string varSensorSN_Lettura = _service.GetVarProp(_address, "VAR_SENSOR_SN", "Value").ToString();

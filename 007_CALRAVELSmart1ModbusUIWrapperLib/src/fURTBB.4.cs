@@ -21,8 +21,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                 case "T_OUT":
                 case "PT100_OUT":
                 case "TEMP":
-                    String temps = "TEMP";
-                    return temps;
+                    return "TEMP";
 
                 case "DISABLED":
                     return "DISABLED";

@@ -18,8 +18,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 			// below clears the list before adding the next variable, keeping exactly one entry at
 			// a time.
 			KeyValuePair<string, MonitoredVar> firstVar = _dws.Vars[0];
-			string key = firstVar.Key;
-			switch (key)
+			switch (firstVar.Key)
 			{
 			case "VAR_PASSWORD_SET":
 			{
