@@ -73,7 +73,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
         {
             if (e.KeyChar == '-' & tbGain_PT100.Text.IndexOf('-') < 0 && tbGain_PT100.Text.Length == 0)
                 return;
-            if (!thisformInvoke.IsNumeric(e.KeyChar.ToString()) & e.KeyChar != (char)8)
+            if (!thisformInvoke.IsNumeric(e.KeyChar.ToString()) & e.KeyChar != (char)Keys.Back)
             {
                 e.Handled = true;
             }
@@ -83,7 +83,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
         {
             if (e.KeyChar == '-' & tbGain_PT100.Text.IndexOf('-') < 0 && tbGain_PT100.Text.Length == 0)
                 return;
-            if (!thisformInvoke.IsNumeric(e.KeyChar.ToString()) & e.KeyChar != (char)8)
+            if (!thisformInvoke.IsNumeric(e.KeyChar.ToString()) & e.KeyChar != (char)Keys.Back)
             {
                 e.Handled = true;
             }
@@ -211,8 +211,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             if (e.KeyChar == '-' & tbGain_PT100.Text.IndexOf('-') < 0)
                 return;
 
-            // Checked one character at a time, and char 8 is backspace.
-            if (!thisformInvoke.IsNumeric(e.KeyChar.ToString()) & e.KeyChar != (char)8)
+            // Checked one character at a time; backspace is let through.
+            if (!thisformInvoke.IsNumeric(e.KeyChar.ToString()) & e.KeyChar != (char)Keys.Back)
             {
                 e.Handled = true;
             }
@@ -254,7 +254,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             if (e.KeyChar == '-' & tbOffset_PT100.Text.IndexOf('-') < 0)
                 return;
 
-            if (!thisformInvoke.IsNumeric(e.KeyChar.ToString()) & e.KeyChar != (char)8)
+            if (!thisformInvoke.IsNumeric(e.KeyChar.ToString()) & e.KeyChar != (char)Keys.Back)
             {
                 e.Handled = true;
             }

@@ -271,8 +271,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 return;
             }
 
-            // Backspace (8) is always let through so the user can still delete.
-            if (!thisformInvoke.IsNumeric(e.KeyChar.ToString()) && e.KeyChar != 8)
+            // Backspace is always let through so the user can still delete.
+            if (!thisformInvoke.IsNumeric(e.KeyChar.ToString()) && e.KeyChar != (char)Keys.Back)
             {
                 e.Handled = true;
             }
@@ -322,7 +322,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 return;
             }
 
-            if (!thisformInvoke.IsNumeric(e.KeyChar.ToString()) && e.KeyChar != 8)
+            if (!thisformInvoke.IsNumeric(e.KeyChar.ToString()) && e.KeyChar != (char)Keys.Back)
             {
                 e.Handled = true;
             }
@@ -372,7 +372,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 return;
             }
 
-            if (!thisformInvoke.IsNumeric(e.KeyChar.ToString()) && e.KeyChar != 8)
+            if (!thisformInvoke.IsNumeric(e.KeyChar.ToString()) && e.KeyChar != (char)Keys.Back)
             {
                 e.Handled = true;
             }
@@ -422,7 +422,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 return;
             }
 
-            if (!thisformInvoke.IsNumeric(e.KeyChar.ToString()) && e.KeyChar != 8)
+            if (!thisformInvoke.IsNumeric(e.KeyChar.ToString()) && e.KeyChar != (char)Keys.Back)
             {
                 e.Handled = true;
             }

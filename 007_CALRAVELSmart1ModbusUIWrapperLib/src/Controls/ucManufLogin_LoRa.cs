@@ -61,14 +61,14 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
         private void txtPwdURTBB_KeyPress(object sender, KeyPressEventArgs e)
         {
             //  verifica che il tasto premuto sia invio
-            if (e.KeyChar == (char)13)
+            if (e.KeyChar == (char)Keys.Return)
             {
-                // Enter (13) submits just like the button.
+                // Enter submits just like the button.
                 bLoginManuf_Click(sender, e);
             }
-            else if (!(thisformInvoke.IsNumeric(e.KeyChar.ToString())) && e.KeyChar != 8)  //aggiunto 27/04/2015 x non accettare caratteri diversi da numerici MA accetta BACKSPACE
+            else if (!(thisformInvoke.IsNumeric(e.KeyChar.ToString())) && e.KeyChar != (char)Keys.Back)  //aggiunto 27/04/2015 x non accettare caratteri diversi da numerici MA accetta BACKSPACE
             {
-                // Marking the key handled drops the character; backspace (8) still passes.
+                // Marking the key handled drops the character; backspace still passes.
                 e.Handled = true;
                 return;
             }

@@ -846,7 +846,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
             // Any key not handled above is kept only if IsNumeric accepts it. Code 8 is Backspace,
             // which must pass so the user can delete.
-            if (!fURTBB_formInvoke.IsNumeric(e.KeyChar.ToString()) && e.KeyChar != 8)
+            if (!fURTBB_formInvoke.IsNumeric(e.KeyChar.ToString()) && e.KeyChar != (char)Keys.Back)
             {
                 e.Handled = true;
             }
@@ -893,7 +893,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 }
             }
 
-            if (!fURTBB_formInvoke.IsNumeric(e.KeyChar.ToString()) && e.KeyChar != 8)
+            if (!fURTBB_formInvoke.IsNumeric(e.KeyChar.ToString()) && e.KeyChar != (char)Keys.Back)
             {
                 e.Handled = true;
             }
@@ -940,7 +940,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 }
             }
 
-            if (!fURTBB_formInvoke.IsNumeric(e.KeyChar.ToString()) && e.KeyChar != 8)
+            if (!fURTBB_formInvoke.IsNumeric(e.KeyChar.ToString()) && e.KeyChar != (char)Keys.Back)
             {
                 e.Handled = true;
             }
@@ -987,7 +987,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 }
             }
 
-            if (!fURTBB_formInvoke.IsNumeric(e.KeyChar.ToString()) && e.KeyChar != 8)
+            if (!fURTBB_formInvoke.IsNumeric(e.KeyChar.ToString()) && e.KeyChar != (char)Keys.Back)
             {
                 e.Handled = true;
             }
