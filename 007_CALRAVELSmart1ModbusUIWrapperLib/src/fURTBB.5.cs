@@ -160,15 +160,15 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				// The action is reset before the dialogs so that a later read of this variable
 				// does not report again.
 				ActionNow = Action.Settings;
-				bool flag = false;
+				bool termResReading = false;
 				_TerminalResistor = Convert.ToInt32(_service.GetVarProp(_address, "VAR_RS485_TERM_EN", "Value").ToString());
-				flag = _TerminalResistor > 0;
+				termResReading = _TerminalResistor > 0;
 				// Any nonzero register value counts as enabled. The write is judged by comparing
 				// that with the checkbox the user set.
-				if (flag == ucSettings.chbTerminalResistor.Checked)
+				if (termResReading == ucSettings.chbTerminalResistor.Checked)
 				{
 					MessageBox.Show("Scrittura RS485_TERM_EN avvenuta correttamente.", string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
-					chbTerminalResistorChecked = flag;
+					chbTerminalResistorChecked = termResReading;
 				}
 				else
 				{

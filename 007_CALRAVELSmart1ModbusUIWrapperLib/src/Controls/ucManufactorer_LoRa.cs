@@ -8,7 +8,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 {
     public partial class ucManufactorer_LoRa : System.Windows.Forms.UserControl
     {
-        private fLoRaWAN fURTBB_formInvoke;
+        private fLoRaWAN thisformInvoke;
 
         public ucManufactorer_LoRa(fLoRaWAN formInvoke)
         {
@@ -16,7 +16,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             {
                 InitializeComponent();
                 this.tbSensorSN.MaxLength = 20;
-                this.fURTBB_formInvoke = formInvoke;
+                this.thisformInvoke = formInvoke;
                 // DropDownList stops free typing, so the selection can only be one of the two
                 // entries added below.
                 this.cbSensorType.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList;
@@ -32,55 +32,55 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 return;
             // The type is written only when the choice differs from the type last read; otherwise
             // the form reports the value as unchanged.
-            if (fURTBB_formInvoke.previousSensorType == cbSensorType.SelectedItem.ToString())
+            if (thisformInvoke.previousSensorType == cbSensorType.SelectedItem.ToString())
             {
-                fURTBB_formInvoke.ValoriNonCambiati(true);
+                thisformInvoke.ValoriNonCambiati(true);
                 return;
             }
 
-            fURTBB_formInvoke.bTimeOutErrShown = false;
-            fURTBB_formInvoke.PulsantiManufactorer(false);
-            fURTBB_formInvoke.ActionNow = fLoRaWAN.Action.Manufactorer;
-            fURTBB_formInvoke.SensorTypeManu = cbSensorType.SelectedItem.ToString();
-            fURTBB_formInvoke.WriteVARS("VAR_SENSOR_TYPE");
-            fURTBB_formInvoke.StartDateWriting = DateTime.Now;
+            thisformInvoke.bTimeOutErrShown = false;
+            thisformInvoke.PulsantiManufactorer(false);
+            thisformInvoke.ActionNow = fLoRaWAN.Action.Manufactorer;
+            thisformInvoke.SensorTypeManu = cbSensorType.SelectedItem.ToString();
+            thisformInvoke.WriteVARS("VAR_SENSOR_TYPE");
+            thisformInvoke.StartDateWriting = DateTime.Now;
         }
 
         public void bLoopEnabled_Click(object sender, EventArgs e)
         {
-            if (fURTBB_formInvoke.bool_chbLoopEnabled == chbLoopEnabled.Checked)
+            if (thisformInvoke.bool_chbLoopEnabled == chbLoopEnabled.Checked)
             {
-                fURTBB_formInvoke.ValoriNonCambiati(true);
+                thisformInvoke.ValoriNonCambiati(true);
                 return;
             }
 
-            fURTBB_formInvoke.bTimeOutErrShown = false;
-            fURTBB_formInvoke.PulsantiManufactorer(false);
-            fURTBB_formInvoke.loopEnableClick = true;
+            thisformInvoke.bTimeOutErrShown = false;
+            thisformInvoke.PulsantiManufactorer(false);
+            thisformInvoke.loopEnableClick = true;
             // The cached state is updated before the write, so clicking again with the same box
             // state reports no change.
-            fURTBB_formInvoke.bool_chbLoopEnabled = chbLoopEnabled.Checked;
-            fURTBB_formInvoke.ActionNow = fLoRaWAN.Action.Manufactorer;
-            fURTBB_formInvoke.StartDateWriting = DateTime.Now;
-            fURTBB_formInvoke.WriteVARS("VAR_LOOP_ENABLED");
+            thisformInvoke.bool_chbLoopEnabled = chbLoopEnabled.Checked;
+            thisformInvoke.ActionNow = fLoRaWAN.Action.Manufactorer;
+            thisformInvoke.StartDateWriting = DateTime.Now;
+            thisformInvoke.WriteVARS("VAR_LOOP_ENABLED");
 
         }
 
         public void bSetPwdRegister_Click(object sender, EventArgs e)
         {
-            if (fURTBB_formInvoke.PWD_Manufactorer_Reading == nuUpPwdRegister.Value)
+            if (thisformInvoke.PWD_Manufactorer_Reading == nuUpPwdRegister.Value)
             {
-                fURTBB_formInvoke.ValoriNonCambiati(true);
+                thisformInvoke.ValoriNonCambiati(true);
                 return;
             }
-            fURTBB_formInvoke.bTimeOutErrShown = false;
-            fURTBB_formInvoke.PulsantiManufactorer(false);
+            thisformInvoke.bTimeOutErrShown = false;
+            thisformInvoke.PulsantiManufactorer(false);
             // The stored register value changes first, so a repeat click with the same number is
             // not written again.
-            fURTBB_formInvoke.PWD_Manufactorer_Reading = (int)nuUpPwdRegister.Value;
-            fURTBB_formInvoke.StartDateWriting = DateTime.Now;
-            fURTBB_formInvoke.PASSWORD_SET_Value = Convert.ToInt32(nuUpPwdRegister.Value);
-            fURTBB_formInvoke.WriteVARS("VAR_PASSWORD_SET");
+            thisformInvoke.PWD_Manufactorer_Reading = (int)nuUpPwdRegister.Value;
+            thisformInvoke.StartDateWriting = DateTime.Now;
+            thisformInvoke.PASSWORD_SET_Value = Convert.ToInt32(nuUpPwdRegister.Value);
+            thisformInvoke.WriteVARS("VAR_PASSWORD_SET");
         }
 
         private void nuUpPwdRegister_Validated(object sender, EventArgs e)
@@ -99,14 +99,14 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
         private void bSetSensorSN_Click(object sender, EventArgs e)
         {
             // Both sides are trimmed, so the padding spaces added below never count as a change.
-            if (fURTBB_formInvoke.previousSensorSN.TrimStart().TrimEnd().Trim() == tbSensorSN.Text.TrimStart().TrimEnd().Trim())
+            if (thisformInvoke.previousSensorSN.TrimStart().TrimEnd().Trim() == tbSensorSN.Text.TrimStart().TrimEnd().Trim())
             {
-                fURTBB_formInvoke.ValoriNonCambiati(true);
+                thisformInvoke.ValoriNonCambiati(true);
                 return;
             }
 
-            fURTBB_formInvoke.bTimeOutErrShown = false;
-            fURTBB_formInvoke.PulsantiManufactorer(false);
+            thisformInvoke.bTimeOutErrShown = false;
+            thisformInvoke.PulsantiManufactorer(false);
 
             // Aggiungere gli spazi fino a 20 caratteri
             if (tbSensorSN.Text.TrimStart().TrimEnd().Trim().Length < 20)
@@ -118,40 +118,40 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                     tbSensorSN.Text = tbSensorSN.Text + " ";
                 }
             }
-            fURTBB_formInvoke.SensorSN = tbSensorSN.Text;
+            thisformInvoke.SensorSN = tbSensorSN.Text;
             // The form keeps the padded value, while the box shows it trimmed again.
             tbSensorSN.Text = tbSensorSN.Text.TrimStart().TrimEnd().Trim();
 
 
-            fURTBB_formInvoke.WriteVARS("VAR_SENSOR_SN");
-            fURTBB_formInvoke.Enabled = true;
+            thisformInvoke.WriteVARS("VAR_SENSOR_SN");
+            thisformInvoke.Enabled = true;
         }
 
         private void bCalibration_Click(object sender, EventArgs e)
         {
-            fURTBB_formInvoke.ActionNow = fLoRaWAN.Action.Calibration;
+            thisformInvoke.ActionNow = fLoRaWAN.Action.Calibration;
 
             // The screen depends on the form's SensorType, not on the combo box; any other value
             // raises a sensor-type warning instead.
-            if (fURTBB_formInvoke.SensorType == "PT100")
+            if (thisformInvoke.SensorType == "PT100")
             {
                 // Fields are cleared so values from an earlier calibration are not shown.
-                fURTBB_formInvoke.ucCalPT100_Lora.tbGain_PT100.Text = String.Empty;
-                fURTBB_formInvoke.ucCalPT100_Lora.tbOffset_PT100.Text = String.Empty;
-                fURTBB_formInvoke.ucCalPT100_Lora.Visible = true;
-                fURTBB_formInvoke.ucCalPT100_Lora.BringToFront();
+                thisformInvoke.ucCalPT100_Lora.tbGain_PT100.Text = String.Empty;
+                thisformInvoke.ucCalPT100_Lora.tbOffset_PT100.Text = String.Empty;
+                thisformInvoke.ucCalPT100_Lora.Visible = true;
+                thisformInvoke.ucCalPT100_Lora.BringToFront();
             }
-            else if (fURTBB_formInvoke.SensorType == "Urt Singola" || fURTBB_formInvoke.SensorType == "Urt Doppia")
+            else if (thisformInvoke.SensorType == "Urt Singola" || thisformInvoke.SensorType == "Urt Doppia")
             {
-                fURTBB_formInvoke.ucCalURT_Lora.tbUrGain.Text = String.Empty;
-                fURTBB_formInvoke.ucCalURT_Lora.tbOffsetUR.Text = String.Empty;
-                fURTBB_formInvoke.ucCalURT_Lora.tbTempGain.Text = String.Empty;
-                fURTBB_formInvoke.ucCalURT_Lora.tbTempOffset.Text = String.Empty;
-                fURTBB_formInvoke.ucCalURT_Lora.Visible = true;
-                fURTBB_formInvoke.ucCalURT_Lora.BringToFront();
+                thisformInvoke.ucCalURT_Lora.tbUrGain.Text = String.Empty;
+                thisformInvoke.ucCalURT_Lora.tbOffsetUR.Text = String.Empty;
+                thisformInvoke.ucCalURT_Lora.tbTempGain.Text = String.Empty;
+                thisformInvoke.ucCalURT_Lora.tbTempOffset.Text = String.Empty;
+                thisformInvoke.ucCalURT_Lora.Visible = true;
+                thisformInvoke.ucCalURT_Lora.BringToFront();
             }
             else
-                fURTBB_formInvoke.Warning_Error_Messages("ucGeneric_RealTime", "Sensor Type", true);
+                thisformInvoke.Warning_Error_Messages("ucGeneric_RealTime", "Sensor Type", true);
         }
 
         private void lToolTip1_MouseHover(object sender, EventArgs e)
@@ -166,7 +166,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
         private void cbAdvSetting_Click(object sender, EventArgs e)
         {
-            fURTBB_formInvoke.ViewManufactorerAdvanced();
+            thisformInvoke.ViewManufactorerAdvanced();
         }
     }
 }

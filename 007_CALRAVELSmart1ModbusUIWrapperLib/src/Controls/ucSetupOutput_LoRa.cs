@@ -9,7 +9,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
         /// The owning form, kept from LoadAfterReading. It holds the sensor kind, the DO values
         /// last known for the device and the write call.
         /// </summary>
-        fLoRaWAN fURTBB_formInvoke;
+        fLoRaWAN thisformInvoke;
 
         public Label lbMenoIn_nuUpDownThreshold_Output1;
         public Label lbMenoIn_nuUpDownHysteresis_Output1;
@@ -43,7 +43,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
         {
             // Every click, hover and type-change handler reads SensorType or the DO values through
             // this reference, so this method must run before the user works the panel.
-            fURTBB_formInvoke = formInvoke;
+            thisformInvoke = formInvoke;
 
             // The lists are cleared so a later call after a new read does not duplicate the
             // entries.
@@ -560,11 +560,11 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
         {
             // Nothing is sent when the type, threshold and hysteresis all equal the values held on
             // fLoRaWAN; ValoriNonCambiati is called instead.
-            if (fURTBB_formInvoke.DO1_TYPE_Value == cbTypeOutput1.Text &&
-                fURTBB_formInvoke.DO1_THRESHOLD_Value == nuUpDownThreshold_Output1.Value &&
-                fURTBB_formInvoke.DO1_HYSTERESIS_Value == nuUpDownHysteresis_Output1.Value)
+            if (thisformInvoke.DO1_TYPE_Value == cbTypeOutput1.Text &&
+                thisformInvoke.DO1_THRESHOLD_Value == nuUpDownThreshold_Output1.Value &&
+                thisformInvoke.DO1_HYSTERESIS_Value == nuUpDownHysteresis_Output1.Value)
             {
-                fURTBB_formInvoke.ValoriNonCambiati(false);
+                thisformInvoke.ValoriNonCambiati(false);
                 return;
             }
 
@@ -578,29 +578,29 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
             // The form's state is set before WriteOutput1_2 starts. That call gets only the
             // variable name and no values.
-            fURTBB_formInvoke.bTimeOutErrShown = false;
-            fURTBB_formInvoke.ActionNow = fLoRaWAN.Action.Setup1Writing;
+            thisformInvoke.bTimeOutErrShown = false;
+            thisformInvoke.ActionNow = fLoRaWAN.Action.Setup1Writing;
 
             // The stored values are replaced before the write, whatever its outcome.
-            fURTBB_formInvoke.DO1_TYPE_Value = cbTypeOutput1.Text;
+            thisformInvoke.DO1_TYPE_Value = cbTypeOutput1.Text;
             // The device takes tenths as whole numbers: -12.3 becomes -123 and 800.0 becomes 8000.
             // Convert.ToInt32 on a decimal rounds to the nearest integer, with ties going to the
             // even one.
-            fURTBB_formInvoke.DO1_THRESHOLD_Value = Convert.ToInt32(nuUpDownThreshold_Output1.Value * 10);
-            fURTBB_formInvoke.DO1_HYSTERESIS_Value = Convert.ToInt32(nuUpDownHysteresis_Output1.Value * 10);
+            thisformInvoke.DO1_THRESHOLD_Value = Convert.ToInt32(nuUpDownThreshold_Output1.Value * 10);
+            thisformInvoke.DO1_HYSTERESIS_Value = Convert.ToInt32(nuUpDownHysteresis_Output1.Value * 10);
 
             // The name passed selects the variable set for output 1; bSetOutput2_Click passes the
             // output 2 name.
-            fURTBB_formInvoke.WriteOutput1_2("VARS_FD_SETUP_OUTPUT1_WRITE");
+            thisformInvoke.WriteOutput1_2("VARS_FD_SETUP_OUTPUT1_WRITE");
         }
 
         private void bSetOutput2_Click(object sender, EventArgs e)
         {
-            if (fURTBB_formInvoke.DO2_TYPE_Value == cbTypeOutput2.Text &&
-                fURTBB_formInvoke.DO2_THRESHOLD_Value == nuUpDownThreshold_Output2.Value &&
-                fURTBB_formInvoke.DO2_HYSTERESIS_Value == nuUpDownHysteresis_Output2.Value)
+            if (thisformInvoke.DO2_TYPE_Value == cbTypeOutput2.Text &&
+                thisformInvoke.DO2_THRESHOLD_Value == nuUpDownThreshold_Output2.Value &&
+                thisformInvoke.DO2_HYSTERESIS_Value == nuUpDownHysteresis_Output2.Value)
             {
-                fURTBB_formInvoke.ValoriNonCambiati(false);
+                thisformInvoke.ValoriNonCambiati(false);
                 return;
             }
 
@@ -610,15 +610,15 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 return;
             }
 
-            fURTBB_formInvoke.bTimeOutErrShown = false;
-            fURTBB_formInvoke.ActionNow = fLoRaWAN.Action.Setup2Writing;
+            thisformInvoke.bTimeOutErrShown = false;
+            thisformInvoke.ActionNow = fLoRaWAN.Action.Setup2Writing;
 
-            fURTBB_formInvoke.DO2_TYPE_Value = cbTypeOutput2.Text;
+            thisformInvoke.DO2_TYPE_Value = cbTypeOutput2.Text;
             // Same scaling as output 1: 23.5 becomes 235.
-            fURTBB_formInvoke.DO2_THRESHOLD_Value = Convert.ToInt32(nuUpDownThreshold_Output2.Value * 10);
-            fURTBB_formInvoke.DO2_HYSTERESIS_Value = Convert.ToInt32(nuUpDownHysteresis_Output2.Value * 10);
+            thisformInvoke.DO2_THRESHOLD_Value = Convert.ToInt32(nuUpDownThreshold_Output2.Value * 10);
+            thisformInvoke.DO2_HYSTERESIS_Value = Convert.ToInt32(nuUpDownHysteresis_Output2.Value * 10);
 
-            fURTBB_formInvoke.WriteOutput1_2("VARS_FD_SETUP_OUTPUT2_WRITE");
+            thisformInvoke.WriteOutput1_2("VARS_FD_SETUP_OUTPUT2_WRITE");
         }
 
         #endregion Pulsante di invio delle configurazioni di Setup
@@ -648,12 +648,12 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 case "TEMP_HIGH":
                 case "TEMP_LOW":
                     // A SensorType other than these three shows no hint for temperature types.
-                    if (fURTBB_formInvoke.SensorType == "PT100")
+                    if (thisformInvoke.SensorType == "PT100")
                     {
                         toolTipX.Show("Min Value: -200 ÷ Max Value: 800", lToolTip1);
                     }
 
-                    if (fURTBB_formInvoke.SensorType == "Urt Singola" || fURTBB_formInvoke.SensorType == "Urt Doppia")
+                    if (thisformInvoke.SensorType == "Urt Singola" || thisformInvoke.SensorType == "Urt Doppia")
                     {
                         toolTipX.Show("Min Value: -40 ÷ Max Value: 125", lToolTip1);
                     }
@@ -691,12 +691,12 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                     break;
                 case "TEMP_HIGH":
                 case "TEMP_LOW":
-                    if (fURTBB_formInvoke.SensorType == "PT100")
+                    if (thisformInvoke.SensorType == "PT100")
                     {
                         toolTipX.Show("Min Value: -200 ÷ Max Value: 800", lToolTip2);
                     }
 
-                    if (fURTBB_formInvoke.SensorType == "Urt Singola" || fURTBB_formInvoke.SensorType == "Urt Doppia")
+                    if (thisformInvoke.SensorType == "Urt Singola" || thisformInvoke.SensorType == "Urt Doppia")
                     {
                         toolTipX.Show("Min Value: -40 ÷ Max Value: 125", lToolTip2);
                     }
@@ -734,12 +734,12 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                     break;
                 case "TEMP_HIGH":
                 case "TEMP_LOW":
-                    if (fURTBB_formInvoke.SensorType == "PT100")
+                    if (thisformInvoke.SensorType == "PT100")
                     {
                         toolTipX.Show("Min Value: -200 ÷ Max Value: 800", lToolTip3);
                     }
 
-                    if (fURTBB_formInvoke.SensorType == "Urt Singola" || fURTBB_formInvoke.SensorType == "Urt Doppia")
+                    if (thisformInvoke.SensorType == "Urt Singola" || thisformInvoke.SensorType == "Urt Doppia")
                     {
                         toolTipX.Show("Min Value: -40 ÷ Max Value: 125", lToolTip3);
                     }
@@ -776,12 +776,12 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                     break;
                 case "TEMP_HIGH":
                 case "TEMP_LOW":
-                    if (fURTBB_formInvoke.SensorType == "PT100")
+                    if (thisformInvoke.SensorType == "PT100")
                     {
                         toolTipX.Show("Min Value: -200 ÷ Max Value: 800", lToolTip4);
                     }
 
-                    if (fURTBB_formInvoke.SensorType == "Urt Singola" || fURTBB_formInvoke.SensorType == "Urt Doppia")
+                    if (thisformInvoke.SensorType == "Urt Singola" || thisformInvoke.SensorType == "Urt Doppia")
                     {
                         toolTipX.Show("Min Value: -40 ÷ Max Value: 125", lToolTip4);
                     }
@@ -846,7 +846,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
             // Any key not handled above is kept only if IsNumeric accepts it. Code 8 is Backspace,
             // which must pass so the user can delete.
-            if (!fURTBB_formInvoke.IsNumeric(e.KeyChar.ToString()) && e.KeyChar != (char)Keys.Back)
+            if (!thisformInvoke.IsNumeric(e.KeyChar.ToString()) && e.KeyChar != (char)Keys.Back)
             {
                 e.Handled = true;
             }
@@ -893,7 +893,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 }
             }
 
-            if (!fURTBB_formInvoke.IsNumeric(e.KeyChar.ToString()) && e.KeyChar != (char)Keys.Back)
+            if (!thisformInvoke.IsNumeric(e.KeyChar.ToString()) && e.KeyChar != (char)Keys.Back)
             {
                 e.Handled = true;
             }
@@ -940,7 +940,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 }
             }
 
-            if (!fURTBB_formInvoke.IsNumeric(e.KeyChar.ToString()) && e.KeyChar != (char)Keys.Back)
+            if (!thisformInvoke.IsNumeric(e.KeyChar.ToString()) && e.KeyChar != (char)Keys.Back)
             {
                 e.Handled = true;
             }
@@ -987,7 +987,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 }
             }
 
-            if (!fURTBB_formInvoke.IsNumeric(e.KeyChar.ToString()) && e.KeyChar != (char)Keys.Back)
+            if (!thisformInvoke.IsNumeric(e.KeyChar.ToString()) && e.KeyChar != (char)Keys.Back)
             {
                 e.Handled = true;
             }
@@ -1041,7 +1041,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 case "TEMP_LOW":
                     // Both sensor tests are separate ifs. For any other SensorType the fields keep
                     // their previous enabled state and range, but the overlays are still hidden.
-                    if (fURTBB_formInvoke.SensorType == "PT100")
+                    if (thisformInvoke.SensorType == "PT100")
                     {
                         nuUpDownThreshold_Output1.Enabled = true;
                         nuUpDownThreshold_Output1.Minimum = -200;
@@ -1053,7 +1053,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                         nuUpDownHysteresis_Output1.Minimum = -200;
                         nuUpDownHysteresis_Output1.Maximum = 800;
                     }
-                    if (fURTBB_formInvoke.SensorType == "Urt Singola" || fURTBB_formInvoke.SensorType == "Urt Doppia")
+                    if (thisformInvoke.SensorType == "Urt Singola" || thisformInvoke.SensorType == "Urt Doppia")
                     {
                         nuUpDownThreshold_Output1.Enabled = true;
                         // Maximum is set before Minimum here. Both orders reach -40 to 125 from
@@ -1130,7 +1130,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                     break;
                 case "TEMP_HIGH":
                 case "TEMP_LOW":
-                    if (fURTBB_formInvoke.SensorType == "PT100")
+                    if (thisformInvoke.SensorType == "PT100")
                     {
                         nuUpDownThreshold_Output2.Enabled = true;
                         nuUpDownThreshold_Output2.Minimum = -200;
@@ -1140,7 +1140,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                         nuUpDownHysteresis_Output2.Minimum = -200;
                         nuUpDownHysteresis_Output2.Maximum = 800;
                     }
-                    if (fURTBB_formInvoke.SensorType == "Urt Singola" || fURTBB_formInvoke.SensorType == "Urt Doppia")
+                    if (thisformInvoke.SensorType == "Urt Singola" || thisformInvoke.SensorType == "Urt Doppia")
                     {
                         nuUpDownThreshold_Output2.Enabled = true;
                         nuUpDownThreshold_Output2.Minimum = -40;
