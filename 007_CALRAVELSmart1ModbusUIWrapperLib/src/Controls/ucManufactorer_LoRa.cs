@@ -156,7 +156,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
         private void lToolTip1_MouseHover(object sender, EventArgs e)
         {
-            toolTipX.Show("Min Value: 0 ÷ Max Value: 65535", (IWin32Window)lToolTip1);
+            toolTipX.Show("Min Value: 0 ÷ Max Value: 65535", lToolTip1);
         }
 
         private void chbLoopEnabled_CheckedChanged(object sender, EventArgs e)
