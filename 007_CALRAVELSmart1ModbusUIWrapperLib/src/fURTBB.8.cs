@@ -99,7 +99,6 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
             _service.ExecuteVarRead(_address, "VAR_PT100_RAW");
         }
 
-        /// <summary>Reads one var or block through the window state, the window disabled meanwhile.</summary>
         /// <summary>As WriteManuPWD: the monitored set is emptied first, so the write's result is what the window waits for.</summary>
         private void Write(string varId, object arg)
         {
@@ -108,6 +107,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
             WriteInit(varId, arg);
         }
 
+        /// <summary>Reads one var or block through the window state, the window disabled meanwhile.</summary>
         private void Monitor(string varId)
         {
             _dws.MonitorEnabled = false;
