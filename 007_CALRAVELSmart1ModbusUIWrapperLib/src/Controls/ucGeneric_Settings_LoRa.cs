@@ -6,7 +6,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 {
     public partial class ucGeneric_Settings_LoRa : UserControl
     {
-        private fLoRaWAN fURTBB_formInvoke;
+        private fLoRaWAN thisformInvoke;
         private Type xType;
 
         /// <summary>
@@ -17,7 +17,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
         {
             try
             {
-                fURTBB_formInvoke = formInvoke;
+                thisformInvoke = formInvoke;
 
                 InitializeComponent();
 
@@ -70,26 +70,26 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
         {
             // nuUpSetDevID is limited to 1–255 in the designer, which matches the range shown by
             // the tooltip.
-            fURTBB_formInvoke.DeviceID = Convert.ToInt32(nuUpSetDevID.Value);
-            fURTBB_formInvoke.WriteVARS("VAR_RS485_SLAVE_ADDR");
+            thisformInvoke.DeviceID = Convert.ToInt32(nuUpSetDevID.Value);
+            thisformInvoke.WriteVARS("VAR_RS485_SLAVE_ADDR");
         }
 
         private void bSetBudrate_Click(object sender, EventArgs e)
         {
-            fURTBB_formInvoke.BaudRate = cbBuadrate.Text;
-            fURTBB_formInvoke.WriteVARS("VAR_RS485_BAUDRATE");
+            thisformInvoke.BaudRate = cbBuadrate.Text;
+            thisformInvoke.WriteVARS("VAR_RS485_BAUDRATE");
         }
 
         private void bSetDataBIT_Click(object sender, EventArgs e)
         {
-            fURTBB_formInvoke.DataBits = Convert.ToInt32(cbDataBIT.Text);
-            fURTBB_formInvoke.WriteVARS("VAR_RS485_DATABITS");
+            thisformInvoke.DataBits = Convert.ToInt32(cbDataBIT.Text);
+            thisformInvoke.WriteVARS("VAR_RS485_DATABITS");
         }
 
         private void bSetParity_Click(object sender, EventArgs e)
         {
-            fURTBB_formInvoke.Parity = Get_PARITY_VALUE(cbParity.Text);
-            fURTBB_formInvoke.WriteVARS("VAR_RS485_PARITY");
+            thisformInvoke.Parity = Get_PARITY_VALUE(cbParity.Text);
+            thisformInvoke.WriteVARS("VAR_RS485_PARITY");
         }
 
         private void bStopBit_Click(object sender, EventArgs e)
@@ -99,16 +99,16 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             switch (cbStopBit.SelectedItem)
             {
                 case "1":
-                    fURTBB_formInvoke.StopBit = "0";
+                    thisformInvoke.StopBit = "0";
                     break;
                 case "1.5":
-                    fURTBB_formInvoke.StopBit = "1";
+                    thisformInvoke.StopBit = "1";
                     break;
                 case "2":
-                    fURTBB_formInvoke.StopBit = "2";
+                    thisformInvoke.StopBit = "2";
                     break;
             }
-            fURTBB_formInvoke.WriteVARS("VAR_RS485_STOPBIT");
+            thisformInvoke.WriteVARS("VAR_RS485_STOPBIT");
         }
 
         private void bTerminalResistor_Click(object sender, EventArgs e)
@@ -145,47 +145,47 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
         private void bSetParams_Click(object sender, EventArgs e)
         {
-            if (fURTBB_formInvoke.DeviceID == Convert.ToInt32(nuUpSetDevID.Text)
-                    && fURTBB_formInvoke.BaudRate == cbBuadrate.SelectedItem.ToString()
-                    && fURTBB_formInvoke.DataBits == Convert.ToInt32(cbDataBIT.Text)
-                    && fURTBB_formInvoke.Parity == cbParity.Text
-                    && fURTBB_formInvoke.StopBit.ToString() == cbStopBit.Text
-                    && fURTBB_formInvoke.TerminalResistor == Convert.ToInt32(chbTerminalResistor.Checked))
+            if (thisformInvoke.DeviceID == Convert.ToInt32(nuUpSetDevID.Text)
+                    && thisformInvoke.BaudRate == cbBuadrate.SelectedItem.ToString()
+                    && thisformInvoke.DataBits == Convert.ToInt32(cbDataBIT.Text)
+                    && thisformInvoke.Parity == cbParity.Text
+                    && thisformInvoke.StopBit.ToString() == cbStopBit.Text
+                    && thisformInvoke.TerminalResistor == Convert.ToInt32(chbTerminalResistor.Checked))
             {
-                fURTBB_formInvoke.ValoriNonCambiati(false);
+                thisformInvoke.ValoriNonCambiati(false);
             }
-            else if(fURTBB_formInvoke.DeviceID == Convert.ToInt32(nuUpSetDevID.Text)
-                    && fURTBB_formInvoke.BaudRate == cbBuadrate.SelectedItem.ToString()
-                    && fURTBB_formInvoke.DataBits == Convert.ToInt32(cbDataBIT.Text)
-                    && fURTBB_formInvoke.Parity == cbParity.Text
-                    && fURTBB_formInvoke.StopBit.ToString() == cbStopBit.Text
-                    && !(fURTBB_formInvoke.TerminalResistor == Convert.ToInt32(chbTerminalResistor.Checked)))
+            else if(thisformInvoke.DeviceID == Convert.ToInt32(nuUpSetDevID.Text)
+                    && thisformInvoke.BaudRate == cbBuadrate.SelectedItem.ToString()
+                    && thisformInvoke.DataBits == Convert.ToInt32(cbDataBIT.Text)
+                    && thisformInvoke.Parity == cbParity.Text
+                    && thisformInvoke.StopBit.ToString() == cbStopBit.Text
+                    && !(thisformInvoke.TerminalResistor == Convert.ToInt32(chbTerminalResistor.Checked)))
             {
                 return;
             }
             else
             {
-                fURTBB_formInvoke.DeviceID = Convert.ToInt32(nuUpSetDevID.Text);
-                fURTBB_formInvoke.BaudRate = cbBuadrate.SelectedItem.ToString();
-                fURTBB_formInvoke.DataBits = Convert.ToInt32(cbDataBIT.Text);
-                fURTBB_formInvoke.Parity = cbParity.Text;
+                thisformInvoke.DeviceID = Convert.ToInt32(nuUpSetDevID.Text);
+                thisformInvoke.BaudRate = cbBuadrate.SelectedItem.ToString();
+                thisformInvoke.DataBits = Convert.ToInt32(cbDataBIT.Text);
+                thisformInvoke.Parity = cbParity.Text;
 
                 switch (cbStopBit.Text)
                 {
                     case "1":
-                        fURTBB_formInvoke.StopBit = "0";
+                        thisformInvoke.StopBit = "0";
                         break;
 
                     case "1.5":
-                        fURTBB_formInvoke.StopBit = "1";
+                        thisformInvoke.StopBit = "1";
                         break;
 
                     case "2":
-                        fURTBB_formInvoke.StopBit = "2";
+                        thisformInvoke.StopBit = "2";
                         break;
                 }
-                fURTBB_formInvoke.TerminalResistor= Convert.ToInt32(chbTerminalResistor.Checked);
-                fURTBB_formInvoke.WriteSettings();
+                thisformInvoke.TerminalResistor= Convert.ToInt32(chbTerminalResistor.Checked);
+                thisformInvoke.WriteSettings();
             }
         }
 
@@ -197,12 +197,12 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             {
                 return;
             }
-            fURTBB_formInvoke.Write_TimeSyncro();
+            thisformInvoke.Write_TimeSyncro();
         }
 
         private void cbAdvSetting_Click(object sender, EventArgs e)
         {
-            fURTBB_formInvoke.ViewAdvancedSettings();
+            thisformInvoke.ViewAdvancedSettings();
         }
 
         private void bSetParams_Click_1(object sender, EventArgs e)
@@ -211,61 +211,61 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             // TerminalResistor of 0. SelectedItem is null when no baud rate is picked, and
             // Convert.ToInt32 throws on empty data-bit text, so both combos need a selection
             // before this handler runs.
-            if (fURTBB_formInvoke.DeviceID == Convert.ToInt32(nuUpSetDevID.Text)
-                    && fURTBB_formInvoke.BaudRate == cbBuadrate.SelectedItem.ToString()
-                    && fURTBB_formInvoke.DataBits == Convert.ToInt32(cbDataBIT.Text)
-                    && fURTBB_formInvoke.Parity == cbParity.Text
-                    && fURTBB_formInvoke.StopBit.ToString() == cbStopBit.Text
-                    && fURTBB_formInvoke.TerminalResistor == Convert.ToInt32(chbTerminalResistor.Checked))
+            if (thisformInvoke.DeviceID == Convert.ToInt32(nuUpSetDevID.Text)
+                    && thisformInvoke.BaudRate == cbBuadrate.SelectedItem.ToString()
+                    && thisformInvoke.DataBits == Convert.ToInt32(cbDataBIT.Text)
+                    && thisformInvoke.Parity == cbParity.Text
+                    && thisformInvoke.StopBit.ToString() == cbStopBit.Text
+                    && thisformInvoke.TerminalResistor == Convert.ToInt32(chbTerminalResistor.Checked))
             {
                 // Every field equals its stored value, so nothing is written and the form is only
                 // notified.
-                fURTBB_formInvoke.ValoriNonCambiati(false);
+                thisformInvoke.ValoriNonCambiati(false);
             }
-            else if(fURTBB_formInvoke.DeviceID == Convert.ToInt32(nuUpSetDevID.Text)
-                    && fURTBB_formInvoke.BaudRate == cbBuadrate.SelectedItem.ToString()
-                    && fURTBB_formInvoke.DataBits == Convert.ToInt32(cbDataBIT.Text)
-                    && fURTBB_formInvoke.Parity == cbParity.Text
-                    && fURTBB_formInvoke.StopBit.ToString() == cbStopBit.Text
-                    && !(fURTBB_formInvoke.TerminalResistor == Convert.ToInt32(chbTerminalResistor.Checked)))
+            else if(thisformInvoke.DeviceID == Convert.ToInt32(nuUpSetDevID.Text)
+                    && thisformInvoke.BaudRate == cbBuadrate.SelectedItem.ToString()
+                    && thisformInvoke.DataBits == Convert.ToInt32(cbDataBIT.Text)
+                    && thisformInvoke.Parity == cbParity.Text
+                    && thisformInvoke.StopBit.ToString() == cbStopBit.Text
+                    && !(thisformInvoke.TerminalResistor == Convert.ToInt32(chbTerminalResistor.Checked)))
             {
                 // Only the termination flag differs here, so only VAR_RS485_TERM_EN is written.
                 // ActionNow is set to SettingsWritingTermRes before WriteVARS starts the write.
-                fURTBB_formInvoke.ActionNow = fLoRaWAN.Action.SettingsWritingTermRes;
-                fURTBB_formInvoke.TerminalResistor= chbTerminalResistor.Checked ? 1 : 0;
-                fURTBB_formInvoke.WriteVARS("VAR_RS485_TERM_EN");
+                thisformInvoke.ActionNow = fLoRaWAN.Action.SettingsWritingTermRes;
+                thisformInvoke.TerminalResistor= chbTerminalResistor.Checked ? 1 : 0;
+                thisformInvoke.WriteVARS("VAR_RS485_TERM_EN");
             }
             else
             {
-                fURTBB_formInvoke.bTimeOutErrShown = false;
+                thisformInvoke.bTimeOutErrShown = false;
                 // At least one serial field other than termination changed, so all values are
                 // copied and sent together. ActionNow and bTimeOutErrShown are set before
                 // WriteSettings is called.
-                fURTBB_formInvoke.ActionNow = fLoRaWAN.Action.SettingsWriting;
+                thisformInvoke.ActionNow = fLoRaWAN.Action.SettingsWriting;
 
-                fURTBB_formInvoke.DeviceID = Convert.ToInt32(nuUpSetDevID.Text);
-                fURTBB_formInvoke.BaudRate = cbBuadrate.SelectedItem.ToString();
-                fURTBB_formInvoke.DataBits = Convert.ToInt32(cbDataBIT.Text);
-                fURTBB_formInvoke.Parity = cbParity.Text;
+                thisformInvoke.DeviceID = Convert.ToInt32(nuUpSetDevID.Text);
+                thisformInvoke.BaudRate = cbBuadrate.SelectedItem.ToString();
+                thisformInvoke.DataBits = Convert.ToInt32(cbDataBIT.Text);
+                thisformInvoke.Parity = cbParity.Text;
 
                 // The stop-bit value sent to the device is not the displayed text. "1" is stored
                 // as "0", "1.5" as "1" and "2" as "2". Any other text leaves StopBit as it was.
                 switch (cbStopBit.Text)
                 {
                     case "1":
-                        fURTBB_formInvoke.StopBit = "0";
+                        thisformInvoke.StopBit = "0";
                         break;
 
                     case "1.5":
-                        fURTBB_formInvoke.StopBit = "1";
+                        thisformInvoke.StopBit = "1";
                         break;
 
                     case "2":
-                        fURTBB_formInvoke.StopBit = "2";
+                        thisformInvoke.StopBit = "2";
                         break;
                 }
-                fURTBB_formInvoke.TerminalResistor= Convert.ToInt32(chbTerminalResistor.Checked);
-                fURTBB_formInvoke.WriteSettings();
+                thisformInvoke.TerminalResistor= Convert.ToInt32(chbTerminalResistor.Checked);
+                thisformInvoke.WriteSettings();
             }
         }
     }
