@@ -25,7 +25,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
             // fLoRaWAN
             // 
             this.Name = "fLoRaWAN";
-            this.Load += new System.EventHandler(this.fURT1_2_Load);
+            this.Load += new System.EventHandler(this.fLoRaWAN_Load);
             this.ResumeLayout(false);
         }
     }

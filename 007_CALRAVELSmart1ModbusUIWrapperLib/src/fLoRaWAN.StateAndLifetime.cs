@@ -512,7 +512,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
             AggiornaContatoreMinuti();
         }
 
-        private void fURT1_2_Load(object sender, EventArgs e)
+        private void fLoRaWAN_Load(object sender, EventArgs e)
         {
             timerUrtBB.Enabled = false;
         }

@@ -25,7 +25,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
             // fURTBB
             // 
             this.Name = "fURTBB";
-            this.Load += new System.EventHandler(this.fURT1_2_Load);
+            this.Load += new System.EventHandler(this.fURTBB_Load);
             this.ResumeLayout(false);
         }
     }

@@ -273,7 +273,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
         {
             AggiornaContatoreMinuti();
         }
-        private void fURT1_2_Load(object sender, EventArgs e)
+        private void fURTBB_Load(object sender, EventArgs e)
         {
             timerUrtBB.Enabled = false;
         }
