@@ -442,7 +442,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
     /// stops. Otherwise, after a 15 s wait that keeps the UI responsive, monitoring restarts in
     /// single-read mode (_writeArg null) while polling is still on, and the timer is re-armed.
     /// </summary>
-    public void ResetTimerX_ActionTime()
+    public async void ResetTimerX_ActionTime()
     {
       if (ucRealTime.bReadRealTime.Enabled)
       {
@@ -453,18 +453,12 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
       {
         _dws.MonitorEnabled = false; // Probably redundant
         ResetRealTimerX(false);
-        var delay = new System.Windows.Forms.Timer { Interval = 15000 };
-        delay.Tick += (s, e) =>
-        {
-          delay.Stop();
-          delay.Dispose();
-          if (IsDisposed || !_polling) return;
-          _writeArg = null;
-          _initTime = DateTime.Now;
-          _dws.MonitorEnabled = true;
-          ResetRealTimerX(true);
-        };
-        delay.Start();
+        await System.Threading.Tasks.Task.Delay(15000);
+        if (IsDisposed || !_polling) return;
+        _writeArg = null;
+        _initTime = DateTime.Now;
+        _dws.MonitorEnabled = true;
+        ResetRealTimerX(true);
       }
     }
     #endregion
