@@ -76,6 +76,20 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
             return true;
         }
 
+        /// <summary>
+        /// True when a calibration page's gain or offset text is no number, or lies outside -100 to
+        /// 100 (both bounds inclusive). A decimal comma is read as a point, as the write reads it.
+        /// </summary>
+        internal static bool IsOutOfCalibrationRange(string text)
+        {
+            float value;
+            if (!float.TryParse(text.Replace(',', '.'), System.Globalization.NumberStyles.Float | System.Globalization.NumberStyles.AllowThousands, System.Globalization.CultureInfo.InvariantCulture, out value))
+            {
+                return true;
+            }
+            return value < -100 || value > 100;
+        }
+
         internal static ushort Code(string[] list, string text)
         {
             int i = Array.IndexOf(list, text);

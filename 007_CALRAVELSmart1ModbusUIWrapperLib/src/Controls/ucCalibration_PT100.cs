@@ -111,7 +111,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
                 if (tbGain_PT100.Text.Length > 0)
                 {
                     // The range is inclusive: -100 and 100 pass, while 101 or -101 are refused.
-                    if (!float.TryParse(tbGain_PT100.Text.Replace(',', '.'), NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out float gain) || gain < -100f || gain > 100f)
+                    if (fURTBB.IsOutOfCalibrationRange(tbGain_PT100.Text))
                     {
                         MessageBox.Show("Il Valore PT100 Gain è fuori Range -100÷100.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error);
                         return;
@@ -120,7 +120,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
                 if (tbOffset_PT100.Text.Length > 0)
                 {
-                    if (!float.TryParse(tbOffset_PT100.Text.Replace(',', '.'), NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out float offset) || offset < -100f || offset > 100f)
+                    if (fURTBB.IsOutOfCalibrationRange(tbOffset_PT100.Text))
                     {
                         MessageBox.Show("Il Valore PT100 Offset è fuori Range -100÷100.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error);
                         return;

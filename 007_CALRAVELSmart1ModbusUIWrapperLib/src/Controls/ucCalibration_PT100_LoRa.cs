@@ -96,7 +96,7 @@ public partial class ucCalibration_PT100_LoRa : UserControl
         if (tbGain_PT100.Text.Length > 0)
         {
             // Both bounds are inclusive, so -100 and 100 pass.
-            if (!float.TryParse(tbGain_PT100.Text.Replace(",", "."), NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out float gain) || gain < -100 || gain > 100)
+            if (fURTBB.IsOutOfCalibrationRange(tbGain_PT100.Text))
             {
                 MessageBox.Show("Il Valore PT100 Gain è fuori Range -100÷100.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Hand);
                 return;
@@ -104,7 +104,7 @@ public partial class ucCalibration_PT100_LoRa : UserControl
         }
         if (tbOffset_PT100.Text.Length > 0)
         {
-            if (!float.TryParse(tbOffset_PT100.Text.Replace(",", "."), NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out float offset) || offset < -100 || offset > 100)
+            if (fURTBB.IsOutOfCalibrationRange(tbOffset_PT100.Text))
             {
                 MessageBox.Show("Il Valore PT100 Offset è fuori Range -100÷100.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Hand);
                 return;

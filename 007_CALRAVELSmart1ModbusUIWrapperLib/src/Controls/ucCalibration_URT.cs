@@ -62,7 +62,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
             // The range is inclusive, so -100 and 100 pass. Empty boxes are not range-checked.
             if (tbUrGain.Text.Length > 0)
             {
-                if (!float.TryParse(tbUrGain.Text.Replace(',', '.'), NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out float urGain) || urGain < -100 || urGain > 100)
+                if (fURTBB.IsOutOfCalibrationRange(tbUrGain.Text))
                 {
                     MessageBox.Show("Il Valore UR Gain è fuori Range -100÷100.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error);
                     return;
@@ -71,7 +71,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
             if (tbOffsetUR.Text.Length > 0)
             {
-                if (!float.TryParse(tbOffsetUR.Text.Replace(',', '.'), NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out float urOffset) || urOffset < -100 || urOffset > 100)
+                if (fURTBB.IsOutOfCalibrationRange(tbOffsetUR.Text))
                 {
                     MessageBox.Show("Il Valore UR Offset è fuori Range -100÷100.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error);
                     return;
@@ -80,7 +80,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
             if (tbTempGain.Text.Length > 0)
             {
-                if (!float.TryParse(tbTempGain.Text.Replace(',', '.'), NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out float tempGain) || tempGain < -100 || tempGain > 100)
+                if (fURTBB.IsOutOfCalibrationRange(tbTempGain.Text))
                 {
                     MessageBox.Show("Il Valore Temp Gain è fuori Range -100÷100.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error);
                     return;
@@ -89,7 +89,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
             if (tbTempOffset.Text.Length > 0)
             {
-                if (!float.TryParse(tbTempOffset.Text.Replace(',', '.'), NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out float tempOffset) || tempOffset < -100 || tempOffset > 100)
+                if (fURTBB.IsOutOfCalibrationRange(tbTempOffset.Text))
                 {
                     MessageBox.Show("Il Valore Temp Offset è fuori Range -100÷100.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error);
                     return;

@@ -73,16 +73,6 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 			base.Visible = false;
 		}
 
-		private static bool IsOutOfRange(string text)
-		{
-			float value;
-			if (!float.TryParse(text.Replace(',', '.'), NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out value))
-			{
-				return true;
-			}
-			return (double)value < -100.0 || (double)value > 100.0;
-		}
-
 		private void bSetParams_Click(object sender, EventArgs e)
 		{
 			// With all four boxes empty the click does nothing and shows no message.
@@ -104,22 +94,22 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 			}
 			// Each filled box must lie within -100 to 100 inclusive. The first box out of range
 			// stops the write.
-			if (this.tbUrGain.Text.Length > 0 && IsOutOfRange(this.tbUrGain.Text))
+			if (this.tbUrGain.Text.Length > 0 && fURTBB.IsOutOfCalibrationRange(this.tbUrGain.Text))
 			{
 				MessageBox.Show("Il Valore UR Gain è fuori Range -100÷100.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Hand);
 				return;
 			}
-			if (this.tbOffsetUR.Text.Length > 0 && IsOutOfRange(this.tbOffsetUR.Text))
+			if (this.tbOffsetUR.Text.Length > 0 && fURTBB.IsOutOfCalibrationRange(this.tbOffsetUR.Text))
 			{
 				MessageBox.Show("Il Valore UR Offset è fuori Range -100÷100.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Hand);
 				return;
 			}
-			if (this.tbTempGain.Text.Length > 0 && IsOutOfRange(this.tbTempGain.Text))
+			if (this.tbTempGain.Text.Length > 0 && fURTBB.IsOutOfCalibrationRange(this.tbTempGain.Text))
 			{
 				MessageBox.Show("Il Valore Temp Gain è fuori Range -100÷100.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Hand);
 				return;
 			}
-			if (this.tbTempOffset.Text.Length > 0 && IsOutOfRange(this.tbTempOffset.Text))
+			if (this.tbTempOffset.Text.Length > 0 && fURTBB.IsOutOfCalibrationRange(this.tbTempOffset.Text))
 			{
 				MessageBox.Show("Il Valore Temp Offset è fuori Range -100÷100.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Hand);
 				return;
