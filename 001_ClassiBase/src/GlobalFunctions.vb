@@ -392,15 +392,17 @@ Public Module GlobalFunctions
 
         Dim newIdentity As System.Security.Principal.WindowsIdentity = System.Security.Principal.WindowsIdentity.GetCurrent()
         Dim impersonatedUser As System.Security.Principal.WindowsImpersonationContext = Nothing
+        Dim logonIdentity As System.Security.Principal.WindowsIdentity = Nothing
+        Dim token As IntPtr = IntPtr.Zero
 
         Try
-            Dim token As IntPtr
             ' Logon type 9 is LOGON32_LOGON_NEW_CREDENTIALS and provider 0 is the default. The
             ' thread keeps its local identity, and the given credentials are used only for
             ' outgoing network access. A failed logon returns False without setting gExMessage.
             Dim bRes As Integer = LogonUser(Username, Domain, Pwd, 9, 0, token)
             If bRes <> 0 Then
-                impersonatedUser = New System.Security.Principal.WindowsIdentity(token).Impersonate()
+                logonIdentity = New System.Security.Principal.WindowsIdentity(token)
+                impersonatedUser = logonIdentity.Impersonate()
 
                 ' Overwrites an existing destination file.
                 File.Copy(sourceFile, destinationFile, True)
@@ -417,6 +419,8 @@ Public Module GlobalFunctions
                 impersonatedUser.Undo()
                 impersonatedUser.Dispose()
             End If
+            If logonIdentity IsNot Nothing Then logonIdentity.Dispose()
+            If token <> IntPtr.Zero Then CloseHandle(token)
 
         End Try
         Return Result
