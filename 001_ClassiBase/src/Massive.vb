@@ -32,7 +32,7 @@ Public Class cLanguage
     Public Function ReadLangFromXml(ByVal NomeFile As String) As Boolean
         ' Legge in memoria la lingua da file Xml
         ReadLangFromXml = True
-        Dim langDoc As XmlTextReader
+        Dim langDoc As XmlTextReader = Nothing
         Dim myRoot As XmlNode
         Dim xList As XmlNodeList
         Try
@@ -65,10 +65,11 @@ Public Class cLanguage
                 ' earlier call, since Add throws on a duplicate key.
                 Add(xNode.Attributes("name").Value, Section)
             Next
-            langDoc.Close()
         Catch ex As Exception
             ReadLangFromXml = False
             mExMessage = ex.Message
+        Finally
+            If langDoc IsNot Nothing Then langDoc.Close()
         End Try
     End Function
 
@@ -129,10 +130,13 @@ Public Class cLanguage
                 ' listed too.
                 If myFi.Extension.ToLower = ".xml" Then
                     Dim langDoc As New XmlTextReader(myFile)
-                    langDoc.XmlResolver = Nothing
                     Dim xmlDoc As New XmlDocument()
-                    xmlDoc.Load(langDoc)
-                    langDoc.Close()
+                    Try
+                        langDoc.XmlResolver = Nothing
+                        xmlDoc.Load(langDoc)
+                    Finally
+                        langDoc.Close()
+                    End Try
                     Dim myRoot As XmlNode
                     myRoot = xmlDoc.GetElementsByTagName("language").Item(0)
                     Dim tmpName As String
