@@ -188,6 +188,10 @@ Public Class cCustomLabel
                 IsLabel = IsLabel(MyEt.PrimoLimite)
             ElseIf mPrimoOperatore = OPERATORE_LABEL.OL_UGUALE Then
                 IsLabel = MyEt.IsLabel(mPrimoLimite)
+            ElseIf mSecondoOperatore = OPERATORE_LABEL.OL_NO AndAlso (mPrimoOperatore = OPERATORE_LABEL.OL_MINORE OrElse mPrimoOperatore = OPERATORE_LABEL.OL_MINORE_UGUALE) Then
+                ' A single "<" or "<=" bound is this label's upper bound: it is compared as the
+                ' same label with that bound second and no lower bound.
+                IsLabel = New cCustomLabel With {.SecondoOperatore = mPrimoOperatore, .SecondoLimite = mPrimoLimite}.IsLabel(MyEt)
             Else
                 ' MyEt is read only when this label has an operator, so passing Nothing throws
                 ' only in that case.
@@ -202,18 +206,18 @@ Public Class cCustomLabel
         Dim primo As Boolean = False
         Dim secondo As Boolean = False
         SovrapponeIntervalli = False
-        ' Primo acts as the lower bound and Secondo as the upper bound. Bounds that touch count as
-        ' overlapping only when both are inclusive. Example: [10, 20] and [20, 30] overlap, but <
-        ' 20 and >= 20 do not.
+        ' Primo acts as the lower bound and Secondo as the upper bound; an unset one (OL_NO) leaves
+        ' that side open. Bounds that touch count as overlapping only when both are inclusive.
+        ' Example: [10, 20] and [20, 30] overlap, but < 20 and >= 20 do not.
         If mPrimoOperatore = OPERATORE_LABEL.OL_MAGGIORE_UGUALE And MyEt.SecondoOperatore = OPERATORE_LABEL.OL_MINORE_UGUALE Then
             primo = mPrimoLimite <= MyEt.SecondoLimite
         Else
-            primo = mPrimoLimite < MyEt.SecondoLimite
+            primo = mPrimoOperatore = OPERATORE_LABEL.OL_NO OrElse MyEt.SecondoOperatore = OPERATORE_LABEL.OL_NO OrElse mPrimoLimite < MyEt.SecondoLimite
         End If
         If mSecondoOperatore = OPERATORE_LABEL.OL_MINORE_UGUALE And MyEt.PrimoOperatore = OPERATORE_LABEL.OL_MAGGIORE_UGUALE Then
             secondo = mSecondoLimite >= MyEt.PrimoLimite
         Else
-            secondo = mSecondoLimite > MyEt.PrimoLimite
+            secondo = mSecondoOperatore = OPERATORE_LABEL.OL_NO OrElse MyEt.PrimoOperatore = OPERATORE_LABEL.OL_NO OrElse mSecondoLimite > MyEt.PrimoLimite
         End If
         SovrapponeIntervalli = primo And secondo
     End Function
