@@ -92,8 +92,11 @@ Partial Public Class cDBBaseCommand
     ' IDisposable
     Protected Overridable Sub Dispose(disposing As Boolean)
         If Not Me.disposedValue Then
+            If disposing AndAlso _command IsNot Nothing Then
+                _command.Dispose()
+            End If
         End If
-        ' Only the flag changes, so calling Dispose again does nothing more.
+        ' The flag is set, so calling Dispose again does nothing more.
         Me.disposedValue = True
     End Sub
 
