@@ -87,6 +87,7 @@ Public Class cDBBaseConnection
             If disposing Then
                 ' After this line the wrapper cannot be used again. A second Dispose skips this
                 ' branch.
+                If _connection IsNot Nothing Then _connection.Dispose()
                 _connection = Nothing
             End If
 
