@@ -187,6 +187,7 @@ Public MustInherit Class cMyTableCollPlusConcurr(Of T1 As {New, IMyCollObjPlusCo
                 Dim qDelObjAux As New Queue(Of T1)(mDeletedObjects)
                 While qDBCAux.Count > 0
                     Dim DBCh As T3 = qDBCAux.Dequeue()
+                    sSp = ""
                     Select Case DBCh.DBChange
                         Case DB_CHANGE.DC_INSERT
                             sSp = mInsertSP
@@ -452,6 +453,12 @@ Public MustInherit Class cMyTableCollPlusConcurr(Of T1 As {New, IMyCollObjPlusCo
             mTipi.Add(p1.Key, p1)
         End If
 
+        For Each dbc As T3 In mDBChanges
+            If dbc.Key.CompareTo(oldKey) = 0 Then
+                dbc.Key = p1.Key
+            End If
+        Next
+
         If InsDBCh Then
             Dim DBCh As New T3
             DBCh.Key = p1.Key
@@ -702,6 +709,7 @@ Public MustInherit Class cMyTableCollPlusConcurr(Of T1 As {New, IMyCollObjPlusCo
             Dim qDelObjAux As New Queue(Of T1)(mDeletedObjects)
             While qDBCAux.Count > 0
                 Dim DBCh As T3 = qDBCAux.Dequeue()
+                sSp = ""
                 Select Case DBCh.DBChange
                     Case DB_CHANGE.DC_INSERT
                         sSp = mInsertSP
