@@ -71,12 +71,10 @@ Public Class ucEtichette
     ''' Returns 0 when no row is selected.
     ''' </summary>
     Public Function IdRiga() As Integer
-        Dim selcells As DataGridViewSelectedCellCollection
         Dim id As Integer = 0
 
         If dgwEtichette.SelectedRows.Count > 0 Then
-            selcells = dgwEtichette.SelectedCells
-            id = selcells(0).Value
+            id = dgwEtichette.SelectedRows(0).Cells(0).Value
         End If
         Return id
     End Function
@@ -187,7 +185,8 @@ Public Class ucEtichette
 
             csvStr &= "ID" & delimiter & "NOME" & delimiter & "OP.1" & delimiter & "VAL.1" & delimiter & "OP.2" & delimiter & "VAL.2" & vbCrLf
             For Each Etichetta As cCustomLabel In mListaEtichette.Tipi.Values
-                csvStr &= Etichetta.ID & delimiter & Etichetta.Nome & delimiter & Etichetta.PrimoOperatoreStr & _
+                csvStr &= Etichetta.ID & delimiter & If(Etichetta.Nome.Contains(delimiter) OrElse Etichetta.Nome.Contains(""""), _
+                    """" & Etichetta.Nome.Replace("""", """""") & """", Etichetta.Nome) & delimiter & Etichetta.PrimoOperatoreStr & _
                     delimiter & Etichetta.PrimoLimiteStr & delimiter & Etichetta.SecondoOperatoreStr & _
                     delimiter & Etichetta.SecondoLimiteStr & vbCrLf
             Next
