@@ -167,7 +167,7 @@ Namespace Drivers
 
                 'Continues looking for other devices until
                 'there are no more devices in the network.
-                If (done And devs.Count = 0) Then
+                If (done) Then
                     While success
                         done = False
                         safety = 0
