@@ -151,6 +151,10 @@ Partial Public Class fSM1TCPD9019
             _dws.MonitorEnabled = True
         Catch ex As Exception
             Windows.Forms.MessageBox.Show(ex.Message, Me.Text & " error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            _dws.Vars.Clear()
+            SetUpdating(False, TAB_SETUP)
+            EnableCtls(True, TAB_SETUP)
+            Me.Enabled = True
         End Try
     End Sub
 
