@@ -318,6 +318,7 @@ Partial Public Class fSM1TCPImpCount
       HOUR.Value() = 0
       MIN.Value() = 0
       SEC.Value() = 0
+      Exit Sub
     End If
     Dim t As New TimeSpanEx(d)
     ' On old firmware the hour field is left untouched; only minutes and seconds are set.
