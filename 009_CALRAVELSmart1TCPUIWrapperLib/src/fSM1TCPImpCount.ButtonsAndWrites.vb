@@ -99,7 +99,7 @@ Partial Public Class fSM1TCPImpCount
 
     ''' <summary>
     ''' The whole form is disabled and repainted before the monitored variable is registered. This
-    ''' function does not re-enable it.
+    ''' function re-enables it only if registration fails.
     ''' </summary>
     Protected Sub ReadAutoReset()
         SetUpdating(True, TAB_MANUFACTURER)
@@ -114,6 +114,8 @@ Partial Public Class fSM1TCPImpCount
             _dws.MonitorEnabled = True
 
         Catch ex As Exception
+            Me.Enabled = True
+            SetUpdating(False, TAB_MANUFACTURER)
             MessageBox.Show(ex.Message, Me.Text & " error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
@@ -209,7 +211,7 @@ Partial Public Class fSM1TCPImpCount
 
     Private Sub BtnFlash_Click(sender As Object, e As EventArgs) Handles BtnFlash.Click
         ' Only an explicit Yes proceeds. No, or closing the box, leaves the device untouched.
-        If MsgBox("Are you sure to continue?", MsgBoxStyle.YesNo + MsgBoxStyle.Critical + MsgBoxStyle.Question, "CALRAVEL") = MsgBoxResult.Yes Then
+        If MsgBox("Are you sure to continue?", MsgBoxStyle.YesNo Or MsgBoxStyle.Critical, "CALRAVEL") = MsgBoxResult.Yes Then
             WriteFactorySettings()
         End If
     End Sub
