@@ -336,7 +336,7 @@ Public Class DeviceSM1TCPD9050
         ' no firmware read has stored it yet.
         If _firmwareVersion = String.Empty Then
             Me.ReadFirmware(cmd, Me._firmwareVersion)
-            Me.SetVarValueByNetRequestEx(cmd.Var, _firmwareVersion)
+            Me.SetVarValueByNetRequestEx(VARS_SM1TCP.VAR_FIRMWARE_VERSION, _firmwareVersion)
             If FirmwareVersionMajorEqualThen(_firmwareVersion, _030Version) Then
                 _is030Version = True
             End If
