@@ -296,7 +296,7 @@ Namespace Nodes.Devices
                              VARS_SM1TCP.VAR_DL_CHANNEL5, VARS_SM1TCP.VAR_DL_CHANNEL6, VARS_SM1TCP.VAR_DL_CHANNEL7, VARS_SM1TCP.VAR_DL_CHANNEL8, VARS_SM1TCP.VAR_DL_CHANNEL9, VARS_SM1TCP.VAR_DL_CHANNEL10, _
                              VARS_SM1TCP.VAR_DL_CHANNEL11, VARS_SM1TCP.VAR_DL_CHANNEL12, VARS_SM1TCP.VAR_DL_CHANNEL13, VARS_SM1TCP.VAR_DL_CHANNEL14, VARS_SM1TCP.VAR_DL_CHANNEL15, VARS_SM1TCP.VAR_DL_CHANNEL16, _
                              VARS_SM1TCP.VAR_DL_CHANNEL17, VARS_SM1TCP.VAR_DL_CHANNEL18, VARS_SM1TCP.VAR_DL_CHANNEL19, VARS_SM1TCP.VAR_DL_CHANNEL20, VARS_SM1TCP.VAR_DL_CHANNEL21, VARS_SM1TCP.VAR_DL_CHANNEL22, _
-                             VARS_SM1TCP.VAR_DL_CHANNEL23, VARS_SM1TCP.VAR_DL_CHANNEL24, VARS_SM1TCP.VAR_DL_CHANNEL25, VARS_SM1TCP.VAR_DL_CHANNEL26, VARS_SM1TCP.VAR_DL_CHANNEL27, VARS_SM1TCP.VAR_DL_CHANNEL28, _
+                             VARS_SM1TCP.VAR_DL_CHANNEL23, VARS_SM1TCP.VAR_DL_CHANNEL24, VARS_SM1TCP.VAR_DL_CHANNEL25, VARS_SM1TCP.VAR_DL_CHANNEL26, VARS_SM1TCP.VAR_DL_CHANNEL27, VARS_SM1TCP.VAR_DL_CHANNEL28, VARS_SM1TCP.VAR_DL_CHANNEL29, VARS_SM1TCP.VAR_DL_CHANNEL30, _
                              VARS_SM1TCP.VAR_DL_CHANNEL31, VARS_SM1TCP.VAR_DL_CHANNEL32, VARS_SM1TCP.VAR_DL_CHANNEL33, VARS_SM1TCP.VAR_DL_CHANNEL34, VARS_SM1TCP.VAR_DL_CHANNEL35, VARS_SM1TCP.VAR_DL_CHANNEL36, _
                              VARS_SM1TCP.VAR_DL_CHANNEL37, VARS_SM1TCP.VAR_DL_CHANNEL38, VARS_SM1TCP.VAR_DL_CHANNEL39, VARS_SM1TCP.VAR_DL_CHANNEL40, VARS_SM1TCP.VAR_DL_CHANNEL41, VARS_SM1TCP.VAR_DL_CHANNEL42, _
                              VARS_SM1TCP.VAR_DL_CHANNEL43, VARS_SM1TCP.VAR_DL_CHANNEL44
@@ -341,11 +341,15 @@ Namespace Nodes.Devices
                                     'Eseguo il dump ogni ora
                                     Dim dtn As DateTime = Now()
                                     WriteDLTime(dtn, cmd)
-                                    SetVarValueByNetRequestEx(cmd.Var, dtn)
+                                    SetVarValueByNetRequestEx(_vars.ItemFromID(VARS_SM1TCP.VAR_DL_TIME), dtn)
                                     LastDlTime = Now()
                                     If Not _parent Is Nothing Then _parent.Parent.Settings.SetVal(Me.Address, "LastDlTime", LastDlTime)
                                 End If
                             End If
+                        Case VARS_SM1TCP.VAR_VALUE
+                            Dim media As New MediaCount
+                            ReadMedia(cmd, media)
+                            SetVarValueByNetRequestEx(cmd.Var, media)
                         Case VARS_SM1TCP.VAR_RESET_ETH
                             Dim Autoresett As New AutoReset
                             ReadTimeReset(cmd, Autoresett)
@@ -388,7 +392,7 @@ Namespace Nodes.Devices
                                 Dim FWver As String = String.Empty
                                 ReadFirmware(cmd, FWver)
                                 _FwVersion = FWver
-                                SetVarValueByNetRequestEx(cmd.Var, FWver)
+                                SetVarValueByNetRequestEx(_vars.ItemFromID(VARS_SM1TCP.VAR_FIRMWARE_VERSION), FWver)
                                 If FWver = "0.0.2" Then
                                     _OldFw = True
                                 ElseIf FirmwareVersionMajorEqualThen(_FwVersion, "6.0.0") Then
