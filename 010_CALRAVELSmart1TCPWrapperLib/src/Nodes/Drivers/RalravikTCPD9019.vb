@@ -322,9 +322,9 @@ Namespace Nodes.Drivers
                     stream = intfilecontent
                     If saveOnDisk Then
                         Try
-                            ' The True argument appends, so an existing file with this name in the
-                            ' assembly directory grows instead of being replaced.
-                            My.Computer.FileSystem.WriteAllText(GlobalFunctions.GetAssemblyDirectory & "\" & filename, intfilecontent, True)
+                            ' The False argument overwrites, so an existing file with this name in the
+                            ' assembly directory is replaced.
+                            My.Computer.FileSystem.WriteAllText(GlobalFunctions.GetAssemblyDirectory & "\" & filename, intfilecontent, False)
                         Catch ex As Exception
                             mMyEx = ex
                             Return False
@@ -1182,9 +1182,8 @@ Namespace Nodes.Drivers
             Dim cmd As New List(Of Byte)
 
             ' Sends the PC's local time as 17 characters, matching the positions ReadRTC expects.
-            ' In .NET custom formats '/' and ':' are replaced by the current culture's date and
-            ' time separators.
-            ComposeBuffer(cmd, CMD_GENERAL, SUBCMD_WRITERTC, ae.GetBytes(Now.ToString("dd/MM/yy-HH:mm:ss")))
+            ' The invariant culture keeps '/' and ':' as separators whatever the PC's culture.
+            ComposeBuffer(cmd, CMD_GENERAL, SUBCMD_WRITERTC, ae.GetBytes(Now.ToString("dd/MM/yy-HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)))
 
             Dim rec(210) As Byte
             Dim dataRec As Integer = 0
