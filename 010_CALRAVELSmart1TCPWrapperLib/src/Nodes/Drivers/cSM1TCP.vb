@@ -204,11 +204,11 @@ Public Class cSM1TCP
         '   3 bytes = command
         '   n bytes = optional data
         '   1 byte   = ETX (240) (0xF0)
-        Dim size As Int16
+        Dim size As Integer
         If data Is Nothing Then
             size = 0
         Else
-            size = CByte(data.Length)
+            size = data.Length
         End If
         Dim packetsize As Integer = packetLen + size
         Dim dat(packetsize - 1) As Byte
@@ -284,7 +284,7 @@ Public Class cSM1TCP
                                 If Log Then CALRAVEL.Globals.GlobalFunctions.LogWithSizeControlTimeCR(FileLog, "buffercounter: " & buffercounter.ToString)
                                 dataToRead = 0
                                 Dim iar As IAsyncResult = Nothing
-                                iar = MySock.BeginReceive(rx, 0, dataRx - buffercounter, SocketFlags.None, Nothing, Nothing)
+                                iar = MySock.BeginReceive(rx, 0, Math.Min(dataRx - buffercounter, rx.Length), SocketFlags.None, Nothing, Nothing)
                                 iar.AsyncWaitHandle.WaitOne(mTimeoutRisp)
                                 If iar.IsCompleted Then
                                     dataToRead = MySock.EndReceive(iar)
@@ -336,6 +336,9 @@ Public Class cSM1TCP
                                     End If
                                     If firstRead = False And buffercounter >= 3 Then
                                         dataRx = strRec(1) * 256 + strRec(2) 'il secondo e il terzo byte sono la lunghezza della risposta
+                                        If strRec.Length < dataRx Then
+                                            ReDim Preserve strRec(dataRx - 1)
+                                        End If
                                         firstRead = True
                                     End If
                                 End If
@@ -577,7 +580,7 @@ Public Class cSM1TCP
 
             While (buffercounter < dataRx)
                 Try
-                    dataToRead = MySock.Receive(rx, dataRx - buffercounter, SocketFlags.None)
+                    dataToRead = MySock.Receive(rx, Math.Min(dataRx - buffercounter, rx.Length), SocketFlags.None)
 
                     For i As Integer = 0 To dataToRead - 1
                         strRec(i + buffercounter) = rx(i)
@@ -586,6 +589,9 @@ Public Class cSM1TCP
                     If flagget4 AndAlso firstRead = False AndAlso buffercounter >= 4 Then
                         'non sò quanto sono lunghi gli streaming file ufv
                         dataRx = CInt(strRec(2) + strRec(3) * 256 + packetLenTCP)
+                        If strRec.Length < dataRx Then
+                            ReDim Preserve strRec(dataRx - 1)
+                        End If
                         firstRead = True
                     End If
                     If Now > d.AddMilliseconds(mTimeoutRisp) Then
