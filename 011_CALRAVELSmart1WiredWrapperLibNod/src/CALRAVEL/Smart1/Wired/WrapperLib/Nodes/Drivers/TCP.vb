@@ -229,6 +229,9 @@ Namespace Global.CALRAVEL.Smart1.Wired.WrapperLib.Nodes.Drivers
                                 While RecData < packLen
                                     Try
                                         recByte = MySock.Receive(Buff, packLen - RecData, Sockets.SocketFlags.None)
+                                        If recByte > 0 Then
+                                            LastRecTime = Now
+                                        End If
                                         ' If the first chunk holds no STX at all, PosSTX stays 0,
                                         ' the chunk is dropped and RecData stays 0.
                                         If RecData = 0 AndAlso Buff(0) <> _STX Then
@@ -280,6 +283,7 @@ Namespace Global.CALRAVEL.Smart1.Wired.WrapperLib.Nodes.Drivers
                                                 ' Qualcosa è andato storto
                                                 RecData = 0
                                                 ReadLenPosted = False
+                                                packLen = packetLen
                                             End If
                                         End If
                                         ' Un PC veloce può giungere qui prima che arrivi nulla in rete
