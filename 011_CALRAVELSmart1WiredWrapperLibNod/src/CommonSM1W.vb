@@ -19,7 +19,7 @@ Public Class CommonSM1W
     Public Function GetSynusoid() As Double
         Static Start As Integer = 0
         If Start = 0 Then Start = Environment.TickCount
-        Dim Secs = (Environment.TickCount - Start) / 1000
+        Dim Secs = ((CLng(Environment.TickCount) - Start) And &HFFFFFFFFL) / 1000
         Return Math.Sin(2 * Math.PI * Secs / 3)
     End Function
 
