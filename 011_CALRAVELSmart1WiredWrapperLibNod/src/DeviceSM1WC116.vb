@@ -426,16 +426,16 @@ Public Class DeviceSM1WC116
             .DeltaCurrent = .MaxCurrent - .MinCurrent
             .DeltaPressure = .MaxPressure - .MinPressure
 
-            .MinCurrent = CommonSM1W.Value.MAToBit(.MinCurrent)
-            .DeltaCurrent = CommonSM1W.Value.MAToBit(.DeltaCurrent)
-            .SensorBreakdown = CommonSM1W.Value.MAToBit(.SensorBreakdown)
+            Dim bitMinC As Single = CommonSM1W.Value.MAToBit(.MinCurrent)
+            Dim bitDeltaC As Single = CommonSM1W.Value.MAToBit(.DeltaCurrent)
+            Dim bitBreakdown As Single = CommonSM1W.Value.MAToBit(.SensorBreakdown)
 
-            CommonSM1W.Value.SinglePCtoPicFloat(.DeltaCurrent, tmp_deltaC)
+            CommonSM1W.Value.SinglePCtoPicFloat(bitDeltaC, tmp_deltaC)
             CommonSM1W.Value.SinglePCtoPicFloat(.DeltaPressure, tmp_deltaP)
             CommonSM1W.Value.SinglePCtoPicFloat(.FilterOrder, tmp_filterO)
-            CommonSM1W.Value.SinglePCtoPicFloat(.MinCurrent, tmp_MinC)
+            CommonSM1W.Value.SinglePCtoPicFloat(bitMinC, tmp_MinC)
             CommonSM1W.Value.SinglePCtoPicFloat(.MinPressure, tmp_MinP)
-            CommonSM1W.Value.SinglePCtoPicFloat(.SensorBreakdown, tmp_breakdown)
+            CommonSM1W.Value.SinglePCtoPicFloat(bitBreakdown, tmp_breakdown)
 
             For count = 0 To 3
                 _value(0 + count) = tmp_MinP(count)
