@@ -228,8 +228,6 @@ Public Class DeviceSM1WC2022I2O
                             monoTime = CUShort(cmd.Args(2))
                         End If
 
-                        Dim monoOp As Byte = CByte(monoTime / 100)
-
                         ' All values are taken from cmd.Args before this call, because
                         ' WriteReleStatus clears and refills them.
                         Me.WriteReleStatus(cmd, ReleNum, status, monostable, BitConverter.GetBytes(monoTime))
