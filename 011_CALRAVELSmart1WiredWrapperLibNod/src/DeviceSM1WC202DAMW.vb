@@ -295,14 +295,14 @@ Public Class DeviceSM1WC202DAMW
         Schannel = rtnval(0)
         ' The raw byte is divided with "/", which is floating-point in VB, and CInt rounds halves
         ' to even. For example, 48 gives 3 + 11 = 14, and 40 gives 2.5 + 11 = 13.5, which rounds
-        ' to 14. WriteSchannel sends its integer as a single byte without this conversion.
+        ' to 14. WriteSchannel applies the inverse conversion before sending the single byte.
         Schannel = CInt((Schannel / 16) + 11)
     End Sub
 
     Protected Sub WriteSchannel(cmd As TaskCommand, Schannel As Integer)
         Dim e As New TaskCommandEventArgs(cmd)
         Dim arg(0) As Byte
-        arg(0) = Schannel
+        arg(0) = (Schannel - 11) * 16
         With cmd
             With cmd.Args
                 .Clear()
