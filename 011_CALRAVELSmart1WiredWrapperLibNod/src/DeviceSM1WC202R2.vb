@@ -98,9 +98,8 @@ Public Class DeviceSM1WC202R2
                         ' value.
                         If Cmd.Var.Address.NetConfig.Simulating = True Then Exit Sub
                         ' The setup is read from the device only on the first measurement poll
-                        ' and then kept in mSetupParams. Neither a later setup read nor a
-                        ' setup write replaces it, so the input type used below stays the one
-                        ' first read.
+                        ' and then kept in mSetupParams. A later setup read or setup write
+                        ' replaces it, so the input type used below follows the latest setup.
                         If mSetupParams Is Nothing Then
                             ' leggo a runtime le soglie solo una volta ma non memorizzo la variabile perchè servono solo internamente
                             Dim SetupParams As SetupParams = TryCast(Cmd.Var.Value, SetupParams)
@@ -163,6 +162,7 @@ Public Class DeviceSM1WC202R2
                         End If
                         ReadSetup(Cmd, SetupParams)
                         SetVarValueByNetRequestEx(VARS_SM1W.VAR_SETUP_PARAMS, SetupParams)
+                        mSetupParams = SetupParams
 
                     Case Else
                         Throw New CALRAVELException(CALRAVEL_ERR.ERR_VAR_UNDEFINED, _
@@ -201,6 +201,7 @@ Public Class DeviceSM1WC202R2
                         ' evito di rileggerle perchè nn servono nel poll attuale ma solo
                         ' nei prossimi comunque possiamo farlo se occorre
                         SetVarValueByNetRequestEx(VARS_SM1W.VAR_SETUP_PARAMS, setup)
+                        mSetupParams = setup
                     ' Unlike the other writes, this branch does not check Simulating, so the
                     ' request reaches the driver while simulating. The address write, the
                     ' calibration and the correction write all behave this way.
