@@ -120,10 +120,10 @@ Public Class DeviceSM1WC310
 1:
             If first Then
                 Dim year = Now.ToString("yy")
-                ' A December header read outside December takes the year of the previous
-                ' month, so a January download of December samples lands in the prior year.
-                If byteLetti(1) <> Now.Month AndAlso byteLetti(1) = 12 Then
-                    year = Now.AddMonths(-1).ToString("yy")
+                ' A header month later than the current month belongs to the previous year,
+                ' so a January download of December samples lands in the prior year.
+                If CInt(byteLetti(1)) > Now.Month Then
+                    year = Now.AddYears(-1).ToString("yy")
                 End If
                 ' The header has no year byte: day, month, hour, minute and second sit in
                 ' bytes 0 to 4, and "20" plus the two-digit year gives the full year.
