@@ -692,13 +692,13 @@ Partial Public Class DeviceSM1WC312
 
                             Dim list() As Pritavik_Alarm_Data_Inout_New = DirectCast(cmd.Args(0), Pritavik_Alarm_Data_Inout_New())
                             SetAlarms_New(cmd, list)
-                            SetVarValueByNetRequestEx(VARS_SM1W.VAR_SENSOR_TYPE, list)
+                            SetVarValueByNetRequestEx(VARS_SM1W.VAR_ALARMS, list)
 
                         Else
 
                             Dim list() As Pritavik_Alarm_Data_Inout = DirectCast(cmd.Args(0), Pritavik_Alarm_Data_Inout())
                             SetAlarms(cmd, list)
-                            SetVarValueByNetRequestEx(VARS_SM1W.VAR_SENSOR_TYPE, list)
+                            SetVarValueByNetRequestEx(VARS_SM1W.VAR_ALARMS, list)
 
                         End If
 
