@@ -449,6 +449,8 @@ Partial Public Class DeviceSM1WC312
                     If TimeSinceStart.TotalSeconds <> 0 Then _downloadInProgress = CInt(TimeDownloaded.TotalSeconds * 100 / TimeSinceStart.TotalSeconds)
 
                     EnqueueSamples203(ListSamplePacket, timestamp, battery, rssi, NormalTimeTrigger, AlarmTimeTrigger)
+                    _lastDataSaved = Now
+                    SaveDataSaved()
                 End If
             ElseIf (Command(0) = 24 And Command(1) = 0) Then
                 ' A 2.10 frame implies 2.03 as well.
@@ -628,6 +630,7 @@ Partial Public Class DeviceSM1WC312
             ' Any failure moves the last arrival a year into the past, overriding the update made
             ' on entry.
             _lastDataArrival = Now.AddYears(-1)
+            Ack = False
             SaveDataArrival()
             If Log Then
                 LogWithSizeControl(GlobalFunctions.GetAssemblyDirectory() & "\" & Me.Parent.Parent.Address.Replace("à", "_").Replace(":", "-") & ".txt", "Error: " & ex.Message & "; " & ex.StackTrace & vbCrLf)
