@@ -434,11 +434,11 @@ Partial Public Class DeviceSM1WC312
         Dim newCommand(0 To 1) As Byte
         newCommand(1) = 11
         newCommand(0) = 36
-        If Me._isVersion2_10 AndAlso Me._rtChannel > 0 Then  'In 2.10-2.16 ch. are 1-based from user's view and 0-based internally
-            Me._rtChannel -= 1
-        End If
         Dim bytes(1) As Byte
         bytes(0) = Me._rtChannel
+        If Me._isVersion2_10 AndAlso Me._rtChannel > 0 Then  'In 2.10-2.16 ch. are 1-based from user's view and 0-based internally
+            bytes(0) = Me._rtChannel - 1
+        End If
         bytes(1) = NumCh
         cmd.Args.Clear()
         cmd.Args.Add(newCommand)
