@@ -301,6 +301,7 @@ Public Class DeviceSM1WC825
                         End If
                         ReadSetup(cmd, st)
                         SetVarValueByNetRequestEx(VARS_SM1W.VAR_SETUP_PARAMS, st)
+                        mSetupParams = st
                     Case Else : Throw New CALRAVELException(CALRAVEL_ERR.ERR_NOT_SUPPORTED, "undefined Var")
                 End Select
 
@@ -327,6 +328,7 @@ Public Class DeviceSM1WC825
                         WriteSetup(cmd, stp)
 
                         SetVarValueByNetRequestEx(VARS_SM1W.VAR_SETUP_PARAMS, stp)
+                        mSetupParams = stp
 
                     Case VARS_SM1W.VAR_ADDRESS
                         Dim Addr As Integer = CInt(cmd.Args(0))
@@ -334,6 +336,7 @@ Public Class DeviceSM1WC825
                         SetVarValueByNetRequestEx(VARS_SM1W.VAR_ADDRESS, Addr)
 
                     Case VARS_SM1W.VAR_CALIBRATION_PARAMS
+                        mSetupParams = Nothing
                         WriteCalibration(cmd)
 
                     Case VARS_SM1W.VAR_OUT_PARAMS
