@@ -552,6 +552,9 @@ Public Class DeviceSM1WD125
                             ' Before the memory is cleared, a 255 waits 5 s and restarts
                             ' reading from the first packet.
                             FirstLetturaEeprom = True
+                            GetStartTime = True
+                            q1.Clear()
+                            q2.Clear()
                             exitloop = False
                             System.Threading.Thread.Sleep(5000)
                         End If
@@ -816,6 +819,11 @@ Public Class DeviceSM1WD125
                 TheVarAddress.VarConfig = VC
                 TheVarAddress.ID = VARS_SM1W.VAR_DL_CHANNEL1.ToString
                 TheVarAddress.EnumID = VARS_SM1W.VAR_DL_CHANNEL1
+                newVar = _vars.Add(Me, TheVarAddress)
+                newVar.ProtocolConfig.GetValuesFrom(pco)
+                CType(newVar, CALRAVEL.Vars.Internal.iVarToDriver).SetVarValueBehaviour(CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.VVB_ACCEPT_ONLY_CICLIC Or CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.VVB_AUTOREAD_CHECK_POLL_ACQUISITION)
+                TheVarAddress.ID = VARS_SM1W.VAR_DL_CHANNEL2.ToString
+                TheVarAddress.EnumID = VARS_SM1W.VAR_DL_CHANNEL2
                 newVar = _vars.Add(Me, TheVarAddress)
                 newVar.ProtocolConfig.GetValuesFrom(pco)
                 CType(newVar, CALRAVEL.Vars.Internal.iVarToDriver).SetVarValueBehaviour(CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.VVB_ACCEPT_ONLY_CICLIC Or CALRAVEL.Vars.VAR_VALUE_BEHAVIOUR.VVB_AUTOREAD_CHECK_POLL_ACQUISITION)
