@@ -280,7 +280,7 @@ Partial Public Class DeviceSM1WD9020
     ''' <summary>
     ''' The driver is disconnected first so the bootloader tool can open the serial port itself,
     ''' and the 200 ms pause gives the port time to close. If the tool file does not exist,
-    ''' nothing runs and ExitCode keeps the value passed in.
+    ''' nothing runs and a FileNotFoundException is raised.
     ''' </summary>
     Protected Sub LoadFirmware(ByVal cmd As CALRAVEL.Tasks.TaskCommand, ByVal FileName As String, ByVal WriteEEprom As Boolean, ByRef ExitCode As Integer)
 
@@ -320,18 +320,19 @@ Partial Public Class DeviceSM1WD9020
                 psi.UseShellExecute = False
 
                 'inizializzo il processo con le info che gli voglio dare
-                Dim p As New Process()
+                Using p As New Process()
                 p.StartInfo = psi
 
                 'standard output per cercare il messaggio di verifica
                 Dim outputAn13 As String
                 'avvio il programma e attendo(max 2 minuti, se non è finito, ho sbagliato a caricare l'IOD)
                 p.Start()
+                Dim readOut As System.Threading.Tasks.Task(Of String) = System.Threading.Tasks.Task.Factory.StartNew(Function() p.StandardOutput.ReadToEnd())
                 ' The tool gets 120000 ms, which is 2 minutes. If it has not finished by then,
                 ' ExitCode becomes -100 and a Timeout exception is raised.
                 If p.WaitForExit(120000) Then
 
-                    outputAn13 = p.StandardOutput.ReadToEnd()
+                    outputAn13 = readOut.Result
 
 
                     'in outputAn13 avrò tutto l'output, in base ad esso posso capire se ho programmato la memoria o meno, se ho qualche errore
@@ -353,8 +354,15 @@ Partial Public Class DeviceSM1WD9020
                     End If
                 Else
                     ExitCode = -100
+                    Try
+                        p.Kill()
+                    Catch ex As InvalidOperationException
+                    End Try
                     Throw New Exception("Timeout")
                 End If
+                End Using
+            Else
+                Throw New FileNotFoundException("Bootloader tool not found", an1310clexe)
             End If
 
         Catch ex As Exception
