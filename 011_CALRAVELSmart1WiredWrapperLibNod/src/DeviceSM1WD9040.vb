@@ -209,8 +209,7 @@ VarSimulata:
         Dim _error As System.Exception = Nothing
         Try
             ' The relative path is resolved against the process's current directory. If the
-            ' tool is absent nothing runs, no error is raised and ExitCode keeps the caller's
-            ' value.
+            ' tool is absent nothing runs and an error is raised.
             Dim strFwToLoad As String = "Bootloader\AN1310cl.exe"
             If System.IO.File.Exists(strFwToLoad) = True Then
                 Dim psiLoadFW As New ProcessStartInfo()
@@ -225,14 +224,15 @@ VarSimulata:
                 End If
                 psiLoadFW.RedirectStandardOutput = True
                 psiLoadFW.UseShellExecute = False
-                Dim procLoadFW As New Process()
+                Using procLoadFW As New Process()
                 procLoadFW.StartInfo = psiLoadFW
 
                 procLoadFW.Start()
                 ' The wait is 120 * 1000 = 120000 ms, two minutes. Standard output is read
-                ' only after the tool has exited.
+                ' while the tool runs, so a full pipe cannot stall it.
+                Dim readOutput As System.Threading.Tasks.Task(Of String) = procLoadFW.StandardOutput.ReadToEndAsync()
                 If procLoadFW.WaitForExit(120 * 1000) Then
-                    Dim sOutput As String = procLoadFW.StandardOutput.ReadToEnd()
+                    Dim sOutput As String = readOutput.Result
                     ' Success needs both texts in the output. Otherwise ExitCode is -1 and the
                     ' output is written next to the firmware file, for example fw.hex becomes
                     ' fw.hex.txt. A failure to write that file is ignored.
@@ -251,8 +251,16 @@ VarSimulata:
                     ' -100 is set before the throw, but the exception means the caller never
                     ' stores it as the var value.
                     ExitCode = -100
+                    Try
+                        procLoadFW.Kill()
+                        procLoadFW.WaitForExit()
+                    Catch eKill As System.Exception
+                    End Try
                     Throw New Exception("Timeout")
                 End If
+                End Using
+            Else
+                Throw New Exception("Bootloader not found")
             End If
         Catch eFW As System.Exception
             _error = eFW
@@ -337,7 +345,7 @@ VarSimulata:
                         ' An entry expires 5 × LifeMessageTime minutes after its last message.
                         ' For example, a time of 10 drops it 50 minutes later, and a time of 0
                         ' drops it on the first read after the message.
-                        If dev.LastLifeMessage.AddMinutes(dev.LifeMessageTime * 5) < Now Then
+                        If dev.LastLifeMessage.AddMinutes((dev.LifeMessageTime And &H7FFF) * 5) < Now Then
                             Me.ConnectedDeviceList.Remove(dev.Address)
                             rimosso = True
                         End If
