@@ -386,8 +386,8 @@ EndSelect:
 
 
                 ' A block is complete once nDimw data bytes have been gathered. If the header date
-                ' was invalid, nothing is queued and fCambiaData stays False. Later chunks keep
-                ' appending until the length check throws.
+                ' was invalid, nothing is queued, but the block is still closed so that the next
+                ' chunk is read as a header.
                 If iDataEEPROMCount >= nDimw And DataLoggerConsistentAcquired Then
 
                     iDataEEPROMCount = 0
@@ -430,6 +430,9 @@ EndSelect:
 
                         DLBlock = New DLBlock(dtd, dpb * 60)
                     End If
+                ElseIf iDataEEPROMCount >= nDimw Then
+                    iDataEEPROMCount = 0
+                    fCambiaData = True
                 End If
 
                 ReadEEPROM(cmd, False, pDataEEPROM)
