@@ -77,6 +77,7 @@ Public Class DeviceSM1WDigital7Input
                         ' A single input-byte read updates all seven bit vars, whichever of the
                         ' eight input vars was requested.
                         Me.ReadInputsStatus(pCMD, inputByte, inputs)
+                        MyBase.SetVarValueByNetRequestEx(VARS_SM1W.VAR_INPUTBYTE, inputByte)
                         ' inputs(0) through inputs(6) map to INPUTBIT_1 through INPUTBIT_7. Index
                         ' 7 is computed but not published.
                         MyBase.SetVarValueByNetRequestEx(VARS_SM1W.VAR_INPUTBIT_1, inputs(0))
