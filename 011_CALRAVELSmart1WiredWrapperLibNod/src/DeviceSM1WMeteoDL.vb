@@ -321,9 +321,10 @@ Public Class DeviceSM1WMeteoDL
                             RestartDatalogger(False, DateTime.Now, DateTime.Now, 60, cmd)
 
                             ' On a new day the logger is restarted with a 60-second interval,
-                            ' the stored date moves to today and both stored counters go to 0.
+                            ' the stored date moves to today, the baseline takes the current
+                            ' reading and the stored total goes to 0.
                             pVar.Parent.Parent.Parent.Settings.SetVal(pVar.Address.FullFriendlyAddress, _KEY_DATE_RAIN_FALLEN, MeteoDate)
-                            dailyProbeRainFallen = 0
+                            dailyProbeRainFallen = rainFallen
                             dailyRainFallen = 0
                         Else
                             dailyProbeRainFallen = rainFallen
