@@ -336,11 +336,11 @@ Public Class DeviceSM1WURT232
     Next
 
     With offset
-      ' Each offset is decoded as an unsigned 16-bit value, low byte first, so it lies in
-      ' 0-65535. For example, bytes 2C 01 give 300.
-      .Temp = CInt(Temp(0)) + CInt(Temp(1)) * 256
-      .RH = CInt(hum(0)) + CInt(hum(1)) * 256
-      .DP = CInt(Dew(0)) + CInt(Dew(1)) * 256
+      ' Each offset is decoded as a signed 16-bit value, low byte first, so it lies in
+      ' -32768 to 32767. For example, bytes 2C 01 give 300 and FB FF give -5.
+      .Temp = CInt(Temp(0)) + CInt(Temp(1)) * 256 - If(Temp(1) >= 128, 65536, 0)
+      .RH = CInt(hum(0)) + CInt(hum(1)) * 256 - If(hum(1) >= 128, 65536, 0)
+      .DP = CInt(Dew(0)) + CInt(Dew(1)) * 256 - If(Dew(1) >= 128, 65536, 0)
     End With
   End Sub
 
