@@ -533,7 +533,7 @@ qua:
                     If Data(1) <> DateAndTime.Now.Month Then
                         If Data(1) = 12 Then
                             tempo = DateAndTime.Now
-                            tempo = tempo.AddMonths(-1)
+                            tempo = tempo.AddYears(-1)
                             StrA = tempo.ToString("yy")
                         End If
                     End If
