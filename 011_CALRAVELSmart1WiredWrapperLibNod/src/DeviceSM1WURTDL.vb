@@ -343,7 +343,7 @@ Public Class DeviceSM1WURTDL
                 ' decoded.
                 lastEEPROMIndex += samplesToDownload
 
-                If lessOneSample > 0 Then
+                If lessOneSample >= 0 Then
                     ' Blocks are enqueued and the index persisted together, so a later cancel
                     ' or failure resumes from the last saved chunk. New blocks start at the
                     ' time after the last decoded record.
