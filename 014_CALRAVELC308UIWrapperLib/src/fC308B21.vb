@@ -203,6 +203,11 @@ Partial Public Class fC308B21
             _dws_EnableCtls(_dws.Vars.AllValuesAreValid)
         Catch ex As Exception
             Console.WriteLine(ex.Message)
+            _dws.SettingControls = False
+            _dws.MonitorEnabled = False
+            SetUpdating(False)
+            _dws_EnableCtls(True)
+            MessageBox.Show(ex.Message, Me.Name & " - error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
 
@@ -470,13 +475,14 @@ Partial Public Class fC308B21
             End If
 
             Dim description As String = tbDescription.Text
-            Dim d = New fAddDescription
-            d.tbDescription.Text = description
-            d.tbDescription.Select()
-            If d.ShowDialog() <> Windows.Forms.DialogResult.OK Then
-                Exit Sub
-            End If
-            description = d.tbDescription.Text.Trim()
+            Using d As New fAddDescription
+                d.tbDescription.Text = description
+                d.tbDescription.Select()
+                If d.ShowDialog() <> Windows.Forms.DialogResult.OK Then
+                    Exit Sub
+                End If
+                description = d.tbDescription.Text.Trim()
+            End Using
 
             If mFileName <> "" Then
                 sfdMission.FileName = IO.Path.GetFileName(mFileName)
@@ -527,20 +533,18 @@ Partial Public Class fC308B21
                     Dim SampleDate As Date = s21.Mission.FirstSampleDate
                     Dim Rate As Integer = s21.Mission.Rate * 60
 
-                    Dim sw As IO.StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(mFileName, False)
-                    ' The culture list separator is used so a spreadsheet in the same locale
-                    ' splits the columns, for example ";" where "," is the decimal mark.
-                    sw.WriteLine("Serial Number:" & My.Application.Culture.TextInfo.ListSeparator & lSerialNumber.Text)
-                    sw.WriteLine("Description:" & My.Application.Culture.TextInfo.ListSeparator & tbDescription.Text)
+                    Using sw As IO.StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(mFileName, False)
+                        ' The culture list separator is used so a spreadsheet in the same locale
+                        ' splits the columns, for example ";" where "," is the decimal mark.
+                        sw.WriteLine("Serial Number:" & My.Application.Culture.TextInfo.ListSeparator & lSerialNumber.Text)
+                        sw.WriteLine("Description:" & My.Application.Culture.TextInfo.ListSeparator & tbDescription.Text)
 
-                    For idx = 0 To mLogData.Count - 1
-                        ' Timestamps follow the same rule as the grid: first sample plus idx ×
-                        ' rate minutes.
-                        sw.WriteLine(SampleDate.AddSeconds(Rate * idx).ToString("dd/MM/yyyy HH:mm:ss") & My.Application.Culture.TextInfo.ListSeparator & mLogData(idx).ToString)
-                    Next
-
-                    sw.Close()
-                    sw.Dispose()
+                        For idx = 0 To mLogData.Count - 1
+                            ' Timestamps follow the same rule as the grid: first sample plus idx ×
+                            ' rate minutes.
+                            sw.WriteLine(SampleDate.AddSeconds(Rate * idx).ToString("dd/MM/yyyy HH:mm:ss") & My.Application.Culture.TextInfo.ListSeparator & mLogData(idx).ToString)
+                        Next
+                    End Using
                 End If
             End If
         Catch ex As Exception
