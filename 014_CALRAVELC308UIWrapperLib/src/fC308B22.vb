@@ -297,6 +297,8 @@ Public Class fC308B22
             UpdateSetupUI()
             If vEnable = True Then
                 mLogData = New List(Of Single)
+                RefreshGrid()
+                RefreshChart()
             Else
                 t = _service.ExecuteVarRead(_address, "VAR_TEMPLOG")
                 Calcara.TaskAsyncResult.WaitForComplete(t)
@@ -402,11 +404,12 @@ Public Class fC308B22
                 If MessageBox.Show("There is no log data. Continue?", Name, MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then Exit Sub
             End If
             Dim wrkDescription = tbDescription.Text
-            Dim f As New fAddDescription()
-            f.tbDescription.Text = wrkDescription
-            f.tbDescription.Select()
-            If f.ShowDialog() <> DialogResult.OK Then Exit Sub
-            wrkDescription = f.tbDescription.Text.Trim
+            Using f As New fAddDescription()
+                f.tbDescription.Text = wrkDescription
+                f.tbDescription.Select()
+                If f.ShowDialog() <> DialogResult.OK Then Exit Sub
+                wrkDescription = f.tbDescription.Text.Trim
+            End Using
             If mFileName <> "" Then
                 sfdMission.FileName = IO.Path.GetFileName(mFileName)
                 sfdMission.InitialDirectory = IO.Path.GetDirectoryName(mFileName)
@@ -448,15 +451,13 @@ Public Class fC308B22
                     mFileName = sfdMission.FileName
                     Dim initDate As Date = s22.Mission.FirstSampleDate
                     Dim rate As Integer = s22.Mission.Rate
-                    Dim f As IO.StreamWriter
-                    f = My.Computer.FileSystem.OpenTextFileWriter(mFileName, False)
-                    f.WriteLine("Serial Number:" & My.Application.Culture.TextInfo.ListSeparator & lSerialNumber.Text)
-                    f.WriteLine("Description:" & My.Application.Culture.TextInfo.ListSeparator & tbDescription.Text)
-                    For r = 0 To mLogData.Count - 1
-                        f.WriteLine(initDate.AddSeconds(rate * r).ToString("dd/MM/yyyy HH:mm:ss") & My.Application.Culture.TextInfo.ListSeparator & mLogData(r).ToString)
-                    Next
-                    f.Close()
-                    f.Dispose()
+                    Using f As IO.StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(mFileName, False)
+                        f.WriteLine("Serial Number:" & My.Application.Culture.TextInfo.ListSeparator & lSerialNumber.Text)
+                        f.WriteLine("Description:" & My.Application.Culture.TextInfo.ListSeparator & tbDescription.Text)
+                        For r = 0 To mLogData.Count - 1
+                            f.WriteLine(initDate.AddSeconds(rate * r).ToString("dd/MM/yyyy HH:mm:ss") & My.Application.Culture.TextInfo.ListSeparator & mLogData(r).ToString)
+                        Next
+                    End Using
                 End If
             End If
         Catch ex As Exception
