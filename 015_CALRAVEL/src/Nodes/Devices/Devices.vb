@@ -222,6 +222,7 @@ Namespace Nodes.Devices
 
                         Me._parent = Nothing
 
+                        Me._oLock.Dispose()
                     Catch ex As Exception
 
                     End Try
