@@ -76,6 +76,15 @@ Namespace Nodes.Drivers
 
                 _byteStream.AddRange(stream)
 
+                Do
+                    Dim iStart As Integer = _byteStream.IndexOf(_bStartChar)
+                    If iStart < 0 Then Exit Do
+                    Dim iStop As Integer = _byteStream.IndexOf(_bStopChar, iStart + 1)
+                    If iStop < 0 Then Exit Do
+                    _dataReceived.Enqueue(_byteStream.GetRange(iStart, iStop - iStart + 1))
+                    _byteStream.RemoveRange(0, iStop + 1)
+                Loop
+
             Finally
                 _oLock.ExitWriteLock()
             End Try
