@@ -42,6 +42,7 @@ Namespace Nodes.Drivers
 
                         ' After disposal the lock is Nothing, so locked subclass members cannot be
                         ' used any more.
+                        _oLock.Dispose()
                         _oLock = Nothing
 
                     Catch ex As Exception
