@@ -39,6 +39,10 @@ Namespace Nodes
         ''' Guards _online and the lookups in _collNodes.
         ''' </summary>
         Private _oLock As New System.Threading.ReaderWriterLockSlim()
+        ''' <summary>
+        ''' Serializes Add, so one address gets one node.
+        ''' </summary>
+        Private ReadOnly _oAddLock As New Object()
         'giusto per tentar di moderare l'uso della cpu, in rete, quando dal driver mi si chiede di fare più nodi in sequenza
         'invece di eseguirlo subito fisso un intervallo
         Private _DelayCount As Integer = 0
@@ -170,6 +174,7 @@ Namespace Nodes
 
             Try
                 Lang.NetConfigNormalize(TheNetConfig)
+                SyncLock _oAddLock
                 With TheNetConfig
                     ' Lookup uses this key but storage uses oNode.Address, so a reuse hit depends
                     ' on the two agreeing.
@@ -205,10 +210,16 @@ Namespace Nodes
                     oNode.Init(Me, TheNetConfig)
                     oNode.Priority = Me._priority
                     ' Collection.Add throws if the key is already present.
-                    _collNodes.Add(oNode, oNode.Address)
+                    _oLock.EnterWriteLock()
+                    Try
+                        _collNodes.Add(oNode, oNode.Address)
+                    Finally
+                        _oLock.ExitWriteLock()
+                    End Try
                     ' Online is set last, once the node is initialised and registered.
                     oNode.Online = Me._online
                 End With
+                End SyncLock
             Catch  'to caller
                 Throw
             End Try
