@@ -97,7 +97,7 @@ Namespace Simulate
                     ' read waits until the thread change has been requested.
                     If _onLine Then
                         _mainContinuusThread.Start()
-                    Else
+                    ElseIf _mainContinuusThread IsNot Nothing Then
                         _mainContinuusThread.Cancel()
                     End If
 
@@ -163,6 +163,8 @@ Namespace Simulate
                         _mainContinuusThread.Cancel()
                         _mainContinuusThread = Nothing
                     End If
+
+                    Terminate()
 
                     ' From here on, Parent returns Nothing and Vars throws.
                     _parent = Nothing
