@@ -71,11 +71,12 @@ namespace ZabutLegacy.Calcara
             finally { _executed = true; _done.Set(); }
         }
 
-        public void Cancel()
+        public bool Cancel()
         {
             _cancelled = true;
             if (Command != null) { Command.Cancel.Set(); Command.Success = false; }
             _done.Set();
+            return true;
         }
 
         /// <summary>Address of the device the task is sent to.</summary>

@@ -116,7 +116,7 @@ Namespace Tasks
 
                 ' Reset here so that an error from an earlier run does not decide Success for this
                 ' one.
-                _ex = Nothing
+                SetExceptionEx2(Nothing)
                 Try
                     _device.d_NetRequest.Invoke(args)
                 Catch cex
@@ -332,7 +332,7 @@ Namespace Tasks
                 _oLock.ExitWriteLock()
             End Try
 
-            MyBase.Cancel()
+            Return MyBase.Cancel()
 
         End Function
 
