@@ -51,7 +51,7 @@ Namespace Vars.Datalogger
         ''' True from Read does not reserve a block.
         ''' </summary>
         Public Function Dequeue() As StruttureDati.Datalogger.DLBlock
-            _oLock.EnterReadLock()
+            _oLock.EnterWriteLock()
             Try
                 If _queue.Count > 0 Then
                     Return _queue.Dequeue
@@ -59,7 +59,7 @@ Namespace Vars.Datalogger
                     Throw New CALRAVEL.Exceptions.CALRAVELException(Exceptions.CALRAVEL_ERR.ERR_INVALID_FIELD_VAL, "Datalogger is empty.")
                 End If
             Finally
-                _oLock.ExitReadLock()
+                _oLock.ExitWriteLock()
             End Try
         End Function
 
