@@ -459,7 +459,7 @@ Namespace Vars
             End Set
         End Property
         ''' <summary>
-        ''' Takes no lock, so PolledValueAcquired can call it while holding the read lock.
+        ''' Takes no lock, so PolledValueAcquired can call it while holding the write lock.
         ''' </summary>
         Private Function GetPolledValueIsOld() As Boolean
             If _varMon = VAR_MON.VM_INT Then
@@ -475,7 +475,7 @@ Namespace Vars
         ''' </summary>
         Public ReadOnly Property PolledValueAcquired As Boolean
             Get
-                _oLock.EnterReadLock()
+                _oLock.EnterWriteLock()
                 Try
                     Dim retval As Boolean = _tmrPollValueAcquired.Timeout
                     If retval Then
@@ -502,7 +502,7 @@ Namespace Vars
                     End If
                     Return retval
                 Finally
-                    _oLock.ExitReadLock()
+                    _oLock.ExitWriteLock()
                 End Try
 
             End Get
