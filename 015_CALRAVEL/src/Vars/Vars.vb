@@ -26,7 +26,12 @@ Public Class Vars
     End Property
 
     Sub Remove(ByVal TheVarAddress As VarAddress)
-        m_CollVars.Remove(TheVarAddress.FullAddress)
+        _oLock.EnterWriteLock()
+        Try
+            m_CollVars.Remove(TheVarAddress.FullAddress)
+        Finally
+            _oLock.ExitWriteLock()
+        End Try
     End Sub
 
     ''' <summary>
