@@ -306,6 +306,7 @@ Public MustInherit Class cMyTableCollPlusConcurr(Of T1 As {New, IMyCollObjPlusCo
 
                 While qDBCAux.Count > 0
                     Dim DBCh As T3 = qDBCAux.Dequeue()
+                    sSp = ""
                     Select Case DBCh.DBChange
                         Case DB_CHANGE.DC_INSERT
                             sSp = mInsertSP
@@ -613,6 +614,7 @@ Public MustInherit Class cMyTableCollPlusConcurr(Of T1 As {New, IMyCollObjPlusCo
                 Dim qDelObjAux As New Queue(Of T1)(mDeletedObjects)
                 While qDBCAux.Count > 0
                     Dim DBCh As T3 = qDBCAux.Dequeue()
+                    sSp = ""
                     Select Case DBCh.DBChange
                         Case DB_CHANGE.DC_INSERT
                             sSp = mInsertSP
@@ -822,6 +824,7 @@ Public MustInherit Class cMyTableCollPlusConcurr(Of T1 As {New, IMyCollObjPlusCo
 
             While qDBCAux.Count > 0
                 Dim DBCh As T3 = qDBCAux.Dequeue()
+                sSp = ""
                 Select Case DBCh.DBChange
                     Case DB_CHANGE.DC_INSERT
                         sSp = mInsertSP
