@@ -266,8 +266,8 @@ Public Class cFormClassPlus(Of T1 As {New, IMyCollObj(Of T4)}, T2 As {New, IMyTa
         Dim fNI As New T3
 
         If mDgw.SelectedRows.Count > 0 Then
-            ' IdRiga reads the key from the first selected cell, so the grid must show the T4 key
-            ' there.
+            ' IdRiga reads the key from the first cell of the selected row, so the grid must show
+            ' the T4 key there.
             myCollObj = MyTableColl.Tipi.Item(IdRiga)
             If CustomModifica(myCollObj, fNI) Then
                 ' The dialog edits a clone, so Cancel leaves the stored record untouched.
@@ -386,7 +386,7 @@ Public Class cFormClassPlus(Of T1 As {New, IMyCollObj(Of T4)}, T2 As {New, IMyTa
     Protected Overridable Function IdRiga() As T4
         Dim id As T4
         If mDgw.SelectedRows.Count > 0 Then
-            id = CType(mDgw.SelectedCells(0).Value, T4)
+            id = CType(mDgw.SelectedRows(0).Cells(0).Value, T4)
         End If
         Return id
     End Function
