@@ -48,4 +48,14 @@ Public Class EtichetteTests
         ' The label being edited is not compared with itself.
         Assert.False(lista.Sovrappone(Lab(1, "A", OP.OL_MAGGIORE_UGUALE, 10, OP.OL_MINORE_UGUALE, 20), 1))
     End Sub
+
+    <Fact>
+    Public Sub Sovrappone_SingleBoundLabels_OpenOnTheOtherSide()
+        Dim lista As New cListaLabel
+        lista.Inserisci(Lab(1, "Sotto", OP.OL_MINORE, 0))
+        lista.Inserisci(Lab(2, "Sopra", OP.OL_MAGGIORE_UGUALE, 100))
+        Assert.True(lista.Sovrappone(Lab(0, "B", OP.OL_MAGGIORE_UGUALE, 150, OP.OL_MINORE_UGUALE, 200), 0))
+        Assert.True(lista.Sovrappone(Lab(0, "B", OP.OL_MAGGIORE_UGUALE, -20, OP.OL_MINORE_UGUALE, -10), 0))
+        Assert.False(lista.Sovrappone(Lab(0, "B", OP.OL_MAGGIORE_UGUALE, 10, OP.OL_MINORE_UGUALE, 20), 0))
+    End Sub
 End Class
