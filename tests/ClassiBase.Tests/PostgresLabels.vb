@@ -126,4 +126,24 @@ Public Class SalvaDatiTests
         Assert.False(b.SalvaDati())
         Assert.IsType(Of DeletedRowInaccessibleException)(b.MyEx)
     End Sub
+
+    <Fact>
+    Public Sub ModificaKey_OfQueuedInsert_SavedUnderNewKey()
+        Dim l As cListaLabel = PostgresLabels.NuovaLista()
+        l.Inserisci(EtichetteTests.Lab(1, "Uno", OP.OL_UGUALE, 1), True)
+        Dim spostata As cCustomLabel = l.Tipi(1).Clone()
+        spostata.ID = 5
+        l.ModificaKey(spostata, 1, False)
+        Assert.True(l.SalvaDati(), l.ExMessage)
+        Assert.Equal({5}, Caricata().Tipi.Keys.ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub RenameColumn_AfterInsert_IsNotSentAsAnotherInsert()
+        Dim l As cListaLabel = PostgresLabels.NuovaLista()
+        l.Inserisci(EtichetteTests.Lab(1, "Uno", OP.OL_UGUALE, 1), True)
+        l.RenameColumn(l.Tipi(1))
+        Assert.True(l.SalvaDati(), l.ExMessage)
+        Assert.Equal({1}, Caricata().Tipi.Keys.ToArray())
+    End Sub
 End Class
