@@ -390,7 +390,6 @@ Public Module GlobalFunctions
     Public Function CopyNetwork(ByVal Username As String, ByVal Domain As String, ByVal Pwd As String, ByVal sourceFile As String, ByVal destinationFile As String) As Boolean
         Dim Result As Boolean = False
 
-        Dim newIdentity As System.Security.Principal.WindowsIdentity = System.Security.Principal.WindowsIdentity.GetCurrent()
         Dim impersonatedUser As System.Security.Principal.WindowsImpersonationContext = Nothing
         Dim logonIdentity As System.Security.Principal.WindowsIdentity = Nothing
         Dim token As IntPtr = IntPtr.Zero
