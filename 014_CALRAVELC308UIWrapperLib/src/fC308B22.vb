@@ -172,6 +172,11 @@ Public Class fC308B22
             _dws_EnableCtls(_dws.Vars.AllValuesAreValid)
         Catch ex As Exception
             Console.WriteLine(ex.Message)
+            _dws.SettingControls = False
+            _dws.MonitorEnabled = False
+            SetUpdating(False)
+            _dws_EnableCtls(True)
+            MessageBox.Show(ex.Message, Name & " - error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
