@@ -133,6 +133,27 @@ Public Class C308WindowTests
     End Sub
 
     <Fact>
+    Public Sub ANewB22MissionClearsTheLastMissionsLogFromTheWindow()
+        Using nodes As New Nodes
+            Dim f = Open(nodes, 59, B22, "DM_C308_B22", B22)
+            Try
+                WaitFor(Function() Ctl(Of Control)(f, "lMissionStatus").Text = "Stopped", "the setup")
+                Ctl(Of NumericUpDown)(f, "nudRate").Value = 10
+                Press(f, "bStartMission_Click")
+                Threading.Thread.Sleep(1000)
+                Press(f, "bStartMission_Click")
+                Assert.NotEqual(0, Ctl(Of DataGridView)(f, "dgwLogData").Rows.Count)
+                Press(f, "bStartMission_Click")
+                Assert.Equal(0, Ctl(Of DataGridView)(f, "dgwLogData").Rows.Count)
+                Assert.Equal(0, Ctl(Of Chart)(f, "chLog").Series(0).Points.Count)
+            Finally
+                f.Close()
+                nodes.Online = False
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DisablingTheClockInTheB21WindowStopsTheButtonsClock()
         Using nodes As New Nodes
             Dim f = Open(nodes, 54, B21, "DM_C308_B21", B21)
