@@ -213,6 +213,8 @@ Public Class fSM1TCPD9018
             _initTime = Date.Now
             _dws.MonitorEnabled = True
         Catch ex As Exception
+            Me.Enabled = True
+            SetUpdating(False, TAB_MANUFACTURER)
             MessageBox.Show(ex.Message, Me.Text & " error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub

@@ -472,6 +472,8 @@ Public Class fSM1TCPD9050
             _initTime = Now
             _dws.MonitorEnabled = True
         Catch ex As Exception
+            Me.Enabled = True
+            SetUpdating(False, TAB_SETUP)
             MessageBox.Show(ex.Message, Me.Text & " error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
@@ -514,6 +516,8 @@ Public Class fSM1TCPD9050
             _initTime = Now
             _dws.MonitorEnabled = True
         Catch ex As Exception
+            Me.Enabled = True
+            SetUpdating(False, TAB_SETUP)
             MessageBox.Show(ex.Message, Me.Text & " error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub

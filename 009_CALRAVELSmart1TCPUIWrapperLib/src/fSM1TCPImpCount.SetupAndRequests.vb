@@ -383,6 +383,8 @@ Partial Public Class fSM1TCPImpCount
             _initTime = DateTime.Now
             _dws.MonitorEnabled = True
         Catch ex As Exception
+            MyBase.Enabled = True
+            SetUpdating(False, TAB_REALTIME)
             MessageBox.Show(ex.Message, MyBase.Text & " error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
@@ -417,6 +419,8 @@ Partial Public Class fSM1TCPImpCount
             _initTime = DateTime.Now
             _dws.MonitorEnabled = True
         Catch ex As Exception
+            MyBase.Enabled = True
+            SetUpdating(False, TAB_SETUP)
             MessageBox.Show(ex.Message, MyBase.Text & " error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
@@ -474,6 +478,8 @@ Partial Public Class fSM1TCPImpCount
             _initTime = DateTime.Now
             _dws.MonitorEnabled = True
         Catch ex As Exception
+            MyBase.Enabled = True
+            SetUpdating(False, TAB_DATALOGGER)
             MessageBox.Show(ex.Message, MyBase.Text & " error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
@@ -511,6 +517,8 @@ Partial Public Class fSM1TCPImpCount
             _initTime = DateTime.Now
             _dws.MonitorEnabled = True
         Catch ex As Exception
+            MyBase.Enabled = True
+            SetUpdating(False, TAB_DATALOGGER)
             MessageBox.Show(ex.Message, MyBase.Text & " error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
@@ -556,6 +564,8 @@ Partial Public Class fSM1TCPImpCount
             _initTime = DateTime.Now
             _dws.MonitorEnabled = True
         Catch ex As Exception
+            MyBase.Enabled = True
+            SetUpdating(False, TAB_PRINTER)
             MessageBox.Show(ex.Message, MyBase.Text & " error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
