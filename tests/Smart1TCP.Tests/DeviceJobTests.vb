@@ -309,6 +309,14 @@ Public Class PulseCounterTests
         Assert.Equal(0.5F, CSng(media1.Datalogger.Blocks.Dequeue().Dequeue().Value))
     End Sub
 
+    <Fact>
+    Public Sub TheMeansAndTheLastChannelsAreRead()
+        Dim dev = Open(_nodes, _device.Ip(0), "DM_IMPCOUNT")
+        Done(dev.Vars.ItemFromID("VAR_VALUE").Read(New ArrayList))
+        Assert.IsType(Of MediaCount)(dev.Vars.ItemFromID("VAR_VALUE").Value)
+        Done(dev.ExecuteVarRead("VAR_DL_CHANNEL29"))
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         _nodes.Online = False
         _nodes.Dispose()
@@ -357,6 +365,23 @@ Public Class SdDataloggerTests
         Assert.True(sd.ReadRTC(t, valid))
         sd.Disconnect()
         Assert.True(Math.Abs((t - Date.Now).TotalMinutes) < 2, "the drifting clock was rewritten")
+    End Sub
+
+    <Fact>
+    Public Sub TheClockIsWrittenWhateverThePcsCulture()
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Dim sd As New RalravikTCPD9019 With {.Address = Net.IPAddress.Parse(_device.Ip(0)), .Port = 7945}
+            Assert.True(sd.Connect())
+            Assert.True(sd.WriteRTC())
+            Dim t As Date, valid As Boolean
+            Assert.True(sd.ReadRTC(t, valid))
+            sd.Disconnect()
+            Assert.True(Math.Abs((t - Date.Now).TotalMinutes) < 2)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

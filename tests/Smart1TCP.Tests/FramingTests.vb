@@ -1,7 +1,7 @@
 ''' <summary>
-''' The rules the device jobs rest on: the device float, the frame read back after stray bytes, the
-''' retries of an unanswered request, the UDP reset after repeated failures, and no log file while
-''' logging is off.
+''' The rules the device jobs rest on: the device float, the frame read back after stray bytes, a
+''' frame of more than 255 bytes, the retries of an unanswered request, the UDP reset after repeated
+''' failures, and no log file while logging is off.
 ''' </summary>
 Public Class FramingTests
 
@@ -65,6 +65,18 @@ Public Class FramingTests
             Assert.Contains(device.Lines, Function(l) l.StartsWith("UDP-RESET"))
             Assert.Equal("1.2.0", CStr(v.Value))
             nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AFrameOfMoreThan255BytesIsSentAndReadBack()
+        Using device As New DeviceStandIn(86, "WD")
+            Dim tcp = Smart1TCPTests.FramingTests.Tcp(device.Ip(0))
+            Dim data = Enumerable.Range(0, 600).Select(Function(i) CByte(i Mod 256)).ToArray()
+            Dim reply As Byte() = Nothing
+            Assert.True(tcp.SendCommand(New Byte() {20, 0, &H2E}, data, reply), tcp.MyEx?.Message)
+            Assert.True(tcp.SendCommand(New Byte() {10, 0, &H2E}, Nothing, reply), tcp.MyEx?.Message)
+            Assert.Equal(data, reply)
         End Using
     End Sub
 
