@@ -267,8 +267,7 @@ Namespace Nodes.Drivers
             'payload
             cmd.AddRange(ae.GetBytes(filename))
 
-            ' A 1101-byte receive buffer, so one chunk can carry at most 1097 payload bytes after
-            ' the 4-byte header.
+            ' A 1101-byte receive buffer, which RecieveMessage enlarges for a longer chunk.
             Dim rec(1100) As Byte
             Dim dataRec As Integer = 0
 
