@@ -72,6 +72,22 @@ Public Class DeviceJobsTests
     End Sub
 
     <Fact>
+    Public Sub C825AnalogInputFollowsAWrittenSetup()
+        ' no input type at first (00), so no analog value; then the setup names thermocouple K
+        Dim realTime = Hex({1}, PicFloat(1.25F), PicFloat(21.5F), PicFloat(108.4F), PicFloat(0F), PicFloat(19.0F))
+        Using dev As New DeviceStandIn("--device 6:C825:SN00000006:1.02", "--reg 6:0A01:" & Hex(New Byte(42) {}), "--reg 6:0A00:" & realTime), nodes As New Nodes
+            Dim analog = nodes.Add(dev.Address(6, "DM_C825", "VAR_ANALOG_INPUT"))
+            Dim setup = analog.Parent.Vars.ItemFromID(VARS_SM1W.VAR_SETUP_PARAMS)
+            nodes.Online = True
+            Done(analog.Read(New ArrayList))
+            Done(setup.Write(New ArrayList({New DeviceSM1WC825.SetupParams With {.Input_Type = DeviceSM1WC825.eInputType.INPUT_TC_K}})))
+            Done(analog.Read(New ArrayList))
+            Assert.Equal(21.5F, CSng(analog.Value), 3)
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub C202MoveRelaysAndAlarmDelaysReachTheDevice()
         Using dev As New DeviceStandIn("--device 7:C202-MOVE:SN00000007:02.00"), nodes As New Nodes
             Dim rele2 = nodes.Add(dev.Address(7, "DM_C202MOVE", "VAR_RELE_2"))
@@ -104,6 +120,21 @@ Public Class DeviceJobsTests
             Dim pwd = CType(v.Value, C118Passwords)
             Assert.Equal("alfa", pwd.PwdUser.TrimEnd())
             Assert.Equal("beta12", pwd.PwdService.TrimEnd())
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub C116OutputRangeWrittenTwiceIsReadBackInMilliamperes()
+        Using dev As New DeviceStandIn("--device 21:C116:SN00000021:1.00"), nodes As New Nodes
+            Dim v = nodes.Add(dev.Address(21, "DM_C116_232", "VAR_OUT_PARAMS"))
+            nodes.Online = True
+            Dim range As New DeviceSM1WC116.OutParams With {.MinPressure = 0, .MaxPressure = 10, .MinCurrent = 4, .MaxCurrent = 20, .SensorBreakdown = 3.6F, .FilterOrder = 2}
+            Done(v.Write(New ArrayList({range})))
+            Done(v.Write(New ArrayList({range})))
+            Done(v.Read(New ArrayList))
+            Dim read = CType(v.Value, DeviceSM1WC116.OutParams)
+            Assert.Equal({4.0, 20.0, 3.6, 10.0}, {read.MinCurrent, read.MaxCurrent, read.SensorBreakdown, read.MaxPressure}.Select(Function(x) Math.Round(CDbl(x), 2)))
             nodes.Online = False
         End Using
     End Sub
@@ -275,6 +306,18 @@ Public Class DeviceJobsTests
     End Sub
 
     <Fact>
+    Public Sub C2022I2ORelayTakesAThirtySecondPulse()
+        Using dev As New DeviceStandIn("--device 22:C202-2I2O:SN00000022:1.00"), nodes As New Nodes
+            Dim rele1 = nodes.Add(dev.Address(22, "DM_C2022I2O", "VAR_RELE_1"))
+            nodes.Online = True
+            Done(rele1.Write(New ArrayList({True, True, CUShort(30000)})))
+            Done(rele1.Read(New ArrayList))
+            Assert.True(CBool(rele1.Value))
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub C202DAMWRadioChannelIsWrittenAndReadBack()
         Using dev As New DeviceStandIn("--device 16:C202-DAMW:SN00000016:1.00"), nodes As New Nodes
             Dim rf = nodes.Add(dev.Address(16, "DM_C202DAMW", "VAR_RF_CHANNEL"))
@@ -282,6 +325,18 @@ Public Class DeviceJobsTests
             Done(rf.Write(New ArrayList({7})))
             Done(rf.Read(New ArrayList))
             Assert.Equal(7, CInt(rf.Value))
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub C202DAMWSChannelIsWrittenAndReadBack()
+        Using dev As New DeviceStandIn("--device 16:C202-DAMW:SN00000016:1.00"), nodes As New Nodes
+            Dim channel = nodes.Add(dev.Address(16, "DM_C202DAMW", "VAR_SCHANNEL"))
+            nodes.Online = True
+            Done(channel.Write(New ArrayList({14})))
+            Done(channel.Read(New ArrayList))
+            Assert.Equal(14, CInt(channel.Value))
             nodes.Online = False
         End Using
     End Sub

@@ -37,7 +37,8 @@ Public Class FramingTests
         Private ReadOnly _listener As New TcpListener(IPAddress.Loopback, 0)
         Public LastRequest As Byte()
 
-        Public Sub New(reply As Func(Of Byte(), List(Of Byte)))
+        ''' <param name="pause">When above 0, the reply goes out in pieces of 4, 4, 4 and the rest bytes, this many ms apart.</param>
+        Public Sub New(reply As Func(Of Byte(), List(Of Byte)), Optional pause As Integer = 0)
             _listener.Start()
             Dim t As New Threading.Thread(
                 Sub()
@@ -55,7 +56,12 @@ Public Class FramingTests
                                 End While
                                 LastRequest = head.Concat(rest).ToArray()
                                 Dim answer = reply(LastRequest).ToArray()
-                                s.Write(answer, 0, answer.Length)
+                                Dim sent = 0
+                                For Each size In If(pause = 0, {answer.Length}, {4, 4, 4, answer.Length - 12})
+                                    If sent > 0 Then Threading.Thread.Sleep(pause)
+                                    s.Write(answer, sent, size)
+                                    sent += size
+                                Next
                                 Threading.Thread.Sleep(200)
                             End Using
                         Loop
@@ -105,6 +111,15 @@ Public Class FramingTests
             Assert.Equal("SN00000005", ReadSerial(dev.Port, err))
             ' serial number read: no data, command 00 07
             Assert.Equal(Frame(5, 0, 7, New Byte() {}).ToArray(), dev.LastRequest)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ASlowReplyIsTakenWhileItsBytesKeepComing()
+        ' 600 ms between pieces, 1800 ms in all, against a read timeout of 1000 ms
+        Using dev As New Responder(Function(req) Frame(req(2), 0, &HC8, Text.Encoding.ASCII.GetBytes("SN00000005")), 600)
+            Dim err As CALRAVELException = Nothing
+            Assert.Equal("SN00000005", ReadSerial(dev.Port, err))
         End Using
     End Sub
 
