@@ -626,7 +626,7 @@ Public Class DeviceSM1WC309
                         'successivo il programma non capiva che si _
                         'doveva incrementare l'anno nella data 
 
-                        str = Now.AddMonths(-1).ToString("yy")
+                        str = Now.AddYears(-1).ToString("yy")
 
                     End If
 

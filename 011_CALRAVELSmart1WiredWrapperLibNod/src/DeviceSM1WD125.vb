@@ -365,12 +365,12 @@ Public Class DeviceSM1WD125
                         'mesi uguali o scrivo tutto l'anno corrente
                     ElseIf data(2) = 12 Then
                         'caso di gennaio 2010 letto di dicembre 2009
-                        temp = Now.AddMonths(-1).ToString("yy")
+                        temp = Now.AddYears(-1).ToString("yy")
                     End If
                     ' The header carries no year, so the year is 2000 plus the two-digit year
-                    ' of the PC clock. A December header read in January takes the previous
-                    ' year. Any other case takes the current year. Invalid header fields, such
-                    ' as month 0 or hour 24, make New DateTime throw
+                    ' of the PC clock. A December header read in another month takes the
+                    ' previous year. Any other case takes the current year. Invalid header
+                    ' fields, such as month 0 or hour 24, make New DateTime throw
                     ' ArgumentOutOfRangeException.
                     Start = New DateTime(CInt("20" & temp), data(2), data(1), data(3), data(4), data(5))
                     ' Sample interval in minutes: data(6) holds minutes and data(7) hours.

@@ -334,12 +334,11 @@ EndSelect:
                     dts = Now()
                     s = dts.ToString("yy")
 
-                    ' The header carries no year, so it is taken from the clock. In January, a
-                    ' December header belongs to the previous year: in January 2017,
-                    ' Now.AddMonths(-1) is December 2016 and s becomes "16". In any other month
-                    ' the previous month falls in the current year, so s is unchanged.
+                    ' The header carries no year, so it is taken from the clock. Outside
+                    ' December, a December header belongs to the previous year: in January or
+                    ' March 2017, s becomes "16".
                     If pDataEEPROM(1) <> Now.Month AndAlso pDataEEPROM(1) = 12 Then
-                        dts = Now.AddMonths(-1)
+                        dts = Now.AddYears(-1)
                         s = dts.ToString("yy")
                     End If
 

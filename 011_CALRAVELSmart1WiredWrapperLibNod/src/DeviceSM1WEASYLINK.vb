@@ -642,12 +642,11 @@ Public Class DeviceSM1WEASYLINK
                     End If
                     currStart = Now
                     Dim YY As String = currStart.ToString("yy")
-                    ' The frame carries no year, so the year is taken from the PC clock. Only
-                    ' in January does Now.AddMonths(-1) fall in the previous year, so a
-                    ' December frame read in January is dated last year.
+                    ' The frame carries no year, so the year is taken from the PC clock. A
+                    ' December frame read in another month is dated last year.
                     If Buffer(1) <> CByte(Now.Month) Then 'controllo per eventuale connessione durante il cambio mese
                         If Buffer(1) = 12 Then
-                            YY = Now.AddMonths(-1).ToString("yy")
+                            YY = Now.AddYears(-1).ToString("yy")
                         End If
                     End If
                     ' Header bytes 0 to 4 are day, month, hour, minute and second, in that
