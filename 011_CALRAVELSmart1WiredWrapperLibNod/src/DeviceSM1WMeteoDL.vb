@@ -628,10 +628,10 @@ Public Class DeviceSM1WMeteoDL
                 EEPROMSavedAdderss += EEPRomLastAddressBoardoPC
 
                 ' The index advances by the full chunk span. Blocks are saved and the
-                ' persisted index updated only when maxLoop > 0, and a new block set then
-                ' starts at the next estimated timestamp. A canceled download therefore
-                ' resumes from the last saved chunk.
-                If maxLoop > 0 Then
+                ' persisted index updated when at least one record was read, and a new block
+                ' set then starts at the next estimated timestamp. A canceled download
+                ' therefore resumes from the last saved chunk.
+                If maxLoop >= 0 Then
                     With _dlData
                         .SaveBlocks()
 

@@ -324,10 +324,9 @@ Public Class DeviceSM1WPT100DL
                     DL_Time = DL_Time.AddSeconds(ts)
                 Next i
                 EEPROMIndex += eepromReadLen
-                ' A reply holding a single pair leaves the count at 0. That sample stays in mb
-                ' and is handed over with the next block. A block is delivered and the index
-                ' saved only together, so a cancel resumes after the last delivered block.
-                If EEPROMDataFromDeviceCount > 0 Then
+                ' A block is delivered and the index saved only together, so a cancel resumes
+                ' after the last delivered block.
+                If EEPROMDataFromDeviceCount >= 0 Then
                     varTempInternal.EnqueueDataLoggerBlock(mb)
                     varTempInternal.DLLastEEPROMIndex = EEPROMIndex
                     mb = New DLBlock(DL_Time, ts)
