@@ -192,6 +192,26 @@ Public Class DeviceJobsTests
     End Sub
 
     <Fact>
+    Public Sub D125DataloggerDownloadFillsTheHumidityChannel()
+        Dim start = Date.Now.Date.AddHours(8)
+        ' block bytes, day, month, hour, minute, second, minutes and hours between samples, then the
+        ' block from its method byte (2: temperature and humidity): two samples of two floats each,
+        ' the first float taking the method byte for its first byte
+        Dim record = Hex({16, CByte(start.Day), CByte(start.Month), 8, 0, 0, 10, 0, &H22}, PicFloat(20.0F).Skip(1).ToArray(), PicFloat(55.0F), PicFloat(21.5F), PicFloat(56.5F))
+        Using dev As New DeviceStandIn("--device 21:D125:SN00000021:1.00", "--record 21:" & record), nodes As New Nodes
+            Dim ch1 = nodes.Add(dev.Address(21, "DM_D125", "VAR_DL_CHANNEL1"))
+            nodes.Online = True
+            Done(ch1.Read(New ArrayList))
+            Dim block = ch1.Parent.Vars.ItemFromID(VARS_SM1W.VAR_DL_CHANNEL2).Datalogger.Blocks.Dequeue()
+            Dim first = block.Dequeue()
+            Dim second = block.Dequeue()
+            Assert.Equal({55.0, 56.5}, {CDbl(first.Value), CDbl(second.Value)})
+            Assert.Equal({start, start.AddMinutes(10)}, {first.Time, second.Time})
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PT100DataloggerDownloadTimesTheSamplesFromTheStartDateUnderAMonthFirstCulture()
         ' EEPROM: the start date 15/12/2026 08:30:00 (seconds, minutes, hours, day, month, years
         ' since 2000), then three samples in tenths offset by 32768, low byte first: 23.2, -10.0, 25.0
@@ -275,6 +295,25 @@ Public Class DeviceJobsTests
     End Sub
 
     <Fact>
+    Public Sub MeteoDailyRainCountsFromTheRainCounterOfTheFirstReading()
+        ' one reply (0B 01): pressure, temperature, humidity, wind speed, wind temperature and rain
+        ' counter floats, then the wind direction
+        Dim reading = Hex(PicFloat(1013.0F), PicFloat(20.0F), PicFloat(50.0F), PicFloat(3.0F), PicFloat(19.0F), PicFloat(120.0F), {90})
+        Using dev As New DeviceStandIn("--device 22:METEO:SN00000022:1.00", "--reg 22:0B01:" & reading), nodes As New Nodes
+            Dim rain = nodes.Add(dev.Address(22, "DM_METEODL", "VAR_METEO_LAST_RAIN_FALLEN"))
+            nodes.Online = True
+            ' the counter does not move after the first reading of the day: no rain today, once a
+            ' read has run after it (a read queued while the first one ends takes its result)
+            Dim until = Date.Now.AddSeconds(10)
+            Do
+                Done(rain.Read(New ArrayList))
+            Loop Until CSng(rain.Value) = 0 OrElse Date.Now > until
+            Assert.Equal(0.0F, CSng(rain.Value))
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub WDDataloggerClockAndTriggerTimeAreWrittenAndReadBack()
         Using dev As New DeviceStandIn("--device 14:WATCHDOG:SN00000014:1.00"), nodes As New Nodes
             Dim trigger = nodes.Add(dev.Address(14, "DM_WD", "VAR_DL_TRIGGERTIME"))
@@ -351,6 +390,20 @@ Public Class DeviceJobsTests
             Done(fw.Read(New ArrayList))
             Assert.Equal("SN00000017", CStr(sn.Value))
             Assert.Equal("2.10", CStr(fw.Value))
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub D9020FirmwareLoadFailsWithoutTheBootloaderTool()
+        Using dev As New DeviceStandIn("--device 23:D9020:SN00000023:1.00"), nodes As New Nodes
+            Dim load = nodes.Add(dev.Address(23, "DM_D9020", "VAR_LOAD_FIRMWARE"))
+            nodes.Online = True
+            Dim r = load.Write(New ArrayList({New Object() {"fw.hex", False}}))
+            Assert.True(r.WaitForComplete(20000), "task did not complete")
+            Assert.False(r.Success)
+            ' the driver has the port back
+            Done(load.Parent.Vars.ItemFromID(VARS_SM1W.VAR_SERIAL_NUMBER).Read(New ArrayList))
             nodes.Online = False
         End Using
     End Sub
