@@ -214,8 +214,8 @@ Partial Public Class DeviceSM1WD9020
 
                         Dim dat As Integer = 0
                         LoadFirmware(cmd, FileName, WriteEEProm, dat)
-                        ' The var takes the LoadFirmware exit code: 0 means success, -1 means
-                        ' verify or write failed, and -100 means timeout.
+                        ' The var takes the LoadFirmware exit code: 0 means success and -1 means
+                        ' verify or write failed. A timeout or a missing tool throws instead.
                         SetVarValueByNetRequestEx(VARS_SM1W.VAR_LOAD_FIRMWARE, dat)
 
                     Case Else

@@ -342,9 +342,10 @@ VarSimulata:
                 ' does not break the enumeration.
                 For Each dev As ConnectedC312 In lst
                     If dev.LastLifeMessage <> Nothing Then
-                        ' An entry expires 5 × LifeMessageTime minutes after its last message.
-                        ' For example, a time of 10 drops it 50 minutes later, and a time of 0
-                        ' drops it on the first read after the message.
+                        ' An entry expires 5 × the minutes in bits 0 to 14 of LifeMessageTime
+                        ' after its last message; bit 15 is the Smart Browser flag. For example,
+                        ' a time of 10 drops it 50 minutes later, and a time of 0 drops it on the
+                        ' first read after the message.
                         If dev.LastLifeMessage.AddMinutes((dev.LifeMessageTime And &H7FFF) * 5) < Now Then
                             Me.ConnectedDeviceList.Remove(dev.Address)
                             rimosso = True

@@ -74,8 +74,8 @@ Public Class DeviceSM1WDigital7Input
 
                         Dim inputByte As Byte = 0
                         Dim inputs As Boolean() = Nothing
-                        ' A single input-byte read updates all seven bit vars, whichever of the
-                        ' eight input vars was requested.
+                        ' A single input-byte read updates the byte var and all seven bit vars,
+                        ' whichever of the eight input vars was requested.
                         Me.ReadInputsStatus(pCMD, inputByte, inputs)
                         MyBase.SetVarValueByNetRequestEx(VARS_SM1W.VAR_INPUTBYTE, inputByte)
                         ' inputs(0) through inputs(6) map to INPUTBIT_1 through INPUTBIT_7. Index
