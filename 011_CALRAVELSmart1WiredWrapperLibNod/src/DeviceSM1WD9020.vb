@@ -327,7 +327,7 @@ Partial Public Class DeviceSM1WD9020
                 Dim outputAn13 As String
                 'avvio il programma e attendo(max 2 minuti, se non è finito, ho sbagliato a caricare l'IOD)
                 p.Start()
-                Dim readOut As System.Threading.Tasks.Task(Of String) = System.Threading.Tasks.Task.Factory.StartNew(Function() p.StandardOutput.ReadToEnd())
+                Dim readOut As System.Threading.Tasks.Task(Of String) = p.StandardOutput.ReadToEndAsync()
                 ' The tool gets 120000 ms, which is 2 minutes. If it has not finished by then,
                 ' ExitCode becomes -100 and a Timeout exception is raised.
                 If p.WaitForExit(120000) Then
