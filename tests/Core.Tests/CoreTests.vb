@@ -173,6 +173,19 @@ Public Class CoreTests
     End Sub
 
     <Fact>
+    Public Sub TwoThreadsAddingTheSameNetConfigShareOneNode()
+        Using nodes As New Nodes
+            Dim start As New Threading.Barrier(2)
+            Dim adds = Enumerable.Range(0, 2).Select(Function(i) Threading.Tasks.Task.Run(Function()
+                                                                                            Dim nc = Address("port-race", "1", "VALUE").NetConfig
+                                                                                            start.SignalAndWait()
+                                                                                            Return nodes.Add(nc)
+                                                                                        End Function)).ToArray()
+            Assert.Same(adds(0).Result, adds(1).Result)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AnUnknownDriverFileIsAnUnsupportedDriver()
         Using nodes As New Nodes
             Dim va = Address("port-x", "1", "VALUE")
