@@ -386,12 +386,11 @@ Public Class DeviceSM1TCPD9050
             While countArray.Length > 3
                 If firstTime Then
                     ' The record holds no year. The two-digit year of the current date is used. A
-                    ' December record read in any other month takes the year of one month back, so
-                    ' a December record read in January gets the previous year, and one read in
-                    ' any other month gets the current year. The century is always taken as 20xx.
+                    ' December record read in any other month takes the previous year. The century
+                    ' is always taken as 20xx.
                     Dim year As String = Now.ToString("yy")
                     If countArray(1) <> CByte(Now.Month) AndAlso countArray(1) = CByte(12) Then
-                        year = Now.AddMonths(-1).ToString("yy")
+                        year = Now.AddYears(-1).ToString("yy")
                     End If
                     ' The header byte order is day, month, hour, minute, second. An out-of-range
                     ' value makes the Date constructor throw ArgumentOutOfRangeException.

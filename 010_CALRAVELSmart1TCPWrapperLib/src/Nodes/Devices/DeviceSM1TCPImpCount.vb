@@ -551,12 +551,11 @@ Namespace Nodes.Devices
                         result = 0
                         dtnow = Now()
                         BlockKey = dtnow.ToString("yy")
-                        ' When the header month differs from the current month and is 12, the year
-                        ' of one month ago is used instead. During a January download this gives
-                        ' the previous year for December records.
+                        ' When the header month differs from the current month and is 12, the
+                        ' previous year is used instead.
                         If buffer(1) <> Now().Month Then
                             If buffer(1) = 12 Then
-                                dtnow = Now().AddMonths(-1)
+                                dtnow = Now().AddYears(-1)
                                 BlockKey = dtnow.ToString("yy")
                             End If
 

@@ -459,11 +459,10 @@ Public Class DeviceSM1TCPMETEO
                     End If
                     Dim sYear As String = Now.ToString("yy")
                     ' The record holds no year, so it is built as "20" plus the PC's two-digit
-                    ' year. A December record read in any other month takes the year of the
-                    ' previous month, so a December record read in January gets last year. Records
+                    ' year. A December record read in any other month gets last year. Records
                     ' of any other month are assumed to be in the current year.
                     If (bbEE(1) <> Now.Month AndAlso bbEE(1) = 12) Then
-                        sYear = Now.AddMonths(-1).ToString("yy")
+                        sYear = Now.AddYears(-1).ToString("yy")
                     End If
 
                     Time = New DateTime(CInt("20" & sYear), bbEE(1), bbEE(0), bbEE(2), bbEE(3), bbEE(4))

@@ -349,11 +349,11 @@ Namespace Nodes.Devices
                         Dim [date] As String
                         ' The header carries no year, so the current two-digit year is used. If
                         ' the header month is 12 and the current month is not, the block is dated
-                        ' to the previous year; for example, a download in January of a December
+                        ' to the previous year; for example, a download in March of a December
                         ' block takes last year.
                         [date] = Now.ToString("yy")
                         If bytes(1) <> Now.Month AndAlso bytes(1) = 12 Then
-                            [date] = Now.AddMonths(-1).ToString("yy")
+                            [date] = Now.AddYears(-1).ToString("yy")
                         End If
 
                         ' Prefixing "20" limits years to 2000-2099. Out-of-range header fields,
