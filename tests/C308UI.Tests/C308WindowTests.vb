@@ -125,24 +125,7 @@ Public Class C308WindowTests
                 Dim rows = Ctl(Of DataGridView)(f, "dgwLogData").Rows.Count
                 Assert.True(rows >= 2, "rows: " & rows)
                 Assert.Equal(rows, Ctl(Of Chart)(f, "chLog").Series(0).Points.Count)
-            Finally
-                f.Close()
-                nodes.Online = False
-            End Try
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub ANewB22MissionClearsTheLastMissionsLogFromTheWindow()
-        Using nodes As New Nodes
-            Dim f = Open(nodes, 59, B22, "DM_C308_B22", B22)
-            Try
-                WaitFor(Function() Ctl(Of Control)(f, "lMissionStatus").Text = "Stopped", "the setup")
-                Ctl(Of NumericUpDown)(f, "nudRate").Value = 10
-                Press(f, "bStartMission_Click")
-                Threading.Thread.Sleep(1000)
-                Press(f, "bStartMission_Click")
-                Assert.NotEqual(0, Ctl(Of DataGridView)(f, "dgwLogData").Rows.Count)
+                ' A new mission clears the last one's log from the grid and the chart.
                 Press(f, "bStartMission_Click")
                 Assert.Equal(0, Ctl(Of DataGridView)(f, "dgwLogData").Rows.Count)
                 Assert.Equal(0, Ctl(Of Chart)(f, "chLog").Series(0).Points.Count)

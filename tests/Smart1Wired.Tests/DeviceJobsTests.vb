@@ -357,22 +357,14 @@ Public Class DeviceJobsTests
     End Sub
 
     <Fact>
-    Public Sub C202DAMWRadioChannelIsWrittenAndReadBack()
+    Public Sub C202DAMWRadioAndSChannelsAreWrittenAndReadBack()
         Using dev As New DeviceStandIn("--device 16:C202-DAMW:SN00000016:1.00"), nodes As New Nodes
             Dim rf = nodes.Add(dev.Address(16, "DM_C202DAMW", "VAR_RF_CHANNEL"))
             nodes.Online = True
             Done(rf.Write(New ArrayList({7})))
             Done(rf.Read(New ArrayList))
             Assert.Equal(7, CInt(rf.Value))
-            nodes.Online = False
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub C202DAMWSChannelIsWrittenAndReadBack()
-        Using dev As New DeviceStandIn("--device 16:C202-DAMW:SN00000016:1.00"), nodes As New Nodes
-            Dim channel = nodes.Add(dev.Address(16, "DM_C202DAMW", "VAR_SCHANNEL"))
-            nodes.Online = True
+            Dim channel = rf.Parent.Vars.ItemFromID(VARS_SM1W.VAR_SCHANNEL)
             Done(channel.Write(New ArrayList({14})))
             Done(channel.Read(New ArrayList))
             Assert.Equal(14, CInt(channel.Value))
