@@ -18,9 +18,9 @@ Partial Public Class cDBBaseCommand
     Public Sub New(cmdText As String, connection As IDbConnection)
         Select Case _dbType
             Case DBType.SQL_Server
-                ' The connection must be a real SqlConnection. A cDBBaseConnection does not derive
-                ' from it, so passing one makes CType throw InvalidCastException. Nothing is
-                ' passed through as Nothing.
+                ' A cDBBaseConnection hands on the SqlConnection it wraps. Nothing is passed
+                ' through as Nothing.
+                If TypeOf connection Is cDBBaseConnection Then connection = CType(connection, cDBBaseConnection)._connection
                 _command = New SqlClient.SqlCommand(cmdText, CType(connection, SqlClient.SqlConnection))
         End Select
     End Sub
@@ -29,8 +29,8 @@ Partial Public Class cDBBaseCommand
             Return _command.Connection
         End Get
         Set(value As IDbConnection)
-            ' The value goes straight to the provider command, which expects its own connection
-            ' type rather than this wrapper.
+            ' The provider command takes its own connection type, the one a cDBBaseConnection wraps.
+            If TypeOf value Is cDBBaseConnection Then value = CType(value, cDBBaseConnection)._connection
             _command.Connection = value
         End Set
     End Property

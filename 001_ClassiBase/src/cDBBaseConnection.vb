@@ -9,7 +9,7 @@ Public Class cDBBaseConnection
     ''' This is Nothing when _dbType is not SQL_Server and after Dispose. In both cases every member
     ''' throws NullReferenceException.
     ''' </summary>
-    Private _connection As IDbConnection
+    Friend _connection As IDbConnection
 
     Public Sub New()
         Select Case _dbType
