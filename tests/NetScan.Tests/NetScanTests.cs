@@ -95,7 +95,10 @@ namespace NetScan.Tests
         {
             using (var form = Open(new fPD1000NetScan(), "9", "13"))
             {
+                var watch = Stopwatch.StartNew();
                 Assert.Equal(new[] { "1000/11", "1000/12" }, Scan(form));
+                // Three silent addresses at the window's 100 ms and no retry; the master's own 1 s and 3 retries take 12 s.
+                Assert.InRange(watch.ElapsedMilliseconds, 0, 4000);
                 Assert.Contains("Device 9 not found", Field<TextBox>(form, "txtInfo").Text);
                 form.Close();
             }
