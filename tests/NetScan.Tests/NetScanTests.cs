@@ -62,6 +62,8 @@ namespace NetScan.Tests
         {
             using (var form = Open(new fC901NetScan(), "1", "5"))
             {
+                // The scan writes to the window on its thread alone: the check that the window's start turned off is back on.
+                Control.CheckForIllegalCrossThreadCalls = true;
                 var watch = Stopwatch.StartNew();
                 Assert.Equal(new[] { "901/2", "901/4" }, Scan(form));
                 // Three silent addresses at the window's 100 ms and no retry; the master's own 1 s and 3 retries take 12 s.

@@ -21,8 +21,8 @@ namespace NetScan
 
         private void fC901NetScan_Load(object sender, EventArgs e)
         {
-            // Turned off because the scan task writes to the list, log box and progress bar from
-            // outside the UI thread.
+            // Turned off because the scan task reads the locked settings from outside the UI thread;
+            // its writes to the list, log box and progress bar go through BeginInvoke.
             Control.CheckForIllegalCrossThreadCalls = false;
 
             this.WBSettingsFile = Environment.CurrentDirectory + @"\" + AppDomain.CurrentDomain.FriendlyName + ".ini";
@@ -87,6 +87,7 @@ namespace NetScan
 
         private void SetInfoText(string text)
         {
+            if (InvokeRequired) { BeginInvoke(new Action<string>(SetInfoText), text); return; }
             string tmp = string.Empty;
             // The old log is dropped once it reaches 60000 characters, so newest lines stay on top
             // and the box cannot grow without limit.
@@ -138,6 +139,7 @@ namespace NetScan
 
         private void EmbeddedTaskProgress(Calcara.TaskProgressEventArgs args)
         {
+            if (InvokeRequired) { BeginInvoke(new Calcara.d_TaskProgress(EmbeddedTaskProgress), args); return; }
             prgbarEmbeddedTask.Minimum = (int)args.ProgressCountLow;
             prgbarEmbeddedTask.Maximum = (int)args.ProgressCountHigh;
             prgbarEmbeddedTask.Value = (int)args.PercentComplete;
@@ -150,6 +152,7 @@ namespace NetScan
                 return;
             try
             { // w8 for unexpect continue on dispose ...
+                if (InvokeRequired) { BeginInvoke(new Calcara.d_TaskComplete(EmbeddedTaskComplete), args); return; }
                 string badmsgs = string.Empty;
                 foreach (object item in _embeddedCmd.RtnArgs)
                 {
@@ -182,7 +185,7 @@ namespace NetScan
             {
                 success = true;
                 this.SetInfoText(DateTime.Now.ToString() + " Scanning...");
-                lvDevices.Items.Clear();
+                lvDevices.BeginInvoke(new MethodInvoker(lvDevices.Items.Clear));
                 Calcara.TimerTimeout pollwatch = new Calcara.TimerTimeout();
 
                 string portname = cmbPort.Items[cmbPort.SelectedIndex].ToString();
@@ -230,7 +233,7 @@ namespace NetScan
 
                             ListViewItem newItem = new ListViewItem(response[0].ToString());
                             newItem.SubItems.Add(number.ToString());
-                            lvDevices.Items.Add(newItem);
+                            lvDevices.BeginInvoke(new Func<ListViewItem, ListViewItem>(lvDevices.Items.Add), newItem);
                             Console.WriteLine("OK device: " + number + " " + response[0].ToString());
                         }
                         catch
