@@ -154,6 +154,8 @@ namespace Smart1Modbus.Tests
             Done(lora.ExecuteVarWrite("VAR_LOOP_HIGH", 80f));
             Read(lora, "VARS_FD_SETUP_LOOP");
             Assert.Equal(80d, Convert.ToDouble(lora.GetVarProp("VAR_LOOP_HIGH", "Value")));
+            Done(lora.ExecuteVarWrite("VAR_LORA_TYPE", 2f));
+            Assert.Equal("2", lora.GetVarProp("VAR_LORA_TYPE", "Value").ToString());
         }
 
         [Fact]

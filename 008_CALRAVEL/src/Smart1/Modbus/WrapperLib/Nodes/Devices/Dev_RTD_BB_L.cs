@@ -1227,9 +1227,10 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                         case URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_TYPE:
 
                             // The value is sent as a float but stored as the argument's string
-                            // form.
-                            WriteOutput(varID, Convert.ToSingle(_thisCommand.Args[0].ToString()), _thisCommand);
-                            SetVarValueByNetRequestEx(_thisCommand.Var, _thisCommand.Args[0].ToString());
+                            // form, taken before WriteOutput replaces the args.
+                            string regsValue_LORA_TYPE = _thisCommand.Args[0].ToString();
+                            WriteOutput(varID, Convert.ToSingle(regsValue_LORA_TYPE), _thisCommand);
+                            SetVarValueByNetRequestEx(_thisCommand.Var, regsValue_LORA_TYPE);
                             break;
                         case URTBB.VARS_MODBUS_LoRaWAN.VAR_URT_TX_ENABLE:
                             aggiunta = 0;
