@@ -25,8 +25,8 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 
             MonitoredVar mVar;
 
-            // settOK is never set to true in this method, so the overview re-subscription block
-            // below only runs if this stays as written and nothing else changes it here.
+            // Set when the sensor type arrives. With the revisions loaded it lets the overview
+            // re-subscription block below swap the monitored set.
             bool settOK = false;
             // Set when a URT temperature or dew-point reading arrives with a valid value. The
             // overview panel needs it before it counts as complete.
@@ -77,6 +77,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                             // the switch, which has already matched.
                             _SensorType = key = (_service.GetVarProp(_address, "VAR_SENSOR_TYPE", "Value")).ToString();
                             SensorType = key;
+                            settOK = true;
 
                         }
                         #endregion
