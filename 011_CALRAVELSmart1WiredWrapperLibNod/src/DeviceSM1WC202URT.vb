@@ -322,7 +322,8 @@ Public Class DeviceSM1WC202URT
 				.DewPointOf(relativeHumidity, temperature, dewPoint)
 			End With
 
-			heatherStatus = b(8)
+			' The heater byte, where the reply holds one: an 8-byte reply has none, and heatherStatus stays False.
+			If b.Length > 8 Then heatherStatus = b(8)
 		Else
 			Dim TO2(3) As Byte, RH2(3) As Byte, CO2(3) As Byte
 			If b.Length = 13 Or b.Length = 14 Then

@@ -295,6 +295,20 @@ Public Class DeviceJobsTests
     End Sub
 
     <Fact>
+    Public Sub C202URTOldFirmwareReadsTemperatureAndHumidityFromEightBytes()
+        Dim reading = Hex(PicFloat(20.0F), PicFloat(50.0F))
+        Using dev As New DeviceStandIn("--device 13:C202URT:SN00000013:1.00", "--reg 13:0100:" & reading), nodes As New Nodes
+            Dim t = nodes.Add(dev.Address(13, "DM_C202URT", "VAR_URT_TEMPERATURE"))
+            nodes.Online = True
+            Done(t.Read(New ArrayList))
+            Assert.Equal(20.0F, CSng(t.Value), 3)
+            Assert.Equal(50.0F, CSng(t.Parent.Vars.ItemFromID(VARS_SM1W.VAR_URT_RELATIVE_HUMIDITY).Value), 3)
+            Assert.Equal(9.3F, CSng(t.Parent.Vars.ItemFromID(VARS_SM1W.VAR_URT_DEWPOINT).Value), 1)
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub MeteoDailyRainCountsFromTheRainCounterOfTheFirstReading()
         ' one reply (0B 01): pressure, temperature, humidity, wind speed, wind temperature and rain
         ' counter floats, then the wind direction
