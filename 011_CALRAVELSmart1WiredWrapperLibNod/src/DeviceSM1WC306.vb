@@ -234,6 +234,11 @@ Public Class DeviceSM1WC306
                         ReadSerialNumber(cmd, value)
                         Me.SetVarValueByNetRequestEx(cmd.Var, value)
 
+                    Case VARS_SM1W.VAR_ANALOG_INPUT
+                        ' The value is the reply's bytes as the device sends them.
+                        SimpleReadRequest(VARS_SM1W.VAR_ANALOG_INPUT, cmd)
+                        Me.SetVarValueByNetRequestEx(cmd.Var, cmd.RtnArgs(0))
+
                     Case VARS_SM1W.VAR_DL_TIME
                         Dim value As DateTime
                         ReadDLTime(cmd, value)

@@ -455,6 +455,11 @@ Public Class DeviceSM1WC309
                         ReadSerialNumber(cmd, serialNumber)
                         SetVarValueByNetRequestEx(cmd.Var, serialNumber)
 
+                    Case VARS_SM1W.VAR_ANALOG_INPUT
+                        ' The value is the reply's bytes as the device sends them.
+                        SimpleReadRequest(VARS_SM1W.VAR_ANALOG_INPUT, cmd)
+                        SetVarValueByNetRequestEx(cmd.Var, cmd.RtnArgs(0))
+
                     Case VARS_SM1W.VAR_DL_TIME
                         Dim dlTime As Date
                         ReadDLTime(cmd, dlTime)

@@ -316,6 +316,11 @@ Public Class DeviceSM1WC309_P
                         ReadSchannel(cmd, schannelValue)
                         SetVarValueByNetRequestEx(cmd.Var, schannelValue)
 
+                    Case VARS_SM1W.VAR_ANALOG_INPUT
+                        ' The value is the reply's bytes as the device sends them.
+                        SimpleReadRequest(VARS_SM1W.VAR_ANALOG_INPUT, cmd)
+                        SetVarValueByNetRequestEx(cmd.Var, cmd.RtnArgs(0))
+
                     Case VARS_SM1W.VAR_REALTIME_PARAMS
                         If Not cmd.Var.Address.NetConfig.Simulating Then
                             ' lo stato del sistema lo compongo 

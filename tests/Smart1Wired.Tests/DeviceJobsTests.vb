@@ -164,6 +164,17 @@ Public Class DeviceJobsTests
     End Sub
 
     <Fact>
+    Public Sub C306AnalogInputIsRead()
+        Using dev As New DeviceStandIn("--device 10:C306:SN00000010:1.00", "--reg 10:0500:0A1B2C3D"), nodes As New Nodes
+            Dim v = nodes.Add(dev.Address(10, "DM_C306", "VAR_ANALOG_INPUT"))
+            nodes.Online = True
+            Done(v.Read(New ArrayList))
+            Assert.Equal(New Byte() {&HA, &H1B, &H2C, &H3D}, CType(v.Value, Byte()))
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub D9050DataloggerDownloadEndsWithTheRecordsInTheirChannels()
         Dim start = Date.Now.Date.AddHours(9)
         ' day, month, hour, minute, second, minutes between samples, channel, data bytes; two floats
