@@ -412,6 +412,18 @@ Public Class DeviceJobsTests
     End Sub
 
     <Fact>
+    Public Sub C312AlarmsWrittenAreKeptAsTheAlarmsValue()
+        Using dev As New DeviceStandIn("--device 17:C312:SN00000017:1.00"), nodes As New Nodes
+            Dim alarms = nodes.Add(dev.Address(17, "DM_C312", "VAR_ALARMS"))
+            Dim written = Enumerable.Range(0, 10).Select(Function(i) New Pritavik_Alarm_Data_Inout With {.enabled = 1, .threshold_value = 20 + i}).ToArray()
+            nodes.Online = True
+            Done(alarms.Write(New ArrayList({written})))
+            Assert.Same(written, alarms.Value)
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub D9020FirmwareLoadFailsWithoutTheBootloaderTool()
         Using dev As New DeviceStandIn("--device 23:D9020:SN00000023:1.00"), nodes As New Nodes
             Dim load = nodes.Add(dev.Address(23, "DM_D9020", "VAR_LOAD_FIRMWARE"))
