@@ -172,6 +172,7 @@ Partial Class fSM1TCPMETEO
         'MIN
         '
         Me.MIN.Location = New System.Drawing.Point(46, 39)
+        Me.MIN.Maximum = New Decimal(New Integer() {1439, 0, 0, 0})
         Me.MIN.Name = "MIN"
         Me.MIN.Size = New System.Drawing.Size(49, 21)
         Me.MIN.TabIndex = 37

@@ -137,7 +137,7 @@ Public Class fSM1TCPMETEO
                     'Da secondi a min e sec
                     Dim tse As New TimeSpanEx(CDbl(vDLTrTime.Value))
 
-                    MIN.Value = tse.TimeSpan.Minutes
+                    MIN.Value = Math.Floor(tse.TimeSpan.TotalMinutes)
                     SEC.Value = tse.TimeSpan.Seconds
 
                     vDLTrTime.ValueIsInUI = True

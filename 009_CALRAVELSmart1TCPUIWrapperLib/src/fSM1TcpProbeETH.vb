@@ -170,9 +170,8 @@ Public Class fSM1TCPPROBEETH
                     Dim tc As New TimeSpanEx(CType(mvTC.Value, Double))
 
                 
-                    ' TimeSpan.Minutes is the minute component only (0 to 59), so any hours part
-                    ' of the stored value is not shown.
-                    MIN.Value = tc.TimeSpan.Minutes
+                    ' With no hour field, the hours are shown as minutes.
+                    MIN.Value = Math.Floor(tc.TimeSpan.TotalMinutes)
                     SEC.Value = tc.TimeSpan.Seconds
                     mvTC.ValueIsInUI = True
                 End If

@@ -64,6 +64,17 @@ Public Class WindowTests
         f.Close()
     End Sub
 
+    ''' <summary>Windows with no hour field show an hour and a half as 90 minutes.</summary>
+    <Theory>
+    <InlineData(1, "DM_PROBEETH")>
+    <InlineData(2, "DM_METEO")>
+    Public Sub ATriggerTimeOfAnHourOrMoreIsShownInMinutes(index As Integer, model As String)
+        Write(Open(_nodes, _device.Ip(index), model), "VAR_DL_TRIGGERTIME", CDbl(5400))
+        Dim f = Show(index, model)
+        Assert.True(Pump(Function() Ctl(Of NumericUpDown)(f, "MIN").Value = 90), "trigger minutes: " & Ctl(Of NumericUpDown)(f, "MIN").Value)
+        f.Close()
+    End Sub
+
     <Theory>
     <InlineData(3, "DM_D9050", "0.2.0")>
     <InlineData(4, "DM_D9018", "1.0.0")>
