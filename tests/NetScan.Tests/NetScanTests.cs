@@ -104,6 +104,15 @@ namespace NetScan.Tests
                 Assert.Contains("Device 9 not found", Field<TextBox>(form, "txtInfo").Text);
                 form.Close();
             }
+            // The saved port (the stand-in's link, after the machine's own ports) is gone on the next start: the window
+            // loads the rest of its settings with no port selected.
+            using (var form = new fPD1000NetScan())
+            {
+                form.Show();
+                Assert.Equal(-1, Field<ComboBox>(form, "cmbPort").SelectedIndex);
+                Assert.Equal("9", Field<TextBox>(form, "ctltxtFromAddress").Text);
+                form.Close();
+            }
         }
 
         [Fact]

@@ -43,8 +43,11 @@ namespace NetScan
             cmbPort.Sorted = true;
             cmbPort.DropDownStyle = ComboBoxStyle.DropDownList;
             // Sorting is switched on before the stored index is applied, so the index refers to
-            // the sorted list. The index is saved again on close.
-            cmbPort.SelectedIndex = (int)WBSettings.GetVal(Name, "port", 0);
+            // the sorted list. An index past the ports found leaves nothing selected. The index is
+            // saved again on close.
+            int portIndex = (int)WBSettings.GetVal(Name, "port", 0);
+            if (portIndex < cmbPort.Items.Count)
+                cmbPort.SelectedIndex = portIndex;
             // Default values of controls
             ctltxtFromAddress.OnlyNumbers = true;
             ctltxtToAddress.OnlyNumbers = true;
