@@ -191,7 +191,9 @@ namespace CALRAVEL.NetScanLibrary
 
 		public void StopScan()
 		{
-			_stoppingScan = true;
+			// Only a running scan's completion clears the stop flag.
+			if (_scanning)
+				_stoppingScan = true;
 			if(_scanTask != null)
 			{
 				_scanTask.Cancel();

@@ -175,6 +175,8 @@ namespace Smart1Modbus.Tests
             scan.InfoText += text => info.Add(text);
             scan.ProgressBar += (minimum, maximum, value) => { };
             scan.ScanComplete += () => complete.Set();
+            // A stop while idle leaves the next start free.
+            scan.StopScan();
             Assert.True(scan.StartScan(), scan.myEx.Message);
             Assert.True(complete.WaitOne(120000), "scan not complete");
             Assert.True(found.Count == 4, string.Join("; ", found) + " / " + string.Join("; ", info));
