@@ -176,10 +176,13 @@ Public MustInherit Class DeviceSM1W
     'Legge il prossimo evento: in arg(4) il numero di secondi, in arg(5) il tempo relativo
     SimpleReadRequest(VARS_SM1W.VAR_DL_TIME, cmd)
     Dim b As Byte() = cmd.RtnArgs(0)
-    ' Unlike the first overload, this one does not check for a zero day byte, so an unset clock
-    ' makes the Date constructor throw ArgumentOutOfRangeException.
-    theDateTime = New Date(b(6) + 2000, b(5), b(4), _
-                                       b(2), b(1), b(0))
+    ' As in the first overload, a zero day byte is taken as an unset clock and gives 1/1/2000.
+    If b(4) = 0 Then
+      theDateTime = "1/1/2000"
+    Else
+      theDateTime = New Date(b(6) + 2000, b(5), b(4), _
+                                         b(2), b(1), b(0))
+    End If
     ' The next event is stored as seconds, minutes, hours in b(8) to b(10); for example 15, 2, 1
     ' gives 15 + 120 + 3600 = 3735 s.
     nextEventSecs = CDbl(b(8) + b(9) * 60 + b(10) * 3600)

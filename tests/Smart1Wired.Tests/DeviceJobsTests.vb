@@ -270,6 +270,18 @@ Public Class DeviceJobsTests
     End Sub
 
     <Fact>
+    Public Sub PT100ClockReadsAnUnsetClockAsTheFirstOfJanuary2000()
+        ' clock (0A00) all zero: the logger's clock was never set, its day byte is 0
+        Using dev As New DeviceStandIn("--device 20:PWPT100:SN00000020:1.00", "--reg 20:0A00:" & Hex(New Byte(10) {})), nodes As New Nodes
+            Dim clock = nodes.Add(dev.Address(20, "DM_PT100DL", "VAR_DL_TIME"))
+            nodes.Online = True
+            Done(clock.Read(New ArrayList))
+            Assert.Equal(New Date(2000, 1, 1), CDate(clock.Value))
+            nodes.Online = False
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub D9050SetupTableIsWrittenAndReadBack()
         Using dev As New DeviceStandIn("--device 11:D9050:SN00000011:1.00"), nodes As New Nodes
             Dim v = nodes.Add(dev.Address(11, "DM_D9050", "VAR_SETUP_PARAMS"))
