@@ -194,10 +194,13 @@ Public MustInherit Class DeviceSM1W
     'Legge il prossimo evento relativo in args(5)
     SimpleReadRequest(VARS_SM1W.VAR_DL_TIME, cmd)
     Dim b As Byte() = cmd.RtnArgs(0)
-    ' A zero day byte makes the Date constructor throw here too, because only the first overload
-    ' checks for it.
-    theDateTime = New Date(b(6) + 2000, b(5), b(4), _
-                                     b(2), b(1), b(0))
+    ' As in the first overload, a zero day byte is taken as an unset clock and gives 1/1/2000.
+    If b(4) = 0 Then
+      theDateTime = "1/1/2000"
+    Else
+      theDateTime = New Date(b(6) + 2000, b(5), b(4), _
+                                       b(2), b(1), b(0))
+    End If
     ' Gives hours:minutes:seconds with no zero padding; b(10)=1, b(9)=2, b(8)=15 gives "1:2:15".
     theStringNext = b(10).ToString & ":" & b(9).ToString & ":" & b(8).ToString
   End Sub

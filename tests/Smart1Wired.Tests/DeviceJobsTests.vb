@@ -228,9 +228,9 @@ Public Class DeviceJobsTests
         ' since 2000), then three samples in tenths offset by 32768, low byte first: 23.2, -10.0, 25.0
         Dim start As New Date(2026, 12, 15, 8, 30, 0)
         Dim eeprom = Hex({0, 30, 8, 15, 12, 26}, {&HE8, &H80, &H9C, &H7F, &HFA, &H80})
-        ' clock (0A00): 01/01/2026 12:00:00, weekday, next event; trigger time (0A02): one minute;
+        ' clock (0A00): never set, all zero (day 0); trigger time (0A02): one minute;
         ' last address (0A05): 12
-        Dim clock = Hex({0, 0, 12, 5, 1, 1, 26, 0, 0, 0, 0})
+        Dim clock = Hex(New Byte(10) {})
         Dim culture = Globalization.CultureInfo.DefaultThreadCurrentCulture
         Globalization.CultureInfo.DefaultThreadCurrentCulture = New Globalization.CultureInfo("en-US")
         Try
