@@ -248,7 +248,7 @@ Public Class DeviceSM1WC825
 
                         ReadAddr(cmd, addr)
                         SetVarValueByNetRequestEx(cmd.Var, addr)
-                    Case VARS_SM1W.VAR_ANALOG_INPUT, VARS_SM1W.VAR_REALTIME_PARAMS
+                    Case VARS_SM1W.VAR_ANALOG_INPUT, VARS_SM1W.VAR_REALTIME_PARAMS, VARS_SM1W.VAR_CURRENT
 
                         'read Input Type
                         'read  real time
@@ -270,6 +270,7 @@ Public Class DeviceSM1WC825
                         End If
                         ReadRealTime(cmd, rt)
                         SetVarValueByNetRequestEx(VARS_SM1W.VAR_REALTIME_PARAMS, rt)
+                        SetVarValueByNetRequestEx(VARS_SM1W.VAR_CURRENT, rt.Current_OutPut)
 
                         Select Case mSetupParams.Input_Type
                             Case eInputType.INPUT_TC_NONE : Exit Sub

@@ -55,9 +55,10 @@ Public Class DeviceJobsTests
 
     <Fact>
     Public Sub C825RealTimeIsDecodedFromTheDeviceFloats()
-        ' Setup (0A 01): input type 3 = thermocouple K; real time (0A 00): status, mV, °C, Ω, mA, CJ.
+        ' Setup (0A 01): input type 3 = thermocouple K; real time (0A 00): status, mV, °C, Ω,
+        ' output current (counts over 4 mA, 4096 a mA), CJ.
         Dim setup = Hex({3, 0, 0}, New Byte(39) {})
-        Dim realTime = Hex({1}, PicFloat(1.25F), PicFloat(21.5F), PicFloat(108.4F), PicFloat(0F), PicFloat(19.0F))
+        Dim realTime = Hex({1}, PicFloat(1.25F), PicFloat(21.5F), PicFloat(108.4F), PicFloat(8192.0F), PicFloat(19.0F))
         Using dev As New DeviceStandIn("--device 6:C825:SN00000006:1.02", "--reg 6:0A01:" & setup, "--reg 6:0A00:" & realTime), nodes As New Nodes
             Dim v = nodes.Add(dev.Address(6, "DM_C825", "VAR_REALTIME_PARAMS"))
             nodes.Online = True
@@ -67,6 +68,9 @@ Public Class DeviceJobsTests
             Assert.Equal(1.25F, rt.millivolt, 3)
             Assert.Equal(19.0F, rt.CJ_Temperature, 3)
             Assert.False(rt.isSBD)
+            Dim current = v.Parent.Vars.ItemFromID(VARS_SM1W.VAR_CURRENT)
+            Done(current.Read(New ArrayList))
+            Assert.Equal(6.0F, CSng(current.Value), 3)
             nodes.Online = False
         End Using
     End Sub
