@@ -152,6 +152,10 @@ Public Class DeviceSM1WD125
                         Dim address As Integer = 0
                         ReadAddress(cmd, address)
                         SetVarValueByNetRequestEx(cmd.Var, address)
+                    Case VARS_SM1W.VAR_ANALOG_INPUT
+                        ' The value is the reply's bytes as the device sends them.
+                        SimpleReadRequest(VARS_SM1W.VAR_ANALOG_INPUT, cmd)
+                        SetVarValueByNetRequestEx(cmd.Var, cmd.RtnArgs(0))
                     Case VARS_SM1W.VAR_DL_TIME
                         Dim now As DateTime
                         ReadDLTime(cmd, now)

@@ -167,10 +167,12 @@ Public Class DeviceJobsTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub C306AnalogInputIsRead()
-        Using dev As New DeviceStandIn("--device 10:C306:SN00000010:1.00", "--reg 10:0500:0A1B2C3D"), nodes As New Nodes
-            Dim v = nodes.Add(dev.Address(10, "DM_C306", "VAR_ANALOG_INPUT"))
+    <Theory>
+    <InlineData("DM_C306", "C306")>
+    <InlineData("DM_D125", "D125")>
+    Public Sub AnalogInputIsRead(model As String, modelText As String)
+        Using dev As New DeviceStandIn("--device 10:" & modelText & ":SN00000010:1.00", "--reg 10:0500:0A1B2C3D"), nodes As New Nodes
+            Dim v = nodes.Add(dev.Address(10, model, "VAR_ANALOG_INPUT"))
             nodes.Online = True
             Done(v.Read(New ArrayList))
             Assert.Equal(New Byte() {&HA, &H1B, &H2C, &H3D}, CType(v.Value, Byte()))
