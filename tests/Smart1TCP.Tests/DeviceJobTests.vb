@@ -283,6 +283,22 @@ Public Class PulseCounterTests
         Assert.Equal(6, CInt(back.K(1).TimeH))
     End Sub
 
+    ''' <summary>A device that reports the old firmware 0.0.2 takes the setup as 21 bytes.</summary>
+    <Fact>
+    Public Sub AnOldFirmwareTakesTheShortSetup()
+        Dim tcp As New cSM1TCP With {.Address = Net.IPAddress.Parse(_device.Ip(0))}
+        Dim reply As Byte() = Nothing
+        Assert.True(tcp.SendCommand(New Byte() {&H14, 0, 2}, Text.Encoding.ASCII.GetBytes("0.0.2"), reply))
+        Dim dev = Open(_nodes, _device.Ip(0), "DM_IMPCOUNT")
+        Assert.Equal("0.0.2", Read(dev, "VAR_FIRMWARE_VERSION"))
+        Dim setup = CType(Read(dev, "VAR_SETUP_PARAMS"), KfactorStruct)
+        setup.K(2).K = 0.125F
+        Write(dev, "VAR_SETUP_PARAMS", ZabutLegacy.Adranon.BinSerializeEx.ObjectToBytes(setup))
+        Assert.True(tcp.SendCommand(New Byte() {10, 0, &H2E}, Nothing, reply))
+        Assert.Equal(21, reply.Length)
+        Assert.Equal(0.125F, CommonSM1TCP.Value.PicFloattoPC(reply.Skip(8).Take(4).ToArray()))
+    End Sub
+
     <Fact>
     Public Sub ThePrinterSettingsAreWrittenAndReadBack()
         Dim dev = Open(_nodes, _device.Ip(0), "DM_IMPCOUNT")

@@ -1304,8 +1304,11 @@ Namespace Nodes.Devices
                 WriteData(12 + www) = bytf4(www)
 
                 WriteData(16 + www) = Sp.K(www).Type
-                WriteData(20 + www * 2) = Sp.K(www).TimeM
-                WriteData(21 + www * 2) = Sp.K(www).TimeH
+                ' The old firmware's 21-byte buffer holds no counter times.
+                If WriteData.Length > 27 Then
+                    WriteData(20 + www * 2) = Sp.K(www).TimeM
+                    WriteData(21 + www * 2) = Sp.K(www).TimeH
+                End If
             Next
             ' The extended fields are written only with _FwR2, which is the only case with a
             ' 40-byte buffer.
