@@ -3,8 +3,8 @@ Imports StruttureDati
 
 Namespace Simulate.Vars
     ''' <summary>
-    ''' Same throttle, waveform and error rate as SimVarAnalog. Values go out only when the
-    ''' datalogger is supported and enabled.
+    ''' Same throttle, waveform and error rate as SimVarAnalog. Values go out as datalogger
+    ''' blocks when the datalogger is supported and enabled, else as the var's value.
     ''' </summary>
     Public Class SimVarDigital
         Inherits SimVar
