@@ -150,6 +150,9 @@ namespace Smart1Modbus.Tests
             Device lora = Add(3, "DM_URT_BB_L", "VARS_FD_REALTIME1").Parent;
             Read(lora, "VARS_FD_REALTIME1");
             Assert.Equal(23.5f, Convert.ToSingle(lora.GetVarProp("VAR_T_OUT_URT", "Value")));
+            _standIn.Measure(3, 107, -125);   // below zero: a single read keeps the sign
+            Assert.Equal(-12.5f, Convert.ToSingle(Read(lora, "VAR_T_OUT_URT")));
+            _standIn.Measure(3, 107, 235);
             Assert.Equal(new[] { "ON", "OFF", "OFF", "ON" }, new[] { "VAR_DO1_ST_RTD", "VAR_DO2_ST_RTD", "VAR_DI1_ST_URT", "VAR_DI2_ST_URT" }.Select(id => lora.GetVarProp(id, "Value").ToString()));
             Done(lora.ExecuteVarWrite("VAR_LOOP_HIGH", 80f));
             Read(lora, "VARS_FD_SETUP_LOOP");

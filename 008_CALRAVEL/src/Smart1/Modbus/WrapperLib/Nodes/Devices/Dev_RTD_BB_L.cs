@@ -2931,10 +2931,11 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                     case URTBB.VARS_MODBUS_LoRaWAN.VAR_T_OUT_URT:
                     case URTBB.VARS_MODBUS_LoRaWAN.VAR_DP_OUT_URT:
                     case URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_OUT_RTD:
-                        // The sign is dropped, so a reading of -12.5 is reported as 12.5.
+                        // The Int16 cast gives the sign, which a negative reading keeps, so -12.5
+                        // stays -12.5.
                         retval = (Int16)RegistersValues[0];
                         if (retval.ToString().Substring(0, 1) == "-")
-                            retval = Math.Abs(retval);
+                            retval = -Math.Abs(retval);
 
                         retval = (float)(retval / 10);
 
