@@ -159,6 +159,11 @@ namespace Smart1Modbus.Tests
             Assert.Equal(80d, Convert.ToDouble(lora.GetVarProp("VAR_LOOP_HIGH", "Value")));
             Done(lora.ExecuteVarWrite("VAR_LORA_TYPE", 2f));
             Assert.Equal("2", lora.GetVarProp("VAR_LORA_TYPE", "Value").ToString());
+            Done(lora.ExecuteVarWrite("VAR_PT100_OFFSET", -0.5f));
+            Assert.Equal(-0.5f, Convert.ToSingle(Read(lora, "VAR_PT100_OFFSET")));
+            Done(lora.ExecuteVarWrite("VAR_PT100_TX_ENABLE", 0f));
+            Read(lora, "VARS_FD_ANALOG_INPUT");
+            Assert.Equal("OFF", lora.GetVarProp("VAR_PT100_TX_ENABLE", "Value"));
         }
 
         [Fact]

@@ -3019,6 +3019,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_TX_TIME:
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_ACK:
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_URT_TX_ENABLE:
+                case URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_TX_ENABLE:
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_RETRIES:
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_SEND_DATA:
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_LORA_RESET:
@@ -3030,6 +3031,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_T_GAIN:
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_T_OFFSET:
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_GAIN:
+                case URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_OFFSET:
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_LOOP_ENABLED:
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_PASSWORD_SET:
                 case URTBB.VARS_MODBUS_LoRaWAN.VAR_PASSWORD_CTRL:

@@ -1057,6 +1057,7 @@ namespace CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Drivers
 						dataToSetSingle = (ushort)Data;
 						_master.WriteSingleRegister(address, 363, dataToSetSingle);
 						break;
+					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_TX_ENABLE:
 					case CALRAVEL.Smart1.Modbus.WrapperLib.Nodes.Devices.URTBB.VARS_MODBUS_LoRaWAN.VAR_PT100_TX_ENABLE_WRITE:
 						Data = (float)cmd.Args[1];
 						dataToSetSingle = (ushort)Data;
