@@ -138,12 +138,16 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
 
         /// <summary>
         /// Chooses the smallest write. If nothing changed, it only reports that. If only the
-        /// resistor differs, it writes just that flag. Otherwise it writes the whole set. A baud
-        /// rate must be selected: SelectedItem is null otherwise, and ToString throws. An empty
-        /// data-bits text makes Convert.ToInt32 throw.
+        /// resistor differs, it writes just that flag. Otherwise it writes the whole set. Without
+        /// a baud rate or data bits selected it writes nothing and asks for them.
         /// </summary>
         private void bSetParams_Click(object sender, EventArgs e)
         {
+            if (this.cbBuadrate.Text == string.Empty || this.cbDataBIT.Text == string.Empty)
+            {
+                MessageBox.Show("Il Campo Baud Rate o Data Bit non può essere non valorizzato.", "Attenzione!", MessageBoxButtons.OK, MessageBoxIcon.Warning);
+                return;
+            }
             // Convert.ToInt32(bool) gives 1 or 0, so it can be compared with the int
             // TerminalResistor.
             if (this.fURTBB_formInvoke.DeviceID == Convert.ToInt32(this.nuUpSetDevID.Text) &&

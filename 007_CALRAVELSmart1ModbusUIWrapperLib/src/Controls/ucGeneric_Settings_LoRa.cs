@@ -208,9 +208,13 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib.Controls
         private void bSetParams_Click_1(object sender, EventArgs e)
         {
             // Convert.ToInt32 on Checked gives 1 or 0, so an unchecked box matches a stored
-            // TerminalResistor of 0. SelectedItem is null when no baud rate is picked, and
-            // Convert.ToInt32 throws on empty data-bit text, so both combos need a selection
-            // before this handler runs.
+            // TerminalResistor of 0. Without a baud rate or data bits selected nothing is
+            // compared or written, and the user is asked to choose them.
+            if (cbBuadrate.Text == string.Empty || cbDataBIT.Text == string.Empty)
+            {
+                MessageBox.Show("Il Campo Baud Rate o Data Bit non può essere non valorizzato.", "Attenzione!", MessageBoxButtons.OK, MessageBoxIcon.Warning);
+                return;
+            }
             if (thisformInvoke.DeviceID == Convert.ToInt32(nuUpSetDevID.Text)
                     && thisformInvoke.BaudRate == cbBuadrate.SelectedItem.ToString()
                     && thisformInvoke.DataBits == Convert.ToInt32(cbDataBIT.Text)
