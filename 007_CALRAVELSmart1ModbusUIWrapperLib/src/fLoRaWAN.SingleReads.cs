@@ -1633,6 +1633,12 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                     {
                         _RetryCounter = 0; //azzera il contatore
                         varSetupOutput.ValueIsInUI = true;
+                        // The values just written (threshold and hysteresis in tenths, as sent), kept
+                        // for the write check below: the read refreshes the stored ones.
+                        bool output2Written = ActionNow == Action.Setup2Writing;
+                        string writtenType = output2Written ? DO2_TYPE_Value : DO1_TYPE_Value;
+                        decimal writtenThreshold = output2Written ? DO2_THRESHOLD_Value : DO1_THRESHOLD_Value;
+                        decimal writtenHysteresis = output2Written ? DO2_HYSTERESIS_Value : DO1_HYSTERESIS_Value;
 
                         // Setup1Writing refreshes only output 1, Setup2Writing only output 2, and
                         // Setup refreshes both. This keeps the other output's edited values in
@@ -1732,7 +1738,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                         {
                             ActionNow = Action.Setup;
                             // SelectedItem throws here if the device type matched no combo item.
-                            if ((ucOutput_Lora.cbTypeOutput1.SelectedItem.ToString() == DO1_TYPE_Value) && (ucOutput_Lora.nuUpDownThreshold_Output1.Value == DO1_THRESHOLD_Value) && (ucOutput_Lora.nuUpDownHysteresis_Output1.Value == DO1_HYSTERESIS_Value))
+                            if ((ucOutput_Lora.cbTypeOutput1.SelectedItem.ToString() == writtenType) && (ucOutput_Lora.nuUpDownThreshold_Output1.Value * 10 == writtenThreshold) && (ucOutput_Lora.nuUpDownHysteresis_Output1.Value * 10 == writtenHysteresis))
                             {
                                 MessageBox.Show("Scrittura DO1_TYPE, DO1_THRESHOLD e DO1_HYSTERESIS avvenuta correttamente.", string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Information);
                             }
@@ -1744,7 +1750,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                         else if (ActionNow == Action.Setup2Writing)
                         {
                             ActionNow = Action.Setup;
-                            if ((ucOutput_Lora.cbTypeOutput2.SelectedItem.ToString() == DO2_TYPE_Value) && (ucOutput_Lora.nuUpDownThreshold_Output2.Value == DO2_THRESHOLD_Value) && (ucOutput_Lora.nuUpDownHysteresis_Output2.Value == DO2_HYSTERESIS_Value))
+                            if ((ucOutput_Lora.cbTypeOutput2.SelectedItem.ToString() == writtenType) && (ucOutput_Lora.nuUpDownThreshold_Output2.Value * 10 == writtenThreshold) && (ucOutput_Lora.nuUpDownHysteresis_Output2.Value * 10 == writtenHysteresis))
                             {
                                 MessageBox.Show("Scrittura DO2_TYPE, DO2_THRESHOLD e DO2_HYSTERESIS avvenuta correttamente.", string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Information);
                             }

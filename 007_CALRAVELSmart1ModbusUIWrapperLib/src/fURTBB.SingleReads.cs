@@ -1123,6 +1123,11 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				// is refreshed, so unsaved edits to the other output survive.
 				bool output1 = ActionNow == Action.Setup1Writing || ActionNow == Action.Setup;
 				bool output2 = ActionNow == Action.Setup2Writing || ActionNow == Action.Setup;
+				// The values just written (threshold and hysteresis in tenths, as sent), kept for
+				// the write check below: the read refreshes the cached ones.
+				string writtenType = output1 ? DO1_TYPE_Value : DO2_TYPE_Value;
+				decimal writtenThreshold = output1 ? DO1_THRESHOLD_Value : DO2_THRESHOLD_Value;
+				decimal writtenHysteresis = output1 ? DO1_HYSTERESIS_Value : DO2_HYSTERESIS_Value;
 				if (output1)
 				{
 					ucOutput.cbTypeOutput1.SelectedItem = _service.GetVarProp(_address, "VAR_DO1_TYPE", "Value").ToString();
@@ -1203,12 +1208,12 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				_dws.MonitorEnabled = false;
 				_dws.Vars.Clear();
 				DatiSetupLoaded = true;
-				// Success is judged by comparing the reloaded controls with the cached values.
+				// Success is judged by comparing the reloaded controls with the values written.
 				// SelectedItem must not be null here, or ToString throws.
 				if (ActionNow == Action.Setup1Writing)
 				{
 					ActionNow = Action.Setup;
-					if (ucOutput.cbTypeOutput1.SelectedItem.ToString() == DO1_TYPE_Value && ucOutput.nuUpDownThreshold_Output1.Value == DO1_THRESHOLD_Value && ucOutput.nuUpDownHysteresis_Output1.Value == DO1_HYSTERESIS_Value)
+					if (ucOutput.cbTypeOutput1.SelectedItem.ToString() == writtenType && ucOutput.nuUpDownThreshold_Output1.Value * 10 == writtenThreshold && ucOutput.nuUpDownHysteresis_Output1.Value * 10 == writtenHysteresis)
 					{
 						MessageBox.Show("Scrittura DO1_TYPE, DO1_THRESHOLD e DO1_HYSTERESIS avvenuta correttamente.", string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
 					}
@@ -1220,7 +1225,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				else if (ActionNow == Action.Setup2Writing)
 				{
 					ActionNow = Action.Setup;
-					if (ucOutput.cbTypeOutput2.SelectedItem.ToString() == DO2_TYPE_Value && ucOutput.nuUpDownThreshold_Output2.Value == DO2_THRESHOLD_Value && ucOutput.nuUpDownHysteresis_Output2.Value == DO2_HYSTERESIS_Value)
+					if (ucOutput.cbTypeOutput2.SelectedItem.ToString() == writtenType && ucOutput.nuUpDownThreshold_Output2.Value * 10 == writtenThreshold && ucOutput.nuUpDownHysteresis_Output2.Value * 10 == writtenHysteresis)
 					{
 						MessageBox.Show("Scrittura DO2_TYPE, DO2_THRESHOLD e DO2_HYSTERESIS avvenuta correttamente.", string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
 					}
