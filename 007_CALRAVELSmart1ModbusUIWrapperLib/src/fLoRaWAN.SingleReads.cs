@@ -1503,6 +1503,10 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                     {
                         _RetryCounter = 0; //azzera il contatore
                         varSetupLoop.ValueIsInUI = true;
+                        // The values just written (4 and 20 mA in tenths, as sent), kept for the
+                        // write check below: the read refreshes the stored ones.
+                        string writtenType = LOOP1_TYPE_Value;
+                        decimal writtenLow = LOOP1_LOW_Value, writtenHigh = LOOP1_HIGH_Value;
 
                         string loopType = _service.GetVarProp(_address, "VAR_LOOP_TYPE", "Value").ToString();
                         // Several device labels map to one combo item. T_OUT, PT100_OUT and TEMP
@@ -1595,13 +1599,12 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                         _dws.Vars.Clear();
                         DatiSetupLoaded = true;
 
-                        // This is the write check. The stored LOOP1_* values were just refreshed
-                        // from the same read, so the comparison is between controls and values
-                        // loaded in this pass.
+                        // This is the write check: the controls just refreshed from the device are
+                        // compared with the values written.
                         if (ActionNow == Action.Setup1Writing)
                         {
                             ActionNow = Action.Setup;
-                            if ((ucLoop_Lora.cbTypeLoop1.Text == Get_VAR_LOOP_VALUE(LOOP1_TYPE_Value)) && (ucLoop_Lora.nuUpDown4mA_Loop1.Value == LOOP1_LOW_Value) && (ucLoop_Lora.nuUpDown20mA_Loop1.Value == LOOP1_HIGH_Value) && (ucLoop_Lora.cbAlarmLoop1.Text == LOOP1_BREAK_Value))
+                            if ((ucLoop_Lora.cbTypeLoop1.Text == Get_VAR_LOOP_VALUE(writtenType)) && (ucLoop_Lora.nuUpDown4mA_Loop1.Value * 10 == writtenLow) && (ucLoop_Lora.nuUpDown20mA_Loop1.Value * 10 == writtenHigh) && (ucLoop_Lora.cbAlarmLoop1.Text == LOOP1_BREAK_Value))
                             {
                                 MessageBox.Show("Scrittura LOOP avvenuta correttamente.", string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Information);
                             }

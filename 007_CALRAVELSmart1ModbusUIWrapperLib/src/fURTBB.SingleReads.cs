@@ -933,6 +933,13 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				}
 				_RetryCounter = 0;
 				monitoredVar.ValueIsInUI = true;
+				// The values just written (4 and 20 mA in tenths, as sent), kept for the write check
+				// below: the read refreshes the cached ones.
+				bool loop2Written = ActionNow == Action.Setup2Writing;
+				string writtenType = loop2Written ? LOOP2_TYPE_Value : LOOP1_TYPE_Value;
+				decimal writtenLow = loop2Written ? LOOP2_LOW_Value : LOOP1_LOW_Value;
+				decimal writtenHigh = loop2Written ? LOOP2_HIGH_Value : LOOP1_HIGH_Value;
+				string writtenBreak = loop2Written ? LOOP2_BREAK_Value : LOOP1_BREAK_Value;
 				string loopType = _service.GetVarProp(_address, "VAR_LOOP1_TYPE", "Value").ToString();
 				// Several device names map to one combo box item. "T_OUT", "PT100_OUT" and "TEMP"
 				// all become TEMP, and "DP_OUT" and "DEW POINT" both become DEW POINT. An unknown
@@ -1072,11 +1079,11 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				_dws.Vars.Clear();
 				DatiSetupLoaded = true;
 				// After a write, this reread decides success. The combo box and numeric controls
-				// were just reloaded from the device and are compared with the cached values.
+				// were just reloaded from the device and are compared with the values written.
 				if (ActionNow == Action.Setup1Writing)
 				{
 					ActionNow = Action.Setup;
-					if (ucLoop.cbTypeLoop1.Text == Get_VAR_LOOP_VALUE(LOOP1_TYPE_Value) && ucLoop.nuUpDown4mA_Loop1.Value == LOOP1_LOW_Value && ucLoop.nuUpDown20mA_Loop1.Value == LOOP1_HIGH_Value && ucLoop.cbAlarmLoop1.Text == LOOP1_BREAK_Value)
+					if (ucLoop.cbTypeLoop1.Text == Get_VAR_LOOP_VALUE(writtenType) && ucLoop.nuUpDown4mA_Loop1.Value * 10 == writtenLow && ucLoop.nuUpDown20mA_Loop1.Value * 10 == writtenHigh && ucLoop.cbAlarmLoop1.Text == writtenBreak)
 					{
 						MessageBox.Show("Scrittura LOOP1_TYPE, LOOP1_LOW, LOOP1_HIGH e LOOP1_BREAK avvenuta correttamente.", string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
 					}
@@ -1088,7 +1095,7 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
 				else if (ActionNow == Action.Setup2Writing)
 				{
 					ActionNow = Action.Setup;
-					if (ucLoop.cbTypeLoop2.Text == Get_VAR_LOOP_VALUE(LOOP2_TYPE_Value) && ucLoop.nuUpDown4mA_Loop2.Value == LOOP2_LOW_Value && ucLoop.nuUpDown20mA_Loop2.Value == LOOP2_HIGH_Value && ucLoop.cbAlarmLoop2.Text == LOOP2_BREAK_Value)
+					if (ucLoop.cbTypeLoop2.Text == Get_VAR_LOOP_VALUE(writtenType) && ucLoop.nuUpDown4mA_Loop2.Value * 10 == writtenLow && ucLoop.nuUpDown20mA_Loop2.Value * 10 == writtenHigh && ucLoop.cbAlarmLoop2.Text == writtenBreak)
 					{
 						MessageBox.Show("Scrittura LOOP2_TYPE, LOOP2_LOW, LOOP2_HIGH e LOOP2_BREAK avvenuta correttamente.", string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
 					}
