@@ -46,6 +46,15 @@ namespace NetScan.Tests
             using (var port = new SerialPort(_standIn.Link, 38400)) port.Open();
         }
 
+        /// <summary>The speed that the window last set on the link.</summary>
+        private string LinkSpeed()
+        {
+            var stty = Process.Start(new ProcessStartInfo("stty", "-F " + _standIn.Link + " speed") { UseShellExecute = false, RedirectStandardOutput = true });
+            string speed = stty.StandardOutput.ReadToEnd().Trim();
+            stty.WaitForExit();
+            return speed;
+        }
+
         /// <summary>Clicks Scan and waits until the task's completion unlocks the settings; returns the rows as model/address.</summary>
         private string[] Scan(Form form)
         {
@@ -79,8 +88,12 @@ namespace NetScan.Tests
             using (var form = Open(new fC901NetScan(), "4", "4"))
             {
                 Assert.Equal(new[] { "901/4" }, Scan(form));
+                string scanSpeed = LinkSpeed();
                 Field<ListView>(form, "lvDevices").Items[0].Selected = true;
+                ResetLink();
                 Click(form, "btnSetPoint_Click");
+                // The device is reached at the speed the scan found it at.
+                Assert.Equal(scanSpeed, LinkSpeed());
                 form.Close();
             }
             using (var port = new SerialPort(_standIn.Link, 38400))

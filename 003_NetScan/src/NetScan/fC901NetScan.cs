@@ -198,8 +198,8 @@ namespace NetScan
 
                 using (SerialPort serialport = new SerialPort(portname))
                 {
-                    // The scan opens the port at 4800 baud while the setpoint opens it at 9600;
-                    // both use 8 data bits, even parity and two stop bits.
+                    // The scan and the setpoint open the port alike: 4800 baud, 8 data bits, even
+                    // parity and two stop bits.
                     serialport.BaudRate = 4800;
                     serialport.DataBits = 8;
                     serialport.Parity = Parity.Even;
@@ -273,7 +273,7 @@ namespace NetScan
 
                 using (SerialPort serialport = new SerialPort(portname))
                 {
-                    serialport.BaudRate = 9600;
+                    serialport.BaudRate = 4800;
                     serialport.DataBits = 8;
                     serialport.Parity = Parity.Even;
                     serialport.StopBits = StopBits.Two;
