@@ -172,14 +172,14 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                         this.ucRealTime_Lora_LoopEnabled0.lTempValue.Text = this._service.GetVarProp(this._address, "VAR_PT100_OUT_RTD", "Value").ToString();
                         break;
                 }
-                // Humidity, dew point and loop values are read for every sensor type. If one read
-                // throws, the labels after it keep their old text and the labels before it keep
-                // the new values, because the catch is empty.
+                // Humidity, dew point and the digital outputs that this panel's captions name are
+                // read for every sensor type. If one read throws, the labels after it keep their
+                // old text and the labels before it keep the new values, because the catch is empty.
                 this.ucRealTime_Lora_LoopEnabled0.lURValue.Text = this._service.GetVarProp(this._address, "VAR_UR_OUT_URT", "Value").ToString();
                 this.ucRealTime_Lora_LoopEnabled0.lDewPoint_Value.Text = this._service.GetVarProp(this._address, "VAR_DP_OUT_URT", "Value").ToString();
-                this.ucRealTime_Lora_LoopEnabled0.lDo1TypeValue.Text = this._service.GetVarProp(this._address, "VAR_LOOP_TYPE", "Value").ToString();
-                this.ucRealTime_Lora_LoopEnabled0.lDo1StatusValue.Text = this._service.GetVarProp(this._address, "VAR_LOOP1_MA", "Value").ToString();
-                this.ucRealTime_Lora_LoopEnabled0.lDo2TypeValue.Text = this._service.GetVarProp(this._address, "VAR_LOOP2_TYPE", "Value").ToString();
+                this.ucRealTime_Lora_LoopEnabled0.lDo1TypeValue.Text = this._service.GetVarProp(this._address, "VAR_DO1_TYPE", "Value").ToString();
+                this.ucRealTime_Lora_LoopEnabled0.lDo1StatusValue.Text = this._service.GetVarProp(this._address, "VAR_DO1_ST_RTD", "Value").ToString();
+                this.ucRealTime_Lora_LoopEnabled0.lDo2TypeValue.Text = this._service.GetVarProp(this._address, "VAR_DO2_TYPE", "Value").ToString();
             }
             catch
             {

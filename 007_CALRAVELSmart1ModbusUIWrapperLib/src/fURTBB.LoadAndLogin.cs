@@ -836,10 +836,12 @@ namespace CALRAVEL.Smart1.Modbus.UI.WrapperLib
                 // in that case.
                 ucRealTime.lURValue.Text = _service.GetVarProp(_address, "VAR_UR_OUT", "Value").ToString();
                 ucRealTime.lDewPoint_Value.Text = _service.GetVarProp(_address, "VAR_DP_OUT", "Value").ToString();
-                ucRealTime.lDo1TypeValue.Text = _service.GetVarProp(_address, "VAR_LOOP1_TYPE", "Value").ToString();
-                ucRealTime.lDo1StatusValue.Text = _service.GetVarProp(_address, "VAR_LOOP1_MA", "Value").ToString();
-                ucRealTime.lDo2TypeValue.Text = _service.GetVarProp(_address, "VAR_LOOP2_TYPE", "Value").ToString();
-                ucRealTime.lDo2StatusValue.Text = _service.GetVarProp(_address, "VAR_LOOP2_MA", "Value").ToString();
+                // The two label pairs show the digital outputs while the loops are off, as their captions say.
+                bool outputs = _LoopEnabled == "Disattiva";
+                ucRealTime.lDo1TypeValue.Text = _service.GetVarProp(_address, outputs ? "VAR_DO1_TYPE" : "VAR_LOOP1_TYPE", "Value").ToString();
+                ucRealTime.lDo1StatusValue.Text = _service.GetVarProp(_address, outputs ? "VAR_DO1_STATUS" : "VAR_LOOP1_MA", "Value").ToString();
+                ucRealTime.lDo2TypeValue.Text = _service.GetVarProp(_address, outputs ? "VAR_DO2_TYPE" : "VAR_LOOP2_TYPE", "Value").ToString();
+                ucRealTime.lDo2StatusValue.Text = _service.GetVarProp(_address, outputs ? "VAR_DO2_STATUS" : "VAR_LOOP2_MA", "Value").ToString();
 
             }
             catch { }
